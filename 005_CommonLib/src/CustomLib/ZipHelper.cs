@@ -1,0 +1,82 @@
+using CommonLib;
+using Ionic.Zip;
+using Ionic.Zlib;
+using System.Data;
+using System.IO;
+using System.Text;
+using System.Windows.Forms;
+
+namespace CustomLib
+{
+    public class ZipHelper
+    {
+        /// <summary>
+        /// Only an archive with exactly one entry is read; any other entry count returns an empty
+        /// string. ASCII decoding turns bytes above 0x7F into '?'.
+        /// </summary>
+        public static string UnzipText(string p_filename, string p_password)
+        {
+            ZipFile _zip = new ZipFile(p_filename);
+
+            byte[] _buffer;
+            // The password has to be set before OpenReader so the entry can be decrypted.
+            _zip.Password = p_password;
+            _zip.Encryption = EncryptionAlgorithm.WinZipAes256;
+            if (_zip.Entries.Count == 1)
+            {
+                ZipEntry _entry = _zip.Entries[0];
+                CrcCalculatorStream _stream = _entry.OpenReader();
+
+                _buffer = new byte[_stream.Length];
+                _stream.Read(_buffer, 0, (int)_stream.Length);
+            }
+            else
+            {
+                return "";
+            }
+
+            return System.Text.Encoding.ASCII.GetString(_buffer);
+        }
+
+        /// <summary>
+        /// Same single-entry rule as UnzipText, but other entry counts return null, so callers must
+        /// check for it.
+        /// </summary>
+        public static Stream UnzipBinary(string p_filename, string p_password)
+        {
+            ZipFile _zip = new ZipFile(p_filename);
+
+            byte[] _buffer;
+            _zip.Password = p_password;
+            _zip.Encryption = EncryptionAlgorithm.WinZipAes256;
+            if (_zip.Entries.Count == 1)
+            {
+                ZipEntry _entry = _zip.Entries[0];
+                CrcCalculatorStream _stream = _entry.OpenReader();
+
+                _buffer = new byte[_stream.Length];
+                _stream.Read(_buffer, 0, (int)_stream.Length);
+            }
+            else
+            {
+                return null;
+            }
+
+            return new MemoryStream(_buffer);
+        }
+
+        /// <summary>
+        /// Builds a new archive with one AES-256 entry at the root and saves it over any existing
+        /// file of that name.
+        /// </summary>
+        public static void ZipBinary(string p_filename, string p_password, byte[] p_bytearray, string p_entryname)
+        {
+            ZipFile _zip = new ZipFile();
+            _zip.Password = p_password;
+            _zip.Encryption = EncryptionAlgorithm.WinZipAes256;
+            _zip.AddEntry(p_entryname, "", p_bytearray);
+
+            _zip.Save(p_filename);
+        }
+    }
+}

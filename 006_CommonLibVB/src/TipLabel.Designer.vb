@@ -1,0 +1,4 @@
+Partial Class TipLabel
+    Inherits System.Windows.Forms.Label
+
+End Class

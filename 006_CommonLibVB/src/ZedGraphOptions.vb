@@ -1,0 +1,36 @@
+Imports System.Runtime.Serialization.Formatters.Binary
+Imports System.IO
+
+<Serializable()> Public Class ZedGraphOptions
+    Public Property DataSalvataggio As DateTime
+    Public Property GraphVars As ZedGraphVarCollection
+    Public ReadOnly Property HasGraphVars As Boolean
+        Get
+            Return GraphVars IsNot Nothing AndAlso GraphVars.Count > 0
+        End Get
+    End Property
+    Public Sub ClearGraphVars()
+        GraphVars.Clear()
+    End Sub
+    Public Sub New()
+        GraphVars = New ZedGraphVarCollection
+    End Sub
+    Public Shared Function Load(p_nome_file As String) As ZedGraphOptions
+        Dim stream As Stream = File.Open(p_nome_file, FileMode.Open)
+        Dim bformatter As New BinaryFormatter
+
+        Dim g = bformatter.Deserialize(stream)
+        stream.Close()
+        g.DataSalvataggio = DateTime.Now
+
+        Return g
+    End Function
+    Public Shared Sub Save(p_nome_file As String, o As ZedGraphOptions)
+        o.DataSalvataggio = DateTime.Now
+        o.GraphVars.RemoveDouble()
+        Dim stream As Stream = File.Open(p_nome_file, FileMode.Create)
+        Dim bformatter As New BinaryFormatter
+        bformatter.Serialize(stream, o)
+        stream.Close()
+    End Sub
+End Class

@@ -1,0 +1,59 @@
+using MyApp.Calibration2;
+using Newtonsoft.Json;
+using System;
+using System.Collections.Generic;
+
+namespace MyApp.Actions
+{
+    [Serializable]
+    public class Document
+    {
+        public const string RELEASE_PACKAGE_DEF = "package";
+        // ************************
+        [JsonProperty(Order = -2, PropertyName = "action_items")]
+        public ActionItemCollection ActionItems { get; set; }
+        /// <summary>
+        /// Order -3 places "enabled" before "action_items" in the JSON.
+        /// </summary>
+        [JsonProperty(Order = -3, PropertyName = "enabled")]
+        public bool Enabled { get; set; }
+        // *************************
+        public string CurrentFileName { get; set; }
+        public Func<string, string, CalibrationItemCollection> Func_OpenCalibrationItemsFromFile;
+        public Func<string, CalibrationItemCollection> Func_OpenCalibrationItemsFromString;
+        // *************************
+        public Document()
+        {
+            // Documents start enabled with an empty item collection, so a JSON file lacking these
+            // keys keeps these values.
+            ActionItems = new ActionItemCollection();
+            Enabled = true;
+        }
+        /// <summary>
+        /// Returns names in collection order for items with at least one trigger. The list is empty
+        /// when ActionItems is null.
+        /// </summary>
+        public List<string> GetTriggerNames()
+        {
+            List<string> ret = new List<string>();
+            if (ActionItems != null)
+            {
+                foreach (ActionItem action_item in ActionItems)
+                {
+                    if (action_item.HasTriggers())
+                    {
+                        ret.Add(action_item.Name);
+                    }
+                }
+            }
+            return ret;
+        }
+        public static string[] ValueToStringArray(string s)
+        {
+            // Splits on CRLF, LF or CR and drops empty entries, so "a\r\n\r\nb" gives ["a", "b"].
+            // Entries are not trimmed, and an empty string or one made only of line breaks gives
+            // an empty array.
+            return s.Split(new string[] { Environment.NewLine, "\n", "\r" }, StringSplitOptions.RemoveEmptyEntries);
+        }
+    }
+}
