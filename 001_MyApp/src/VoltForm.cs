@@ -7,7 +7,7 @@ using System.Drawing.Drawing2D;
 
 using ASAP2Lib;
 using ASAP2Lib.Sections;
-using ASAP2Lib.ASAP2_SectionsForm;
+using static ASAP2Lib.ASAP2_SectionsForm;
 
 using M48Lib;
 using M48Lib.Communication.Data;

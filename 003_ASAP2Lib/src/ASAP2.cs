@@ -462,11 +462,11 @@ namespace ASAP2Lib
                 // is never set when an unsupported type throws. Only ASCII, curve, map, value
                 // block and value are accepted.
                 E_Type.Values _type = tmp_obj.P_Type;
-                if (_type != E_Type.Values.Ascii &&
-                    _type != E_Type.Values.Curve &&
-                    _type != E_Type.Values.Map &&
-                    _type != E_Type.Values.ValBlk &&
-                    _type != E_Type.Values.Value)
+                if (_type != E_Type.Values.T_ASCII &&
+                    _type != E_Type.Values.T_CURVE &&
+                    _type != E_Type.Values.T_MAP &&
+                    _type != E_Type.Values.T_VAL_BLK &&
+                    _type != E_Type.Values.T_VALUE)
                 {
                     throw new Exception(tmp_obj.P_Type.ToString() + " wird beim Variablenhandling nicht unterstützt");
                 }

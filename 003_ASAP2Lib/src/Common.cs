@@ -21,6 +21,8 @@ namespace ASAP2Lib
         private const int MAX_DECIMAL_PLACES = 15;
         private const int DEFAULT_DECIMAL_PLACES = 3;
         private const string DEFAULT_FORMAT = "%.3";
+        public const string default_display_format = DEFAULT_FORMAT;
+        public const string HEX_PREFIX = "0X";
 
         public static bool FloatZero(float n)
         {
@@ -120,8 +122,9 @@ namespace ASAP2Lib
         public static System.Collections.Generic.IEnumerable<string> GetWords(string txt)
         {
             // A word is a run of non-blank characters or a quoted string. Quoted strings keep
-            // inner blanks, and double quotes are removed from the result.
-            Regex rgx = new Regex(@"([^\s""']+)|\""([^\""]+)\""|\'([^\']+)\'", RegexOptions.None);
+            // inner blanks, an empty "" gives an empty word, and double quotes are removed from
+            // the result.
+            Regex rgx = new Regex(@"([^\s""']+)|\""([^\""]*)\""|\'([^\']+)\'", RegexOptions.None);
             return rgx.Matches(txt).OfType<Match>().Select(m => m.Value.Replace("\"", ""));
         }
 
@@ -286,9 +289,7 @@ namespace ASAP2Lib
             byte n = getDecimalPlacesFromProjectNoFormat(format_string);
             if(n >= MAX_DECIMAL_PLACES) format_string = DEFAULT_FORMAT;
 
-            string a = format_string.Trim();
-            if(!a.StartsWith("\"")) return "";
-            a = a.Remove(0, 1);
+            string a = format_string.Trim().TrimStart('"', '%');
 
             int opc = a.IndexOf('.');
             if(opc == -1) return "";
@@ -307,12 +308,8 @@ namespace ASAP2Lib
             int width = byte.Parse(s_width);
             int decimal_places = byte.Parse(s_decimal_places);
 
-            string s = "";
-            // Example: input "8.3 gives ".8f3"; with no width before the dot it gives "f3".
-            if(width > 0) s = "." + width.ToString();
-            s = s + "f" + decimal_places.ToString();
-
-            return s;
+            // Example: input %8.3 gives "F3"; the width has no .NET counterpart.
+            return "F" + decimal_places.ToString();
         }
 
         public static string GetFormatExpressionForMaps(string format_string)
@@ -320,9 +317,7 @@ namespace ASAP2Lib
             byte n = getDecimalPlacesFromProjectNoFormat(format_string);
             if(n >= MAX_DECIMAL_PLACES) format_string = DEFAULT_FORMAT;
 
-            string a = format_string.Trim();
-            if(!a.StartsWith("\"")) return "";
-            a = a.Remove(0, 1);
+            string a = format_string.Trim().TrimStart('"', '%');
 
             int opc = a.IndexOf('.');
             if(opc == -1) return "";
@@ -352,14 +347,11 @@ namespace ASAP2Lib
         }
 
         /// <summary>
-        /// Returns 0 when the text lacks a leading double quote or a dot. A non-numeric decimal
+        /// Returns 0 when the text lacks a dot. A non-numeric decimal
         /// part throws.
         /// </summary>
         static byte getDecimalPlacesFromProjectNoFormat(string a)
-        {   a = a.Trim();
-            if(!a.StartsWith("\""))
-                return 0;
-            a = a.Remove(0, 1);
+        {   a = a.Trim().TrimStart('"', '%');
         
             int opc = a.IndexOf('.');
             if(opc == -1) return 0;

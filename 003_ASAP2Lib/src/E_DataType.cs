@@ -15,6 +15,9 @@ namespace ASAP2Lib
         }
         private const string _prefix = "T_";
 
+        public const string HexCharPrefix = "0x";
+        public const string HexCharFormatString = "X";
+
         /// <summary>
         /// Byte widths in enum order; for example, T_SWORD has index 3 and a size of 2.
         /// </summary>
@@ -41,6 +44,10 @@ namespace ASAP2Lib
         {
             this._value = value;
             this._least_significant_byte_first = least_significant_byte_first;
+        }
+
+        public E_DataType(Values value) : this(value, true)
+        {
         }
 
         public E_DataType(string s, bool least_significant_byte_first)

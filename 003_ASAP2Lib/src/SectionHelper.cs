@@ -11,7 +11,7 @@ namespace ASAP2Lib
         /// Keyword enum names, with their prefix removed, are appended to this to find the matching
         /// section class by reflection.
         /// </summary>
-        public static string CommonPrefix = "ASAP2Lib.Sections.T__";
+        public static string CommonPrefix = "ASAP2Lib.Sections.T_";
 
         class _ClassMap : Dictionary<KeyWords.Value, _ClassEntry>
         {
@@ -73,7 +73,7 @@ namespace ASAP2Lib
         /// <returns>Returns A2L Root file object</returns>
         public static T__A2L_FILE ProcessWords(List<string> words)
         {
-            KeyWords.Value key_word_value = KeyWords.Value.A2L_FILE;
+            KeyWords.Value key_word_value = KeyWords.Value.KEY__A2L_FILE;
 
             Type a = _classes[key_word_value].ClassType;
             if (a == null)

@@ -103,6 +103,13 @@ Public Class CAN_HW
         InitializePcan()
     End Sub
 
+    Private Sub InitializePcan()
+        ' The USB channels are the only ones this form connects to (see Connect).
+        m_allHandles = New TPCANHandle() {PCANBasic.PCAN_USBBUS1, PCANBasic.PCAN_USBBUS2, PCANBasic.PCAN_USBBUS3, PCANBasic.PCAN_USBBUS4, _
+                                          PCANBasic.PCAN_USBBUS5, PCANBasic.PCAN_USBBUS6, PCANBasic.PCAN_USBBUS7, PCANBasic.PCAN_USBBUS8}
+        InitializeBasicComponents()
+    End Sub
+
     ''' <summary>
     ''' The rate is only applied by Initialize, so it cannot change while connected.
     ''' </summary>
@@ -165,9 +172,8 @@ Public Class CAN_HW
             ' selected.
             cbbChannel.SelectedIndex = cbbChannel.Items.Count - 1
         Catch ex As DllNotFoundException
+            ' A missing PCANBasic.dll leaves the channel list empty, so Connect fails.
             MsgBox("Unable to find the library: PCANBasic.dll !", MsgBoxStyle.Exclamation, "Error!")
-            ' A missing PCANBasic.dll ends the whole process here.
-            Environment.Exit(-1)
         End Try
     End Sub
 
@@ -263,16 +269,17 @@ Public Class CAN_HW
         Dim iIndex As Integer = cbbChannel.SelectedIndex
         If iIndex >= 0 Then
             ' With no channel selected this check is skipped.
-            If Not cbbChannel.Items(iIndex).IsUSB("USB") Then
+            If Not cbbChannel.Items(iIndex).ToString().Contains("USB") Then
                 Return ConnectError.PCAN_NOT_FOUND
             End If
         End If
-        ' The IO-address text is parsed as hex and the interrupt text as decimal.
+        ' The IO-address text "100 (0x00000100)" is parsed from its first word as hex, the
+        ' interrupt text "9 (&H9)" from the value in brackets.
         Dim res As TPCANStatus = PCANBasic.Initialize(m_pcanHandle, _
                                                       m_baudrate, _
                                                       m_hwType, _
-                                                      Convert.ToUInt32(cbbIO.Text, 16), _
-                                                      Convert.ToUInt16(cbbInterrupt.Text))
+                                                      Convert.ToUInt32(cbbIO.Text.Split(" "c)(0), 16), _
+                                                      CUShort(Val(cbbInterrupt.Text.Substring(cbbInterrupt.Text.IndexOf("("c) + 1))))
 
         If res <> TPCANStatus.PCAN_ERROR_OK Then
             error_msg = GetFormatedError(res)
@@ -351,6 +358,7 @@ Public Class CAN_HW
             Return False
         End If
         ' Each call replaces the previous CCP object on the same handle.
+        CCP_stop()
         m_ccp = New CCP(m_pcanHandle)
         Return True
     End Function
@@ -358,6 +366,9 @@ Public Class CAN_HW
     Public Function CCP_stop() As Boolean
         If m_bIsConnected = False Then
             Return False
+        End If
+        If m_ccp IsNot Nothing Then
+            m_ccp.Dispose()
         End If
         Return True
     End Function

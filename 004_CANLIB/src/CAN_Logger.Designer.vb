@@ -83,7 +83,7 @@ Partial Class CAN_Logger
         Me.Label6.Name = "Label6"
         Me.Label6.Size = New System.Drawing.Size(313, 23)
         Me.Label6.TabIndex = 10
-        Me.Label6.Text = "Excluded ids"
+        Me.Label6.Text = "CCP"
         Me.Label6.TextAlign = System.Drawing.ContentAlignment.BottomLeft
         '
         'ButtonClear
@@ -107,7 +107,7 @@ Partial Class CAN_Logger
         Me.Label7.Name = "Label7"
         Me.Label7.Size = New System.Drawing.Size(98, 23)
         Me.Label7.TabIndex = 12
-        Me.Label7.Text = "CCP"
+        Me.Label7.Text = "Excluded ids"
         Me.Label7.TextAlign = System.Drawing.ContentAlignment.BottomLeft
         '
         'CheckBoxPause

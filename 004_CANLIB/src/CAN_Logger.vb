@@ -2,6 +2,11 @@ Public Class CAN_Logger
 
     Private _ccp As CCP
     Private AllowClose As Boolean = False
+    'prefixe et format hexadecimal des ids, textes de la boite de saisie
+    Private Const HeaderOffset As String = "0x"
+    Private Const OffsetFormat As String = "x"
+    Private Const ADD_CONFIRMATION As String = "CAN id to exclude (0x.. hex or decimal)"
+    Private Const ADD_DIALOG_TITLE As String = "Add Id"
 
     Public Sub New()
         ' This call is required by the Windows Form Designer.

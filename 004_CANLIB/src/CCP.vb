@@ -10,6 +10,10 @@ Public Class CCP
         PL_CAL = &H1
         PL_DAQ = &H2
         PL_PGM = &H40
+        UNLOCK = &H2
+    End Enum
+    Public Enum ProgrammingMode As UInt16
+        NON_SYNCHRONOUS_MODE = &H1
     End Enum
     Public Class CANMsg
 #Region " Types "
@@ -50,7 +54,7 @@ Public Class CCP
         Private Function TOTAL_MICROSECONDES() As ULong
             'Conversion de la valeur du timestamp
             'en microsecondes par rapport au champ de bit
-            Return (Me.Timestamp.micros + (1000UL * Me.Timestamp.millis) + (4294967296UL * Me.Timestamp.millis_overflow))
+            Return (Me.Timestamp.micros + (1000UL * Me.Timestamp.millis) + (4294967296000UL * Me.Timestamp.millis_overflow))
         End Function
         ''' <summary>
         ''' The / operator yields a Double, so CULng rounds rather than truncates. For example,
@@ -59,13 +63,13 @@ Public Class CCP
         Private Function TOTAL_MILLISECONDES() As ULong
             'Conversion de la valeur du timestamp
             'en millisescondes par rapport au champ de bit
-            Return CULng((Me.Timestamp.micros + (1000UL * Me.Timestamp.millis) + (4294967296UL * Me.Timestamp.millis_overflow)) / 1000)
+            Return CULng((Me.Timestamp.micros + (1000UL * Me.Timestamp.millis) + (4294967296000UL * Me.Timestamp.millis_overflow)) / 1000)
         End Function
         Public Overrides Function ToString() As String
             'conversion du message CCP en chaine
             Dim msg As String = ""
             If Not Me.message_displayed Then
-                msg &= String.Format("Counter= {0:" & CCP.CounterMaxLen & "} ", Me.Counter)
+                msg &= String.Format("Counter= {0," & CCP.CounterMaxLen & "} ", Me.Counter)
                 msg &= String.Format("millis= {0,10:d} ", TOTAL_MILLISECONDES)
                 msg &= String.Format("dir= {0,2} ", Me.Direction.ToString)
                 msg &= String.Format("id= {0,3} data= ", Me.Message.ID)
@@ -226,6 +230,7 @@ Public Class CCP
             thr.Join()
             thr = Nothing
         End If
+        CCP_timeout.Kill()
     End Sub
 #End Region
 #Region " Methodes "
@@ -239,7 +244,7 @@ Public Class CCP
         ' driver begins signalling.
         thr.Start()
         'handle de l'evenement de reception
-        Dim param As UInt32 = Convert.ToUInt32(evt_thread_msg_ready.SafeWaitHandle.DangerousGetHandle.ToInt32)
+        Dim param As UInt64 = CULng(evt_thread_msg_ready.SafeWaitHandle.DangerousGetHandle.ToInt64)
         'mise en place de l'evenement de reception
         If PCANBasic.SetValue(_channel, CType(TPCANParameter.PCAN_RECEIVE_EVENT, TPCANParameter), param, System.Runtime.InteropServices.Marshal.SizeOf(param)) <> TPCANStatus.PCAN_ERROR_OK Then
             'erreur depuis le driver API PCAN
@@ -255,9 +260,9 @@ Public Class CCP
         While True
             'attente qu'un evenement de reception soit émis
             If evt_thread_msg_ready.WaitOne() Then
-                ' fin_lecture turns True only when the status has one of the bits UNKNOWN,
-                ' ILLHANDLE, ILLPARAMVAL or ILLPARAMTYPE. Any other status, a successful read
-                ' included, keeps the loop reading.
+                ' fin_lecture turns True when the queue is empty or the status has one of the bits
+                ' UNKNOWN, ILLHANDLE, ILLPARAMVAL or ILLPARAMTYPE. A successful read keeps the loop
+                ' reading.
                 Dim fin_lecture As Boolean = False
                 'tant qu'un message CAN peut être lu
                 While Not fin_lecture
@@ -305,7 +310,8 @@ Public Class CCP
                     End If
                     'faire une analyse sur le code de retour
                     If (st_error And _
-                            (TPCANStatus.PCAN_ERROR_UNKNOWN Or _
+                            (TPCANStatus.PCAN_ERROR_QRCVEMPTY Or _
+                             TPCANStatus.PCAN_ERROR_UNKNOWN Or _
                              TPCANStatus.PCAN_ERROR_ILLHANDLE Or _
                              TPCANStatus.PCAN_ERROR_ILLPARAMVAL Or _
                              TPCANStatus.PCAN_ERROR_ILLPARAMTYPE)) <> 0 Then

@@ -280,7 +280,7 @@ Public Class CCP_Flasher
                         retry -= 1
                         success = False
                         While (retry > 0) And (success = False)
-                            If _ccp.SET_MTA(y, False) Then
+                            If _ccp.SET_MTA(y, _lsb_first) Then
                                 success = True
                             Else
                                 retry -= 1
@@ -319,7 +319,7 @@ Public Class CCP_Flasher
                         retry -= 1
                         success = False
                         While (retry > 0) And (success = False)
-                            If _ccp.SET_MTA(y, False) Then
+                            If _ccp.SET_MTA(y, _lsb_first) Then
                                 success = True
                             Else
                                 retry -= 1

@@ -101,7 +101,11 @@ Public Module Dialog
             DAT = 2048
             WORKSPACE = 4096
             CALIBRATION = 8192
-            ERRORE = 65535
+            ECU_UPDATE_ARCHIVE = 16384
+            D2XX_BIN_DATA = 32768
+            Asap2_a2l_file = 65536
+            Asap2_zip_file = 131072
+            ERRORE = 262143
         End Enum
         Private _tipo_file As TipoFile = TipoFile.ALL
         Private titolo As String = ""
@@ -113,7 +117,8 @@ Public Module Dialog
         Private filters() As String = {CultureString.TxtFiles, CultureString.BinFile, CultureString.HexFile, CultureString.Intel32Files, _
                                 CultureString.A2LFilter, CultureString.LogFilter, CultureString.ZipFile, CultureString.XmlFiles, _
                                 CultureString.UcfFiles, CultureString.UcfFiles2, CultureString.Da2Files, _
-                                CultureString.DatFilter, WorkSpaceDB.WorkSpaceVersion.getFilter, CalibrationDB.CalibrationVersion.getFilter}
+                                CultureString.DatFilter, WorkSpaceDB.WorkSpaceVersion.getFilter, CalibrationDB.CalibrationVersion.getFilter, _
+                                CultureString.EcuUpdateArchiveFiles, CultureString.D2xxBinFiles, CultureString.Asap2A2lFiles, CultureString.Asap2ZipFiles}
 
         Public Sub New()
             _tipo_file = DialogExt.TipoFile.ALL
@@ -147,7 +152,7 @@ Public Module Dialog
             ' indices 1 and 3 and appends filters(0) and filters(2).
             For i As Integer = 0 To arr.Length() - 2
                 If (_tipo_file And arr(i)) Then
-                    s += ";" & filters(i - 1)
+                    s += "|" & filters(i - 1)
                 End If
             Next
             Return s

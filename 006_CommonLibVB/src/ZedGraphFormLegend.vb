@@ -1,4 +1,5 @@
 Imports ZedGraph
+Imports Label = System.Windows.Forms.Label
 
 Public Class ZedGraphFormLegend
 

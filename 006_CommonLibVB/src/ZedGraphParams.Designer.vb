@@ -24,7 +24,7 @@ Partial Class ZedGraphParams
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(ZedGraphParams))
-        Me.GraphControl = New ZedGraph.ZedGraphControl()
+        Me.GraphControl = New CommonLibVB.ZedGraphControlEx()
         Me.TipLabel = New System.Windows.Forms.Label()
         Me.MainToolStrip = New System.Windows.Forms.ToolStrip()
         Me.StartRecorderButton = New System.Windows.Forms.ToolStripButton()
@@ -243,7 +243,7 @@ Partial Class ZedGraphParams
         Me.PerformLayout()
 
     End Sub
-    Friend WithEvents GraphControl As ZedGraph.ZedGraphControl
+    Friend WithEvents GraphControl As CommonLibVB.ZedGraphControlEx
     Friend WithEvents TipLabel As System.Windows.Forms.Label
     Friend WithEvents MainToolStrip As System.Windows.Forms.ToolStrip
     Friend WithEvents StartRecorderButton As System.Windows.Forms.ToolStripButton

@@ -471,7 +471,7 @@ class PubnubMessenger
         }
 
         // The value stored here is what OnSentCalibrationCompleted reads.
-        e.Result = !hasError;
+        e.Result = hasError;
     }
     private void OnSendMeasurementCompleted(object sender, RunWorkerCompletedEventArgs e)
     {

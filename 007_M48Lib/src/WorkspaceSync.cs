@@ -397,17 +397,15 @@ internal class WorkspaceSync
 
             progress += 1;
 
-            // wait is a fraction from 0 to 1, not a percentage. For example, part 2 of 4 gives
-            // "0.5".
             float wait = (float)progress / (float)sendPartCollectionOfWorkspace.Count;
             string state = Strings.PC_Workspace_Sending +
-                (wait * 1.0).ToString(@"#0.0") + Strings.PERCENT;
+                (wait * 100.0).ToString(@"#0.0") + Strings.PERCENT;
             if (StatusChanged != null) StatusChanged(this, new StatusEventArgs(state));
             // Each part gets at most 500 polls of 24 ms, about 12 s, for its ack.
             int count = 500;
-            // The remote must echo exactly this prefix plus the part index on the WorkspaceAck
+            // The remote must echo exactly "OK" plus the part index on the WorkspaceAck
             // channel.
-            while (WorkExistAck != @"발행순번_" + part.Index)
+            while (WorkExistAck != "OK" + part.Index)
             {
                 if (count-- <= 0) break;
                 System.Threading.Thread.Sleep(24);
@@ -487,7 +485,7 @@ internal class WorkspaceSync
             int timeOut = 500;
             // The ack format is the same as for workspace parts, but it arrives on the
             // ItemsToWriteAck channel.
-            while (this.ItemsToWManAck != @"발행순번_" + part.Index)
+            while (this.ItemsToWManAck != "OK" + part.Index)
             {
                 if (timeOut-- <= 0) break;
                 System.Threading.Thread.Sleep(24);
@@ -563,7 +561,7 @@ internal class WorkspaceSync
         // The ack goes out after the part is stored. The sender waits for it before publishing the
         // next part.
         _pn.Publish()
-            .Message(@"발행순번_" + p.Index)
+            .Message("OK" + p.Index)
             .Channel(_PubnubChannelName.CalibrationAck)
             .Async(new PNPublishResultExt((result, status) => { }));
     }
@@ -605,7 +603,7 @@ internal class WorkspaceSync
         RecMeasurementValuePartCollection.Add(p);
 
         _pn.Publish()
-            .Message(@"발행순번_" + p.Index)
+            .Message("OK" + p.Index)
             .Channel(_PubnubChannelName.MeasurementAck)
             .Async(new PNPublishResultExt((result, status) => { }));
 

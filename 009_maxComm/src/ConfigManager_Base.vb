@@ -687,7 +687,7 @@ Public Class ConfigManager_Base
             Dim ris As Boolean
             ' Option1 entries are split by Utils.XmlSplit and compared after Trim and ToUpper, so
             ' the flag matches in any case.
-            Dim spl() As String = Utils.XmlSplit(Me.Item(ConfigManager_Base.FieldsSectionSetup.Option1))
+            Dim spl() As String = Utils.XmlSplit(Me(ConfigManager_Base.FieldsSectionSetup.Option1))
             Dim i As Integer
             For i = 0 To spl.Length - 1
                 Select Case spl(i).Trim.ToUpper
@@ -710,7 +710,7 @@ Public Class ConfigManager_Base
         Get
             Dim ris As Boolean
             ' Compared after Trim and ToUpper, so "horiz_bar" in any case matches.
-            Dim spl() As String = Utils.XmlSplit(Me.Item(ConfigManager_Base.FieldsSectionSetup.Option1))
+            Dim spl() As String = Utils.XmlSplit(Me(ConfigManager_Base.FieldsSectionSetup.Option1))
             Dim i As Integer
             For i = 0 To spl.Length - 1
                 Select Case spl(i).Trim.ToUpper
@@ -732,7 +732,7 @@ Public Class ConfigManager_Base
     Public ReadOnly Property SetupNumInjectors() As Integer
         Get
             Dim ris As Integer
-            Dim spl() As String = Utils.XmlSplit(Me.Item(ConfigManager_Base.FieldsSectionSetup.Option2))
+            Dim spl() As String = Utils.XmlSplit(Me(ConfigManager_Base.FieldsSectionSetup.Option2))
             For Each s As String In spl
                 If s.Trim.ToUpper.StartsWith("iniettori ") Then
                     'Ho trovato l' opzione che mi serve
@@ -746,7 +746,7 @@ Public Class ConfigManager_Base
     Public ReadOnly Property SetupCalibMgmDisable() As Boolean
         Get
             Dim ris As Boolean
-            Dim spl() As String = Utils.XmlSplit(Me.Item(ConfigManager_Base.FieldsSectionSetup.Option2))
+            Dim spl() As String = Utils.XmlSplit(Me(ConfigManager_Base.FieldsSectionSetup.Option2))
             Dim i As Integer
             For i = 0 To spl.Length - 1
                 Select Case spl(i).Trim.ToUpper
@@ -762,7 +762,7 @@ Public Class ConfigManager_Base
     Public ReadOnly Property SetupHasTracDataMessage() As Boolean
         Get
             Dim ris As Boolean
-            Dim spl() As String = Utils.XmlSplit(Me.Item(ConfigManager_Base.FieldsSectionSetup.Option1))
+            Dim spl() As String = Utils.XmlSplit(Me(ConfigManager_Base.FieldsSectionSetup.Option1))
             Dim i As Integer
             For i = 0 To spl.Length - 1
                 Select Case spl(i).Trim.ToUpper
@@ -778,7 +778,7 @@ Public Class ConfigManager_Base
     Public ReadOnly Property SetupFirstParamReadDisable() As Boolean
         Get
             Dim ris As Boolean
-            Dim spl() As String = Utils.XmlSplit(Me.Item(ConfigManager_Base.FieldsSectionSetup.Option2))
+            Dim spl() As String = Utils.XmlSplit(Me(ConfigManager_Base.FieldsSectionSetup.Option2))
             Dim i As Integer
             For i = 0 To spl.Length - 1
                 Select Case spl(i).Trim.ToUpper
@@ -794,7 +794,7 @@ Public Class ConfigManager_Base
     Public ReadOnly Property SetupFullParamInfo() As Boolean
         Get
             Dim ris As Boolean
-            Dim spl() As String = Utils.XmlSplit(Me.Item(ConfigManager_Base.FieldsSectionSetup.Option2))
+            Dim spl() As String = Utils.XmlSplit(Me(ConfigManager_Base.FieldsSectionSetup.Option2))
             Dim i As Integer
             For i = 0 To spl.Length - 1
                 Select Case spl(i).Trim.ToUpper
@@ -810,7 +810,7 @@ Public Class ConfigManager_Base
     Public ReadOnly Property SetupHasEnumDiag() As Boolean
         Get
             Dim ris As Boolean
-            Dim spl() As String = Utils.XmlSplit(Me.Item(ConfigManager_Base.FieldsSectionSetup.Option2))
+            Dim spl() As String = Utils.XmlSplit(Me(ConfigManager_Base.FieldsSectionSetup.Option2))
             For Each s As String In spl
 
                 ' The trailing space is part of the key. After Trim, a bare "ENUM_DIAG" entry with
@@ -830,7 +830,7 @@ Public Class ConfigManager_Base
     Public ReadOnly Property GetEnumDiagFreezeFrameNum() As Integer
         Get
             Dim ris As Integer
-            Dim spl() As String = Utils.XmlSplit(Me.Item(ConfigManager_Base.FieldsSectionSetup.Option2))
+            Dim spl() As String = Utils.XmlSplit(Me(ConfigManager_Base.FieldsSectionSetup.Option2))
             For Each s As String In spl
                 If s.Trim.ToUpper.StartsWith("ENUM_DIAG ") Then
                     'Ho trovato l' opzione che mi serve

@@ -30,6 +30,12 @@ Public Class CustomGrid
         HeaderRowCell = 1
         HeaderColCell = 2
         None = 3
+        ' names the callers use: 001 (Row, Column) and Form_GridMod
+        Row = HeaderRowCell
+        Column = HeaderColCell
+        RowsHeader = HeaderRowCell
+        ColsHeader = HeaderColCell
+        SelectedHeader = None
     End Enum
 
     Public Enum GridCellChangeMode
@@ -40,6 +46,12 @@ Public Class CustomGrid
         PasteAll = 4
         FromCanapeMap = 5
         Undo = 6
+        ' Form_GridMod's names: set, offset, percent (-100..100) and "del" (no value, so 0)
+        SetEqualToValue = SetTo
+        OffsetAddValue = Add
+        LinearValue = AddPerc
+        PasteClipboardData = Paste
+        UserIngranaggio = SetTo
     End Enum
 
     ''' <summary>

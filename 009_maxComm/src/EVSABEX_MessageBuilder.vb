@@ -101,7 +101,7 @@ Public Class EVSABEX_MessageBuilder
 		Dim CRC As UInt16 = 0
      ' Only APP frames follow the checksum type chosen in the constructor. Boot frames always use
      ' CRC-CCITT.
-     If (_app_checksum_type = EVSABEX_ChecksumType.EVSABEX_CheckCRC16) Then
+     If (_app_checksum_type = EVSABEX_ChecksumType.CCITT) Then
        CRC = _CRC_CCITT.Compute(_Data.ToArray(), _Data.Count)
      Else
        CRC = Checksum.Checksum_16.Compute(_Data.ToArray(), _Data.Count())
@@ -597,7 +597,7 @@ Public Class EVSABEX_MessageBuilder
 	End Sub
 
    Public Sub BOOT_set_address_32(ByVal address() As Byte)
-     SetCommand(EVSABEX_CommandNames.Boot.CN_Boot_set_address_32, 7, 6, address)
+     SetCommand(EVSABEX_CommandNames.Boot.CN_Boot_set_address_32, 7, 4, address)
    End Sub
 
    ''' <summary>

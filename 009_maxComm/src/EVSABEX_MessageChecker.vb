@@ -238,7 +238,7 @@ Public Class EVSABEX_MessageChecker
 			' command.
 			If (rx_que.Item(1) And &H7F) = cmd_name Then
 
-				If app_checksum_type = EVSABEX_ChecksumType.CRC16CCITT Then
+				If app_checksum_type = EVSABEX_ChecksumType.CCITT Then
 
 					If Not New CommonLib.Checksum.CRC_16_CCITT().CheckBuffer(rx_que.ToArray(), RxCount - 2, 0, False) Then
 
@@ -316,7 +316,7 @@ Public Class EVSABEX_MessageChecker
 
 		End If
 
-		If app_checksum_type = EVSABEX_ChecksumType.CRC16CCITT Then
+		If app_checksum_type = EVSABEX_ChecksumType.CCITT Then
 
 			If Not New CommonLib.Checksum.CRC_16_CCITT().CheckBuffer(b, rx_data_count - 2, pos, False) Then
 

@@ -20,12 +20,12 @@ Public Class EVSABEX_flash_info
 
 		Dim data(17) As Byte
 
-		w.da(ProgrammingDate, data, 0)
+		outprint(ProgrammingDate, data, 0)
 
-		w.db(StartCode, data, 4)
-		w.db(StopCode, data, 3)
+		outshort(StartCode, data, 4)
+		outshort(StopCode, data, 3)
 
-		w.db(ProgramCounter, data, 9)
+		outshort(ProgramCounter, data, 9)
 
 		Return data
 

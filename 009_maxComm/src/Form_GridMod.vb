@@ -69,6 +69,10 @@ Public Class Form_GridMod
         Cell = 0
         HeaderRow = 1
         HeaderCol = 2
+        ' CustomGrid's names
+        Matrix = Cell
+        RowHeaders = HeaderRow
+        ColHeaders = HeaderCol
     End Enum
 
 #End Region

@@ -51,6 +51,7 @@ Public Class LC02_exchanger
     Private appConnected As Boolean = False
     Private bootConnected As Boolean = False
     Private maxRetries As Integer
+    Private serialEvents As Boolean = False
 
     Private Function FillLeft(b As String, c As Char, d As Integer) As String
         Dim e = ""
@@ -83,6 +84,7 @@ Public Class LC02_exchanger
         m_tracer = tracer
         serialPort = New CommonLibVB.SerialPortEx(True)
         AddHandler Me.serialPort.ByteCollectionReceived, AddressOf OnBytesReceived
+        AddHandler Me.serialPort.ByteReceived, Sub(x) serialEvents = True
         Me.msgSender = New LC02_message_sender(Me.serialPort, Nothing)
         Me.m_worker = New WorkerHelper
         monitorTimer.AutoReset = True
@@ -1412,7 +1414,7 @@ Public Class LC02_exchanger
 
     Public Function Boot_Unlock(unlock_code As UInt32) As Boolean
         Me.msgRx.reset()
-        Me.serialCmd = msgSender.BOOT_unlock(aj.ya(unlock_code))
+        Me.serialCmd = msgSender.BOOT_unlock(toByteL(unlock_code))
         Me.answerTimeout = 14
         While (Me.answerTimeout > 0)
             If (Me.msgRx.is_ok = 0) Then
@@ -1479,7 +1481,7 @@ Public Class LC02_exchanger
 
     Public Function Boot_Crc32_Calc(block_num As Byte, bin_len As UInt32) As UInt32
         Me.msgRx.reset()
-        Me.serialCmd = msgSender.BOOT_crc32_calc(block_num, aj.ya(bin_len))
+        Me.serialCmd = msgSender.BOOT_crc32_calc(block_num, toByteL(bin_len))
         Me.answerTimeout = 21
         While (Me.answerTimeout > 0)
             If (Me.msgRx.is_ok = 0) Then
@@ -1904,6 +1906,20 @@ Public Class LC02_exchanger
     ''' </summary>
     Private Sub MonitorTimer_Elapsed(a0 As Object, a1 As System.Timers.ElapsedEventArgs)
         DecrementTimeouts()
+        PollPort()
+    End Sub
+
+    ''' <summary>
+    ''' Where SerialPortEx never raises its receive events (Mono on Linux raises no DataReceived),
+    ''' each monitor tick reads what the port holds.
+    ''' </summary>
+    Private Sub PollPort()
+        If serialEvents OrElse Not serialPort.IsOpen Then Exit Sub
+        Dim n As Integer = serialPort.BytesToRead
+        If n = 0 Then Exit Sub
+        Dim b(n - 1) As Byte
+        n = serialPort.Read(b, 0, n)
+        OnBytesReceived(b.Take(n).ToList())
     End Sub
 
     Public Delegate Sub Read_MultiSysVar_ErrorEventHandler(p0 As Object, p1 As EventParam_Read_MultiSysVar_Error)

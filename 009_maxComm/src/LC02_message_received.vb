@@ -65,7 +65,7 @@ Public Class LC02_message_received
         AckValue = 0
 
         Select Case c.mode
-            Case LC02_mode.MSG_ECU_BOOT, LC02_mode.MSG_BOOT_CMD, LC02_mode.MSG_BOOT_FRAME_CMD
+            Case LC02_mode.TEST
 
                 If rx_buffer(0) <> &H4 Then
                     Return KO(247)
@@ -88,14 +88,14 @@ Public Class LC02_message_received
                     Return KO(250)
                 End If
 
-            Case LC02_mode.MSG_APP_AUTO_CMD
+            Case LC02_mode.BOOT
                 If rx_buffer(0) <> c.command_name Then
                     Return KO(28)
                 End If
 
                 l3 = c.bytes_to_read
 
-                If (OR_bytes(Me.rx_buffer, l3 - 1, l3 - 4) <> Me.cs_o512.ComputeChecksum(Me.rx_buffer, l3 - 4)) Then
+                If (OR_bytes(Me.rx_buffer, l3 - 1, l3 - 2) <> Me.cs_o512.ComputeChecksum(Me.rx_buffer, l3 - 2)) Then
                     Return KO(30)
                 End If
 
@@ -128,17 +128,17 @@ Public Class LC02_message_received
 
 
             Case Else
-                l4 = (Me.rx_buffer(0) * 15) + Me.rx_buffer(1)
+                l4 = (Me.rx_buffer(0) * 256) + Me.rx_buffer(1)
 
                 If l4 <> c.bytes_to_read Then
                     Return KO(29)
                 End If
 
-                If rx_buffer(4) <> c.command_name Then
+                If rx_buffer(2) <> c.command_name Then
                     Return KO(28)
                 End If
 
-                If (OR_bytes(Me.rx_buffer, l4 - 1, l4 - 4) <> Me.crc16.ComputeChecksum(Me.rx_buffer, l4 - 4)) Then
+                If (OR_bytes(Me.rx_buffer, l4 - 1, l4 - 2) <> Me.crc16.ComputeChecksum(Me.rx_buffer, l4 - 2)) Then
                     Return KO(30)
                 End If
 
@@ -228,7 +228,7 @@ Everything_ok:
     End Function
     Public Function eval_version() As String
         eval_version = ""
-        For c As Integer = 5 To 38
+        For c As Integer = 5 To rx_index - 3
             eval_version += Chr(CInt(rx_buffer(c)))
         Next
 

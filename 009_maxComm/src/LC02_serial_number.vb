@@ -354,13 +354,14 @@ Public Class LC02_serial_number
         Dim hwrev1 As Byte = CByte(SerialHwRev(0).ToString)
         Dim hwrev2 As Byte = CByte(SerialHwRev(2).ToString)
 
-        b(0) = partNumber \ (256 * 256)
-        b(1) = (partNumber - b(0) * (256 * 256)) \ 256
-        b(2) = (partNumber - b(0) * (256 * 256) - b(1) * 256)
+        ' Low byte first, as Compute_pn and Compute_sn read them.
+        b(2) = partNumber \ (256 * 256)
+        b(1) = (partNumber - b(2) * (256 * 256)) \ 256
+        b(0) = (partNumber - b(2) * (256 * 256) - b(1) * 256)
 
-        b(3) = serialNumber \ (256 * 256)
-        b(4) = (serialNumber - b(3) * (256 * 256)) \ 256
-        b(5) = (serialNumber - b(3) * (256 * 256) - b(4) * 256)
+        b(5) = serialNumber \ (256 * 256)
+        b(4) = (serialNumber - b(5) * (256 * 256)) \ 256
+        b(3) = (serialNumber - b(5) * (256 * 256) - b(4) * 256)
 
         ' Packs the two revision digits into nibbles, so "2.3" gives &H23.
         Dim c As UShort = hwrev1 And &HF
@@ -376,9 +377,9 @@ Public Class LC02_serial_number
 
         Dim dateValue As Integer = CInt(Val(dateString + yearString))
 
-        b(7) = dateValue \ 256
+        b(8) = dateValue \ 256
 
-        b(8) = dateValue And &HFF
+        b(7) = dateValue And &HFF
 
         Return b
     End Function

@@ -459,7 +459,7 @@ Public Class UserLanguageXls
         For Each convertitore As tag_Converter In converters.Items
 
             Select Case convertitore.CurrentMode
-                Case ConverterMode.ASAP2_index
+                Case tag_Converter.Mode.ASAP2_index
 
                     For Each lingua As String In convertitore.VerbalTextIds
 

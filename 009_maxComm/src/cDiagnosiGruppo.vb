@@ -12,7 +12,7 @@ Public Class cDiagnosiGruppo
 
 	Public NomeId As String
 	Public Errori As List(Of cErrore)
-    Public CurrentDiagOffsetType As tag_CONTROLLO_DIAG_List.DiagOffsetType = tag_CONTROLLO_DIAG_List.DiagOffsetType.STATUS
+    Public CurrentDiagOffsetType As tag_CONTROLLO_DIAG_List.DiagOffsetType = tag_CONTROLLO_DIAG_List.DiagOffsetType.Standard
     Public HasCurrentStatusOffset As Boolean = False
     Public Sub New(ByVal nome_id As String)
 		NomeId = nome_id

@@ -383,9 +383,9 @@ Public Class tag_CONTROLLO_DIAG_List
         End Try
         Try
             With sw
-                .Write(Items(0).header)
+                .Write(Items(0).get_header())
                 For Each v As tag_CONTROLLO_DIAG In Items
-                    sw.Write(v.[string])
+                    sw.Write(v.get_string())
                 Next
                 sw.Close()
             End With

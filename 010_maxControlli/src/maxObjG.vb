@@ -148,7 +148,10 @@ Public Class maxObjG
                 Exit Property
             End If
 
-            Select Case SysVarCtrl.IsParametro(value)
+            ' "table", "combobox" and "checkbox" are parameter types that SysVarCtrl does not list.
+            Dim parametro As Short = SysVarCtrl.IsParametro(value)
+            If value = "table" OrElse TipiConDipendenze.Contains(value) Then parametro = 1
+            Select Case parametro
                 Case 0
                     m_mode = ModeList.Variabile '"max_par_var()"
                 Case 1

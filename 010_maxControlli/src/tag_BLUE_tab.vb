@@ -29,8 +29,10 @@ Public Class tag_BLUE_tab
         ETICHETTA_PORTUGUESE
         ETICHETTA_POLISH
         ETICHETTA_CZECH
+        ETICHETTA_SERBIAN
         H_ROWS
         W_COLS
+        GLOBAL_LABEL
     End Enum
 
     Public ReadOnly Property IdTab() As Integer

@@ -58,9 +58,9 @@ Public Class tag_CONTROLLO_BLUE_List
         Try
             ' The header comes only from the first control. With an empty list this throws and the
             ' method returns False, leaving behind a file that is already created.
-            outFile.Write(Me.Items(0).header)
+            outFile.Write(Me.Items(0).get_header())
             For i As Integer = 0 To Me.Items.Count - 1
-                outFile.Write(Me.Items(i).string)
+                outFile.Write(Me.Items(i).get_string())
             Next
             outFile.Close()
             Return True
@@ -144,7 +144,7 @@ Public Class tag_CONTROLLO_BLUE_List
                                             Case "item"
 
                                                 For Each node5 As XmlNode In node4.ChildNodes
-                                                    ctrl.add("cmbitem_text_" & node5.Name, node5.InnerText)
+                                                    ctrl.add("COMBO_TEMP_" & node5.Name, node5.InnerText)
                                                 Next
 
                                             Case "value"
@@ -185,7 +185,7 @@ Public Class tag_CONTROLLO_BLUE_List
                                             Case "item"
 
                                                 For Each node5 As XmlNode In node4.ChildNodes
-                                                    ctrl.add("rdbitem_text_" & node5.Name, node5.InnerText)
+                                                    ctrl.add("ERRORE_TEMP_" & node5.Name, node5.InnerText)
                                                 Next
 
                                             Case "value"
@@ -208,7 +208,7 @@ Public Class tag_CONTROLLO_BLUE_List
                                             Case "item"
 
                                                 For Each node5 As XmlNode In node4.ChildNodes
-                                                    ctrl.add("itemlist_text_" & node5.Name, node5.InnerText)
+                                                    ctrl.add("AZIONE_TEMP_" & node5.Name, node5.InnerText)
                                                 Next
 
                                             Case "value"
@@ -247,7 +247,7 @@ Public Class tag_CONTROLLO_BLUE_List
                     Case "texts"
 
                         For Each node3 As XmlNode In node2.ChildNodes
-                            ctrl.add("text_" & node3.Name, node3.InnerText)
+                            ctrl.add("ETICHETTA_" & node3.Name, node3.InnerText)
                         Next
 
                     Case "values"

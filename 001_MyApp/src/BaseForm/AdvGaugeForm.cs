@@ -4,7 +4,7 @@ using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
 using ASAP2Lib;
-using ASAP2Lib.ASAP2_SectionsForm;
+using static ASAP2Lib.ASAP2_SectionsForm;
 using CommonLib;
 using CommonLib.MaxMeters2;
 using M48Lib.Communication.Data;

@@ -9,18 +9,14 @@ using MyApp.BaseForm.StructArray;
 using ASAP2Lib.Sections;
 using ASAP2Lib;
 using MyApp.BaseForm.Controls;
-using CommonLib.Utils;
+using static CommonLib.Utils;
 using System.Drawing;
 using MyApp.MeasurementValue;
 using MyApp.Help;
 using MyApp.Calibration2;
-using ASAP2Lib.ASAP2_SectionsForm;
+using static ASAP2Lib.ASAP2_SectionsForm;
 using CommonLib.Converters;
-using MyApp.Dialogs;
-using MyApp.LinkItem;
 using CommonLib.Logging;
-using ASAP2Lib.StructList;
-using MyApp.BaseForm.StructList;
 
 
 namespace MyApp.BaseForm

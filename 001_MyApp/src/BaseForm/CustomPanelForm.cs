@@ -15,10 +15,8 @@ using MyApp.FormConfig;
 using MyApp.Actions;
 using M48Lib.Communication.Data;
 using MyApp.Calibration2;
-using M48LibCommon;
-using ASAP2Lib.ASAP2_SectionsForm;
-using CommonLib.Utils;
-using M48LibCommon.Translation;
+using static ASAP2Lib.ASAP2_SectionsForm;
+using static CommonLib.Utils;
 using TreeNode = ASAP2Lib.ASAP2_SectionsForm.TreeNode;
 
 namespace MyApp.BaseForm

@@ -7,7 +7,7 @@ using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
 using ASAP2Lib;
-using ASAP2Lib.ASAP2_SectionsForm;
+using static ASAP2Lib.ASAP2_SectionsForm;
 using ASAP2Lib.Sections;
 using BrightIdeasSoftware;
 using CommonLib;
@@ -199,7 +199,7 @@ namespace MyApp.BaseForm
                 string comment = _translator?.GetCOM(label);
                 if (!String.IsNullOrEmpty(comment))
                 {
-                    e.SubItem.Url = Resources.BaseForm__datacontrol_db_w48x48_png;
+                    e.SubItem.Url = Commons.DESIRED_HELP_PAGE;
                     e.SubItem.Font = new Font(child_list.Font.FontFamily, child_list.Font.SizeInPoints,
                         FontStyle.Underline);
                 }
@@ -216,7 +216,7 @@ namespace MyApp.BaseForm
             if (nodes == null)
             {
                 e.Effect = DragDropEffects.None;
-                e.InfoMessage = Strings.ipe_drv_MMC_IPETools_BaseForm_DataForm_enum_drag_null_error;
+                e.InfoMessage = Commons.MSG_DND_NO_OBJECT;
                 e.Handled = true;
                 return;
             }
@@ -226,14 +226,14 @@ namespace MyApp.BaseForm
                 if (node == null)
                 {
                     e.Effect = DragDropEffects.None;
-                    e.InfoMessage = Strings.Miscellaneous__german_strings_ARG_null_to_CREATE_a_CLASS_exception_parameter_CS_BE_outno_init;
+                    e.InfoMessage = Commons.MSG_DND_NO_OBJECT;
                     return;
                 }
 
                 if (node.HasChildren)
                 {
                     e.Effect = DragDropEffects.None;
-                    e.InfoMessage = Strings.ipe_drv_MMC_IPETools_BaseForm_DataForm_enum_drag_group_error;
+                    e.InfoMessage = Commons.MSG_DND_ONLY_SINGLE_OBJECT;
                     e.Handled = true;
                     return;
                 }
@@ -242,7 +242,7 @@ namespace MyApp.BaseForm
                 {
                     e.Effect = DragDropEffects.None;
                     e.InfoMessage =
-                        Strings.ipe_drv_MMC_IPETools_BaseForm_DataForm_enum_drag_measurement_sensor_type_error;
+                        Commons.MSG_INVALID_ASAP2_OBJECT_TYPE;
                     e.Handled = true;
                     return;
                 }
@@ -253,7 +253,7 @@ namespace MyApp.BaseForm
                     !(e.SourceListView.Equals(sender)))
                 {
                     e.Effect = DragDropEffects.None;
-                    e.InfoMessage = Strings.ipe_drv_MMC_IPETools_BaseForm_DataForm_enum_drag_measurement_present_error;
+                    e.InfoMessage = Commons.MSG_ALREADY_SHOWN;
                     e.Handled = true;
                     return;
                 }
@@ -409,7 +409,7 @@ namespace MyApp.BaseForm
                 return;
             }
 
-            if (e.Column.Name == Resources.Forms_Base_Data_Column2_physvalue)
+            if (e.Column.Name == BaseListControl.PHYS_COL_NAME)
             {
                 if (meas_class.Is_Combo())
                 {
@@ -420,7 +420,7 @@ namespace MyApp.BaseForm
 
                     // The displayed value may carry a degree-Celsius unit. It is stripped before
                     // the text is matched against the combo entries.
-                    cb.SelectedIndex = meas_class.Combo_Index(node.Value.Replace(Resources.Units__degree_centigrade, "").Trim());
+                    cb.SelectedIndex = meas_class.Combo_Index(node.Value.Replace(Commons.ASAP2_SEPARATOR, "").Trim());
 
                     e.Control = cb;
                 }
@@ -433,7 +433,7 @@ namespace MyApp.BaseForm
                     value_editor2.Hexadecimal = false;
                     decimal v = 0;
                     // If parsing fails, v stays 0 and is then clamped into the limits below.
-                    decimal.TryParse(node.Value.Replace(Resources.Units__degree_centigrade, "").Trim(), out v);
+                    decimal.TryParse(node.Value.Replace(Commons.ASAP2_SEPARATOR, "").Trim(), out v);
                     // NumericUpDown throws ArgumentOutOfRangeException when Value is outside
                     // Minimum..Maximum. Stored values are clamped first so the editor can always
                     // open.
@@ -474,7 +474,7 @@ namespace MyApp.BaseForm
                 }
 
                 // The integer and hex columns share one editor. Only the display base differs.
-                value_editor.Hexadecimal = e.Column.Name == Resources.Forms_Base_Data_Column4_hex;
+                value_editor.Hexadecimal = e.Column.Name == BaseListControl.HEX_COL_NAME;
                 decimal v;
                 decimal.TryParse(node.IntValue, out v);
                 if (v < value_editor.Minimum)
@@ -520,13 +520,13 @@ namespace MyApp.BaseForm
                 T_MEASUREMENT meas_class = _current_asap2.Get_MeasurementObject(node.Label);
                 String value = "";
                 String column_name = e.Column.Name;
-                if (column_name == Resources.Forms_Base_Data_Column2_physvalue)
+                if (column_name == BaseListControl.PHYS_COL_NAME)
                 {
                     // In the physical column the editor's text is taken as the value to write.
                     value = DataControl.GetItemControlText(e);
                 }
-                else if (column_name == Resources.Forms_Base_Data_Column3_intvalue ||
-                         column_name == Resources.Forms_Base_Data_Column4_hex)
+                else if (column_name == BaseListControl.INT_COL_NAME ||
+                         column_name == BaseListControl.HEX_COL_NAME)
                 {
                     Decimal used_value = ((NumericUpDown) e.Control).Value;
                     // The integer and hex editors hold a raw value, which is converted back to
@@ -539,7 +539,7 @@ namespace MyApp.BaseForm
                 {
                     // The node shows the value with a user-value marker appended. The queued write
                     // carries the bare value.
-                    node.Value = value + Resources.LOOK_a2l_uservalue;
+                    node.Value = value + Commons.MOD_SUFFIX;
                     base.MeasurementsToWrite.Add(new MeasurementToWrite(node.Label, value));
                 }
             }
@@ -727,7 +727,7 @@ namespace MyApp.BaseForm
                         return true;
                     }
 
-                    if (MessageBox.Show(Strings.Miscellaneous__Del_button_global_text,
+                    if (MessageBox.Show(Commons.MSG_CONFIRM_DELETE,
                             "",
                             MessageBoxButtons.YesNo,
                             MessageBoxIcon.Question,

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
-using M48Lib.Communication.Enums;
 using CommonLib;
 using System.Linq;
 using System.Windows.Forms;
@@ -9,7 +8,6 @@ using System.Drawing;
 using MyApp.FormConfig;
 using ASAP2Lib;
 using ASAP2Lib.Sections;
-using ASAP2Lib.Sections.DataStructures;
 
 namespace MyApp.BaseForm
 {

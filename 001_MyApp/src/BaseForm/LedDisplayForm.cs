@@ -1,13 +1,11 @@
 using System;
 using System.Collections.Generic;
-using M48Lib.Communication.Enums;
 using System.Linq;
 using System.Windows.Forms;
 using System.Drawing;
 using MyApp.FormConfig;
 using ASAP2Lib;
 using ASAP2Lib.Sections;
-using ASAP2Lib.Sections.DataStructures;
 using CommonLib;
 using CommonLibVB;
 

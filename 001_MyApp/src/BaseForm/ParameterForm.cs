@@ -8,12 +8,12 @@ using System.Drawing;
 using M48Lib.Communication.Data;
 using MyApp.BaseForm.Controls;
 using BrightIdeasSoftware;
-using ASAP2Lib.ASAP2_SectionsForm;
+using static ASAP2Lib.ASAP2_SectionsForm;
 using ASAP2Lib.Sections;
 using MyApp.Actions;
 using MyApp.FormConfig;
 using MyApp.Interfaces;
-using CommonLib.Utils;
+using static CommonLib.Utils;
 using MyApp.Calibration2;
 using M48Lib.Communication;
 using TreeNode = ASAP2Lib.ASAP2_SectionsForm.TreeNode;
@@ -408,7 +408,7 @@ namespace MyApp.BaseForm
                 return;
             }
 
-            if (e.Column.Name == "valueExtraColumn")
+            if (e.Column.Name == BaseListControl.PHYS_COL_NAME)
             {
                 if (asap2_obj.Is_Combo())
                 {
@@ -496,7 +496,7 @@ namespace MyApp.BaseForm
 
                 // The same raw editor serves both the int and the hex column; only the display
                 // base differs.
-                num_upd.Hexadecimal = e.Column.Name == "hexExtraColumn";
+                num_upd.Hexadecimal = e.Column.Name == BaseListControl.HEX_COL_NAME;
 
                 decimal num_value;
                 decimal.TryParse(node.IntValue, out num_value);
@@ -545,11 +545,11 @@ namespace MyApp.BaseForm
                 string value = "";
                 switch (e.Column.Name)
                 {
-                    case "valueExtraColumn":
+                    case BaseListControl.PHYS_COL_NAME:
                         value = BaseListControl.GetItemControlText(e);
                         break;
-                    case "intExtraColumn":
-                    case "hexExtraColumn":
+                    case BaseListControl.INT_COL_NAME:
+                    case BaseListControl.HEX_COL_NAME:
                         decimal num_value = ((NumericUpDown)e.Control).Value;
                         // The raw editor value has no decimal places, so the cast to long keeps
                         // the whole value before it is converted to a physical value.

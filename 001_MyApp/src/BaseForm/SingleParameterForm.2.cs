@@ -1,5 +1,5 @@
 using System;
-using ASAP2Lib.ASAP2_SectionsForm;
+using static ASAP2Lib.ASAP2_SectionsForm;
 using System.Linq;
 using ASAP2Lib.Sections;
 using MyApp.BaseForm.Controls;

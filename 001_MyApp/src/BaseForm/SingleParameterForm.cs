@@ -1,5 +1,5 @@
 using System;
-using ASAP2Lib.ASAP2_SectionsForm;
+using static ASAP2Lib.ASAP2_SectionsForm;
 using System.Linq;
 using ASAP2Lib.Sections;
 using MyApp.BaseForm.Controls;
@@ -58,7 +58,7 @@ namespace MyApp.BaseForm
             var par = GetParams(null);
             if (Config.Items.Count() == 0)
             {
-                Config.Title = MyApp.My.Resources.Resources.SingleParameter;
+                Config.Title = Properties.Resources.SingleParameter;
                 TitleUnitText = "";
             }
             else
@@ -68,7 +68,7 @@ namespace MyApp.BaseForm
                 var ta = this._current_asap2.Get_AdjustableObject(Config.Items[0].Label);
                 if (ta == null)
                 {
-                    Config.Title = MyApp.My.Resources.Resources.WrongParameter;
+                    Config.Title = Properties.Resources.WrongParameter;
                     TitleUnitText = "";
                 }
                 else

@@ -70,7 +70,7 @@ namespace MyApp.BaseForm
 
             // Runs after lm.Init so the saved display options are applied over whatever Init set;
             // CollectConfig copies them back the other way.
-            Reflection.CopyProperties(((FormConfigMeter)this.Config).CurrentMeterOptions, this.lm.wo, null);
+            Reflection.CopyProperties(((FormConfigMeter)this.Config).CurrentMeterOptions, this.lm.meterEx1, null);
 
             this.panelBase.Controls.Add(this.lm);
 
@@ -118,7 +118,7 @@ namespace MyApp.BaseForm
 
         public override void CollectConfig()
         {
-            Reflection.CopyProperties(this.lm.wo, ((FormConfigMeter)this.Config).CurrentMeterOptions, null);
+            Reflection.CopyProperties(this.lm.meterEx1, ((FormConfigMeter)this.Config).CurrentMeterOptions, null);
         }
 
         public override void AddNode(ASAP2Lib.ASAP2_SectionsForm.TreeNode node)
@@ -220,7 +220,7 @@ namespace MyApp.BaseForm
 
         private void options_Click(object sender, System.EventArgs e)
         {
-            base.HandleWindowOptions<FormConfigMeter.MeterOptions>(this.lm.wo);
+            base.HandleWindowOptions<FormConfigMeter.MeterOptions>(this.lm.meterEx1);
         }
     }
 }

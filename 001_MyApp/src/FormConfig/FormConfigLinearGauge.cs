@@ -4,10 +4,8 @@ using System.Windows.Forms;
 using System.Xml.Serialization;
 using System.ComponentModel;
 
-using MyApp.FormColorPalette;
 using CommonLib;
 using ASAP2Lib;
-using Logging;
 
 
 namespace MyApp.FormConfig

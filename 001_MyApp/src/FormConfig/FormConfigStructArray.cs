@@ -9,7 +9,7 @@ using System.Globalization;
 using System.Text;
 using System.Windows.Forms;
 using System.Xml.Serialization;
-using ASAP2Lib.ASAP2_SectionsForm;
+using static ASAP2Lib.ASAP2_SectionsForm;
 using CommonLib;
 using TreeNode = ASAP2Lib.ASAP2_SectionsForm.TreeNode;
 

@@ -91,5 +91,42 @@ namespace MyApp.Properties {
                 return ((System.Drawing.Bitmap)(obj));
             }
         }
+        
+        internal static string Name {
+            get {
+                return ResourceManager.GetString("Name", resourceCulture);
+            }
+        }
+        
+        internal static string Default {
+            get {
+                return ResourceManager.GetString("Default", resourceCulture);
+            }
+        }
+        
+        internal static string WindowOptionsCaption {
+            get {
+                return ResourceManager.GetString("WindowOptionsCaption", resourceCulture);
+            }
+        }
+        
+        internal static string SingleParameter {
+            get {
+                return ResourceManager.GetString("SingleParameter", resourceCulture);
+            }
+        }
+        
+        internal static string WrongParameter {
+            get {
+                return ResourceManager.GetString("WrongParameter", resourceCulture);
+            }
+        }
+        
+        internal static System.Drawing.Bitmap afh {
+            get {
+                object obj = ResourceManager.GetObject("afh", resourceCulture);
+                return ((System.Drawing.Bitmap)(obj));
+            }
+        }
     }
 }

@@ -212,27 +212,27 @@ namespace ASAP2Lib.Sections
 
             switch (P_Attribute)
             {
-                case E_AxisPointsType.Values.FIX_AXIS:
+                case E_AxisPointsType.Values.T_FIX_AXIS:
                     {
                         // output of point distributions are not supported in this implementation
                         T_DEPOSIT _Deposit = GetParam_DEPOSIT();
                         // A FIX_AXIS is accepted only without a DEPOSIT or with an ABSOLUTE one;
                         // any other deposit mode throws.
-                        if ((_Deposit != null) && (_Deposit.P_Mode != E_DepositType.Values.ABSOLUTE))
+                        if ((_Deposit != null) && (_Deposit.P_Mode != E_DepositType.Values.T_ABSOLUTE))
                             throw new Exception("FIX_AXIS_PAR_DIST not supported");
                         break;
                     }
                 // A COM_AXIS needs no check here; its points come through AXIS_PTS_REF.
-                case E_AxisPointsType.Values.COM_AXIS:
+                case E_AxisPointsType.Values.T_COM_AXIS:
                     break;
                 default:
                     // Every attribute other than FIX_AXIS and COM_AXIS aborts initialisation.
                     throw new Exception("T_AXIS_DESCR.InitComponents(..): unsupported attribute ");
             }
 
-            if (P_InputQuantity != KeyWords.NO_INPUT_QUANTITY)
+            if (P_InputQuantity != T_MEASUREMENT.NO_INPUT_QUANTITY_STR)
                 O_InputQuantity = m.DictMeasurement[P_InputQuantity];
-            if (P_Conversion != KeyWords.NO_COMPU_METHOD)
+            if (P_Conversion != T_COMPU_METHOD.NO_COMPU_METHOD_STR)
                 O_Conversion = m.DictCompuMethod[P_Conversion];
 
             T_AXIS_PTS_REF _PointsRef = GetParam_AXIS_PTS_REF();

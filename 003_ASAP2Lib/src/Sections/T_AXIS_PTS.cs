@@ -173,7 +173,7 @@ namespace ASAP2Lib.Sections
         {
             // Without a resolved record layout the data type defaults to UBYTE, while the size
             // below reports 0.
-            return O_Deposit == null ? E_DataType.Values.UBYTE : O_Deposit.Get_DataType();
+            return O_Deposit == null ? E_DataType.Values.T_UBYTE : O_Deposit.Get_DataType();
         }
 
         /// <summary>
@@ -212,18 +212,18 @@ namespace ASAP2Lib.Sections
             if (_Deposit != null)
             {
                 // Only ABSOLUTE deposit mode is handled; any other mode throws.
-                if (_Deposit.P_Mode != E_DepositType.Values.ABSOLUTE)
+                if (_Deposit.P_Mode != E_DepositType.Values.T_ABSOLUTE)
                     throw new Exception("DEPOSIT Mode not supported!");
             }
 
-            if (P_InputQuantity != KeyWords.NO_INPUT_QUANTITY)
+            if (P_InputQuantity != T_MEASUREMENT.NO_INPUT_QUANTITY_STR)
                 O_InputQuantity = m.DictMeasurement[P_InputQuantity];
 
             // The deposit name has no keyword escape here, so an unknown record layout always
             // throws.
             O_Deposit = m.DictRecordLayout[P_Deposit];
 
-            if (P_Conversion != KeyWords.NO_COMPU_METHOD)
+            if (P_Conversion != T_COMPU_METHOD.NO_COMPU_METHOD_STR)
                 O_Conversion = m.DictCompuMethod[P_Conversion];
 
         }

@@ -267,7 +267,7 @@ namespace ASAP2Lib.Sections
 
                 switch (this.get_DataType())
                 { 
-                     case E_DataType.Values.A_UINT64:
+                     case E_DataType.Values.T_A_UINT64:
                      throw new Exception("The Float data types do not support bit mask!");
                 }
 
@@ -294,7 +294,7 @@ namespace ASAP2Lib.Sections
 
                 switch (this.get_DataType())
                 { 
-                     case E_DataType.Values.A_UINT64:
+                     case E_DataType.Values.T_A_UINT64:
                      throw new Exception(@"The Float data types do not support bit mask!");
                 }
 
@@ -377,12 +377,12 @@ namespace ASAP2Lib.Sections
             // Int64.
             switch (this.get_DataType())
             { 
-                case E_DataType.Values.FLOAT32_IEEE:
+                case E_DataType.Values.T_FLOAT32_IEEE:
                     float v_float;
                     v_float = this.PHYS_to_FLOAT_Value(v_phys);
                     return this.FLOAT_Value_to_Bytes(v_float);
 
-                case E_DataType.Values.A_UINT64:
+                case E_DataType.Values.T_A_UINT64:
                     throw new Exception("The Float data types do not support bit mask!");
             }
 
@@ -466,12 +466,12 @@ namespace ASAP2Lib.Sections
             // same path for each data type.
             switch (this.get_DataType())
             { 
-                case E_DataType.Values.FLOAT32_IEEE:
+                case E_DataType.Values.T_FLOAT32_IEEE:
                     float v_float;
                     v_float = this.Bytes_to_FLOAT_Value(b, offset);
                     return this.FLOAT_Value_to_PHYS(v_float);
                  
-                case E_DataType.Values.A_UINT64:
+                case E_DataType.Values.T_A_UINT64:
                     //we can't convert a 64 bits hex value to a physical value
                     return "N/C";
             }
@@ -502,7 +502,7 @@ namespace ASAP2Lib.Sections
 
             // Only a verbal table conversion gives a choice list. Every other conversion type uses
             // a free-entry field.
-            if (this.O_Conversion.P_ConversionType == T_COMPU_METHOD.E_CONVERSIONTYPE.TAB_VERB)
+            if (this.O_Conversion.P_ConversionType == E_ConversionType.Values.T_TAB_VERB)
                 return true;
 
             return false;
@@ -745,10 +745,10 @@ namespace ASAP2Lib.Sections
 
                 // A curve has a single axis, taken from the first AXIS_DESCR. A fixed axis leaves
                 // X null, which makes NumCols 0, so no cells are created.
-                if (l[0].P_Attribute == T_AXIS_DESCR.E_ATTRIBUTE.COM_AXIS)
+                if (l[0].P_Attribute == E_AxisPointsType.Values.T_COM_AXIS)
                     m_X = new M_AXIS(l[0]);
 
-                else if (l[0].P_Attribute == T_AXIS_DESCR.E_ATTRIBUTE.FIX_AXIS)
+                else if (l[0].P_Attribute == E_AxisPointsType.Values.T_FIX_AXIS)
                     m_X = null;
 
                 else throw new Exception(" Wrong T_AXIS_DESCR.E_ATTRIBUTE.");
@@ -881,19 +881,19 @@ namespace ASAP2Lib.Sections
                 // The second AXIS_DESCR is the column (X) axis and the first is the row (Y) axis.
                 // For example, a first axis of 8 points and a second of 16 give 8 rows, 16 columns
                 // and 128 cells.
-                if (l[1].P_Attribute == T_AXIS_DESCR.E_ATTRIBUTE.COM_AXIS)
+                if (l[1].P_Attribute == E_AxisPointsType.Values.T_COM_AXIS)
                     m_X = new M_AXIS(l[1]);
 
-                else if (l[1].P_Attribute == T_AXIS_DESCR.E_ATTRIBUTE.FIX_AXIS)
+                else if (l[1].P_Attribute == E_AxisPointsType.Values.T_FIX_AXIS)
                     m_FIXED_X = new M_FIXED_AXIS(l[1]);
                 else
                     throw new Exception(" Wrong T_AXIS_DESCR.E_ATTRIBUTE.");
 
 
-                if (l[0].P_Attribute == T_AXIS_DESCR.E_ATTRIBUTE.COM_AXIS)
+                if (l[0].P_Attribute == E_AxisPointsType.Values.T_COM_AXIS)
                     m_Y = new M_AXIS(l[0]);
 
-                else if (l[0].P_Attribute == T_AXIS_DESCR.E_ATTRIBUTE.FIX_AXIS)
+                else if (l[0].P_Attribute == E_AxisPointsType.Values.T_FIX_AXIS)
                     m_FIXED_Y = new M_FIXED_AXIS(l[0]);
 
                 else throw new Exception(" Wrong T_AXIS_DESCR.E_ATTRIBUTE.");

@@ -58,7 +58,7 @@ namespace ASAP2Lib.Sections
         {
             // Precision comes from Common.GetFormatExpression. Commas are replaced so locales with
             // a decimal comma still produce a dot.
-            return String.Format("{0:f" + Common.GetFormatExpression(format_str) + "}", a).Replace(",", ".");
+            return String.Format("{0:" + Common.GetFormatExpression(format_str) + "}", a).Replace(",", ".");
         }
 
         //----------------------------------------------

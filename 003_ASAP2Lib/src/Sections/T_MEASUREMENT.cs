@@ -187,7 +187,7 @@ namespace ASAP2Lib.Sections
 			this.fp = least_significant_byte_first;
 			// Throws KeyNotFoundException when the named conversion is absent from the module;
 			// call only after T_MODULE.InitComponents has filled DictCompuMethod.
-			if (this.P_Conversion != Common.NoCompuMethodString)
+			if (this.P_Conversion != T_COMPU_METHOD.NO_COMPU_METHOD_STR)
 				this.O_Conversion = m.DictCompuMethod[this.P_Conversion];
 			// Built after O_Conversion is set; the plot limits come from P_UpperLimit and
 			// P_LowerLimit, which are already clamped.
@@ -232,19 +232,19 @@ namespace ASAP2Lib.Sections
 
 			switch (this.P_DataType)
 			{
-				case E_DataType.Values.UBYTE:
-				case E_DataType.Values.UWORD:
-				case E_DataType.Values.ULONG:
-				case E_DataType.Values.A_UINT64:
-				case E_DataType.Values.SLONG:
-				case E_DataType.Values.SWORD:
-				case E_DataType.Values.SBYTE:
-				case E_DataType.Values.FLOAT32_IEEE:
+				case E_DataType.Values.T_UBYTE:
+				case E_DataType.Values.T_UWORD:
+				case E_DataType.Values.T_ULONG:
+				case E_DataType.Values.T_A_UINT64:
+				case E_DataType.Values.T_SLONG:
+				case E_DataType.Values.T_SWORD:
+				case E_DataType.Values.T_SBYTE:
+				case E_DataType.Values.T_FLOAT32_IEEE:
 					// 'Put INT types immediatelly after 'BIT_MASK' test
 					break;
-				case E_DataType.Values.FLOAT64_IEEE:
+				case E_DataType.Values.T_FLOAT64_IEEE:
 					throw new Exception("unexpected: testing for int_UpperLimit on float type");
-				case E_DataType.Values.A_INT64:
+				case E_DataType.Values.T_A_INT64:
 				// not tested
 				default:
 					break;
@@ -262,18 +262,18 @@ namespace ASAP2Lib.Sections
 
 			switch (this.P_DataType)
 			{
-				case E_DataType.Values.UBYTE:
-				case E_DataType.Values.UWORD:
-				case E_DataType.Values.ULONG:
-				case E_DataType.Values.A_UINT64:
-				case E_DataType.Values.SLONG:
-				case E_DataType.Values.SWORD:
-				case E_DataType.Values.SBYTE:
-				case E_DataType.Values.FLOAT32_IEEE:
+				case E_DataType.Values.T_UBYTE:
+				case E_DataType.Values.T_UWORD:
+				case E_DataType.Values.T_ULONG:
+				case E_DataType.Values.T_A_UINT64:
+				case E_DataType.Values.T_SLONG:
+				case E_DataType.Values.T_SWORD:
+				case E_DataType.Values.T_SBYTE:
+				case E_DataType.Values.T_FLOAT32_IEEE:
 					break;
-				case E_DataType.Values.FLOAT64_IEEE:
+				case E_DataType.Values.T_FLOAT64_IEEE:
 					throw new Exception("unexpected: testing for int_UpperLimit on float type");
-				case E_DataType.Values.A_INT64: // not tested
+				case E_DataType.Values.T_A_INT64: // not tested
 				default:
 					break;
 			}
@@ -347,19 +347,19 @@ namespace ASAP2Lib.Sections
 			{
 				// FLOAT32 goes through the float path; every other non-FLOAT64 type is converted
 				// as an integer below.
-				case E_DataType.Values.FLOAT32_IEEE:
+				case E_DataType.Values.T_FLOAT32_IEEE:
 					//just return the value at float
 					float v_float = this.PHYS_to_FLOAT_Value(v_phys);
 					return this.FLOAT_Value_to_Bytes(v_float);
-				case E_DataType.Values.FLOAT64_IEEE:
+				case E_DataType.Values.T_FLOAT64_IEEE:
 					throw new Exception("unexpected: testing for int_UpperLimit on float type");
-				case E_DataType.Values.UBYTE:
-				case E_DataType.Values.UWORD:
-				case E_DataType.Values.ULONG:
-				case E_DataType.Values.A_UINT64:
-				case E_DataType.Values.SLONG:
-				case E_DataType.Values.SWORD:
-				case E_DataType.Values.SBYTE:
+				case E_DataType.Values.T_UBYTE:
+				case E_DataType.Values.T_UWORD:
+				case E_DataType.Values.T_ULONG:
+				case E_DataType.Values.T_A_UINT64:
+				case E_DataType.Values.T_SLONG:
+				case E_DataType.Values.T_SWORD:
+				case E_DataType.Values.T_SBYTE:
 				default:
 					//just return converted value at int
 					break;
@@ -421,22 +421,22 @@ namespace ASAP2Lib.Sections
 		{
 			switch (this.P_DataType)
 			{
-				case E_DataType.Values.FLOAT32_IEEE:
+				case E_DataType.Values.T_FLOAT32_IEEE:
 					// read protocol as float value
 					float v_flt = this.Bytes_to_FLOAT_Value(b, offset);
 					return this.FLOAT_Value_to_PHYS(v_flt);
 
-				case E_DataType.Values.FLOAT64_IEEE:
+				case E_DataType.Values.T_FLOAT64_IEEE:
 					// FLOAT64 has no byte decoder here and yields this text rather than a value.
 					return "Unexpected problem here";
 
-				case E_DataType.Values.UBYTE:
-				case E_DataType.Values.UWORD:
-				case E_DataType.Values.ULONG:
-				case E_DataType.Values.A_UINT64:
-				case E_DataType.Values.SLONG:
-				case E_DataType.Values.SWORD:
-				case E_DataType.Values.SBYTE:
+				case E_DataType.Values.T_UBYTE:
+				case E_DataType.Values.T_UWORD:
+				case E_DataType.Values.T_ULONG:
+				case E_DataType.Values.T_A_UINT64:
+				case E_DataType.Values.T_SLONG:
+				case E_DataType.Values.T_SWORD:
+				case E_DataType.Values.T_SBYTE:
 				default:
 					// read protocol as integer value
 					long v_int = this.Bytes_to_INT_Value(b, offset);
@@ -529,7 +529,7 @@ namespace ASAP2Lib.Sections
 				return false;
 
 			// Only a TAB_VERB conversion turns the measurement into a value list.
-			if (this.O_Conversion.P_ConversionType == T_COMPU_METHOD.ConversionTypes.TAB_VERB)
+			if (this.O_Conversion.P_ConversionType == E_ConversionType.Values.T_TAB_VERB)
 				return true;
 
 			return false;

@@ -21,9 +21,8 @@ namespace ASAP2Lib.Sections
 
 		public List<T_MODULE> GetList_MODULE() { return this.GetList<T_MODULE>(); }
 		/// <summary>
-		/// The ident argument is not used; this returns the module of the project however it is
-		/// called.
+		/// An empty ident returns the first module of the project.
 		/// </summary>
-		public T_MODULE GetParam_MODULE(string ident) { return this.GetParam<T_MODULE>(); }
+		public T_MODULE GetParam_MODULE(string ident) { return this.GetParam<T_MODULE>(ident); }
 	}
 }

@@ -81,23 +81,23 @@ namespace ASAP2Lib.Sections
             KeyWords.Value kw = kw_v;
             
             E_DataType.Values result;
-            if (kw == KeyWords.Value.R_FNC_VALUES)
+            if (kw == KeyWords.Value.KEY_FNC_VALUES)
             {
                 result = GetParam_FNC_VALUES().P_DataType;
             }
-            else if (kw == KeyWords.Value.R_AXIS_PTS_X)
+            else if (kw == KeyWords.Value.KEY_AXIS_PTS_X)
             {
                 result = GetParam_AXIS_PTS_X().P_DataType;
             }
-            else if (kw == KeyWords.Value.R_AXIS_PTS_Y)
+            else if (kw == KeyWords.Value.KEY_AXIS_PTS_Y)
             {
                 result = GetParam_AXIS_PTS_Y().P_DataType;
             }
-            else if (kw == KeyWords.Value.R_NO_AXIS_PTS_X)
+            else if (kw == KeyWords.Value.KEY_NO_AXIS_PTS_X)
             {
                 result = GetParam_NO_AXIS_PTS_X().P_DataType;
             }
-            else if (kw == KeyWords.Value.R_NO_AXIS_PTS_Y)
+            else if (kw == KeyWords.Value.KEY_NO_AXIS_PTS_Y)
             {
                 result = GetParam_NO_AXIS_PTS_Y().P_DataType;
             }

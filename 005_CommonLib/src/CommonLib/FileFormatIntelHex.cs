@@ -1,4 +1,5 @@
 using System;
+using CommonLib.Memory;
 
 // uint8  Unsigned byte.
 // uint16 16-bit unsigned integer.
@@ -74,7 +75,7 @@ namespace CommonLib
 
             try
             {
-                error = _hex2bin(_b, fill, ref _b_out, ref _start_address, ref _stop_address);
+                error = _hex2bin(_b, fill, ref _b_out, ref _start_address, ref _stop_address, _blocks);
             }
             catch
             {
@@ -88,7 +89,7 @@ namespace CommonLib
             StopAddress = _stop_address;
         }
 
-        private static int _hex2bin(byte[] hex, byte b, ref byte[] bin, ref uint start_addr, ref uint stop_addr)
+        private static int _hex2bin(byte[] hex, byte b, ref byte[] bin, ref uint start_addr, ref uint stop_addr, BlockCollection blocks)
         {
             uint line_idx = 0;
             uint hex_idx = 0;
@@ -125,7 +126,7 @@ namespace CommonLib
                 }
 
                 // Decode line
-                int error = _process_ihc_line(ihc_line, b, ref bin, ref start_addr, ref stop_addr);
+                int error = _process_ihc_line(ihc_line, b, ref bin, ref start_addr, ref stop_addr, blocks);
                 if (error != 0)
                     return (error);
 
@@ -140,7 +141,7 @@ namespace CommonLib
         //  3A     0A    0000    00    = HEX VALUES 
         //  31     31    3031    30    = ascii
         //
-        private static int _process_ihc_line(byte[] line, byte fill, ref byte[] bin, ref uint start_addr, ref uint stop_addr)
+        private static int _process_ihc_line(byte[] line, byte fill, ref byte[] bin, ref uint start_addr, ref uint stop_addr, BlockCollection blocks)
         {
             byte tipo = line[0];
             if (tipo != 0x3a) // ':'
@@ -194,6 +195,14 @@ namespace CommonLib
                             _resize_buffer(ref bin, stop_addr + 1, fill);
                         
                         bin[memory_address] = data;
+
+                        // Contiguous data goes into one block; a jump in address starts the next.
+                        Block last = blocks.Count > 0 ? blocks[blocks.Count - 1] : null;
+                        if (last != null && last.Range.StopAddress + 1 == memory_address)
+                            last.Range.StopAddress = memory_address;
+                        else
+                            blocks.Add(last = new Block(memory_address, memory_address));
+                        last.Data.Add(data);
                     }
                     break;
 

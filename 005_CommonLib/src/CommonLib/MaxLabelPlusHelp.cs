@@ -42,8 +42,8 @@ namespace CommonLib {
         /// <returns>The number of lines in the textbox.</returns>
         public int GetLineCount(TextBoxBase t)
         {
-            const uint EM_GETLINECOUNT = 0x00BA;
-            return SendMessage(t.Handle, EM_GETLINECOUNT, 0, 0);
+            // Counted from the wrapped text, as EM_GETLINECOUNT did, which does not exist under Mono.
+            return t.GetLineFromCharIndex(t.TextLength) + 1;
         }
         /// <summary>
         /// Standard default constructor:

@@ -158,7 +158,7 @@ namespace CommonLib
             get { return maxi; }
             set
             {
-                maxi = (maxi < mini) ? (mini) : value;
+                maxi = (value < mini) ? (mini) : value;
                 if (MaxChanged != null)
                     MaxChanged(this, new EventArgs());
                 Invalidate();
@@ -172,7 +172,7 @@ namespace CommonLib
             get { return mini; }
             set
             {
-                mini = (mini > maxi) ? (maxi) : value;
+                mini = (value > maxi) ? (maxi) : value;
                 if (MinChanged != null)
                     MinChanged(this, new EventArgs());
                 Invalidate();

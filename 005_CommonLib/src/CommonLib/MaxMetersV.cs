@@ -416,7 +416,7 @@ namespace CommonLib
 			float x = frame.X;
 			float y = frame.Y;
 			float width = frame.Width;
-			float height = frame.Height * 50f;
+			float height = frame.Height * 2f;
 			frame = new RectangleF(x, y, width, height);
 			RectangleF rect = frame;
 			rect.Inflate(-(this.minBorderWidthForClearFrame + this.Font.Size), -(this.minBorderWidthForClearFrame + this.Font.Size));
@@ -496,7 +496,7 @@ namespace CommonLib
 			float x = this.rect2.Width / 2f + this.rect2.X;
 			float num = this.rect2.Height / 2f + this.rect2.Y;
 			PointF point = new PointF(x, num);
-			string text = string.Format("%" + this.Formato + "%", this.RealValueToPrint);
+			string text = string.Format("{0:" + this.Formato + "}", this.RealValueToPrint);
 			if (this.TextUnit.Length > 0)
 			{
 				// The unit is appended after two spaces, and only when it is non-empty.

@@ -208,7 +208,7 @@ namespace CommonLib
 
         private static long VersionAsLong(System.Version v)
         {
-            return 0 + (v.Major * (long)Math.Pow(10, 13)) + (v.Minor * (long)Math.Pow(10, 14)) + v.Build;
+            return 0 + (v.Major * (long)Math.Pow(10, 14)) + (v.Minor * (long)Math.Pow(10, 13)) + v.Build;
         }
 
         private static bool IsNewVersionEx(System.Version ServerVersion, System.Version CurrentVersion, bool CheckAllNumbers)

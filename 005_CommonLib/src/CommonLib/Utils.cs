@@ -331,17 +331,21 @@ namespace CommonLib {
                     if (p == "v4.0") {
                         string[] clients = Registry.LocalMachine.OpenSubKey("SOFTWARE\\Microsoft\\NET Framework Setup\\NDP\\v4").GetSubKeyNames();
                         // Every branch of this loop returns on the first v4 subkey name, except
-                        // the 4.0 branch, which keeps looking until a "client" or "full" name
+                        // the 4.0 branch, which keeps looking until a "Client" or "Full" name
                         // matches the requested flavour.
                         foreach (string c in clients) {
                             if (majorVersion == 4 && minorVersion == 0) {
-                                if (client == true && c == "client") {
+                                if (client == true && c == "Client") {
                                     // The Install value is cast straight to int, so a value of
                                     // another type throws.
                                     return (int)Registry.GetValue("HKEY_LOCAL_MACHINE\\SOFTWARE\\Microsoft\\NET Framework Setup\\NDP\\v4\\Client", "Install", null) == 1;
-                                } else if (client == false && c == "full") {
+                                } else if (client == false && c == "Full") {
                                     return (int)Registry.GetValue("HKEY_LOCAL_MACHINE\\SOFTWARE\\Microsoft\\NET Framework Setup\\NDP\\v4\\Full", "Install", null) == 1;
                                 }
+                            } else if (majorVersion == 4 && minorVersion == 5) {
+                                // 4.5 and later write Release under Full; 4.5 itself is 378389.
+                                object release = Registry.GetValue("HKEY_LOCAL_MACHINE\\SOFTWARE\\Microsoft\\NET Framework Setup\\NDP\\v4\\Full", "Release", null);
+                                return !client && release != null && (int)release >= 378389;
                             } else if (majorVersion == 4 && minorVersion == 10) {
                                 if (client) {
                                     return false;
@@ -507,7 +511,8 @@ namespace CommonLib {
             /// </summary>
             public enum ByteOrder {
                 LittleEndian = 0,
-                BigEndian = 1
+                BigEndian = 1,
+                Intel = LittleEndian
             }
             public static byte[] GetBytes(uint value, ByteOrder order) {
                 byte[] bytes = new byte[sizeof(uint)];

@@ -1,6 +1,7 @@
 using CommonLib;
 using Ionic.Zip;
 using Ionic.Zlib;
+using Ionic.Crc;
 using System.Data;
 using System.IO;
 using System.Text;
@@ -24,7 +25,7 @@ namespace CustomLib
             _zip.Encryption = EncryptionAlgorithm.WinZipAes256;
             if (_zip.Entries.Count == 1)
             {
-                ZipEntry _entry = _zip.Entries[0];
+                ZipEntry _entry = _zip[0];
                 CrcCalculatorStream _stream = _entry.OpenReader();
 
                 _buffer = new byte[_stream.Length];
@@ -51,7 +52,7 @@ namespace CustomLib
             _zip.Encryption = EncryptionAlgorithm.WinZipAes256;
             if (_zip.Entries.Count == 1)
             {
-                ZipEntry _entry = _zip.Entries[0];
+                ZipEntry _entry = _zip[0];
                 CrcCalculatorStream _stream = _entry.OpenReader();
 
                 _buffer = new byte[_stream.Length];
@@ -74,7 +75,7 @@ namespace CustomLib
             ZipFile _zip = new ZipFile();
             _zip.Password = p_password;
             _zip.Encryption = EncryptionAlgorithm.WinZipAes256;
-            _zip.AddEntry(p_entryname, "", p_bytearray);
+            _zip.AddEntry(p_entryname, p_bytearray);
 
             _zip.Save(p_filename);
         }

@@ -8,7 +8,7 @@ Namespace AnalogClock
     ''' </summary>
     <Serializable(), DebuggerNonUserCode(), TypeConverter(GetType(ToStringConverter))> _
     Public Class Center
-        Implements IElement
+        Implements IElement, IDisposable
 
 #Region " Events "
         Public Event PropertyChanged As PropertyChangedEventHandler Implements IElement.PropertyChanged

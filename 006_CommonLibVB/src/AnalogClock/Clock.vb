@@ -463,13 +463,13 @@ Namespace AnalogClock
       ' The second hand sweeps only when motion is enabled and the timer runs faster than once a
       ' second. Example: at 12.750 s with a 250 ms interval the value is 12.75. At 1000 ms it
       ' always jumps in whole seconds.
-      If Me.SecondHand.Motion = Hand.MotionState.NoMotion OrElse Me.UpdateFrequency = 1000 Then
+      If Me.SecondHand.Motion = HandMotion.Step OrElse Me.UpdateFrequency = 1000 Then
         Me.SecondHand.Value = Me.m_value.Second
       Else
         Me.SecondHand.Value = Me.m_value.Second + Me.m_value.Millisecond / 1000.0
       End If
 
-      If Me.MinuteHand.Motion = Hand.MotionState.NoMotion Then
+      If Me.MinuteHand.Motion = HandMotion.Step Then
         Me.MinuteHand.Value = Me.m_value.Minute
       Else
         ' Example: 30 min 30 s gives 30.5, so the minute hand creeps between marks.

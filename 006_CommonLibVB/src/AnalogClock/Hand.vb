@@ -44,7 +44,7 @@ Public Class Hand
 
 #Region " IElement Members "
 
-    Friend Property ClockRadius() As Single
+    Friend Property ClockRadius() As Single Implements IElement.ClockRadius
         Get
             Return Me._clockRadius
         End Get
@@ -391,7 +391,7 @@ Public Class Hand
 
 #Region " Internal Members "
 
-    Friend Sub Paint(ByVal e As ElementPaintEventArgs)
+    Friend Sub Paint(ByVal e As PaintEventArgs)
         If Me._visible Then
             ' Saved and restored so the shared Graphics returns to its prior smoothing mode after
             ' the hand is drawn.
@@ -440,7 +440,7 @@ Public Class Hand
 
 #Region " Public Members "
 
-    Private Sub PaintElement(ByVal e As ElementPaintEventArgs) Implements IElement.Paint
+    Private Sub PaintElement(ByVal e As PaintEventArgs) Implements IElement.Paint
         Me.Paint(e)
     End Sub
 
@@ -476,11 +476,11 @@ Public Class Hand
     End Sub
 #End Region
 
-    Public Sub OnPropertyChanged(ByVal e As PropertyChangedEventArgs)
+    Public Sub OnPropertyChanged(ByVal e As PropertyChangedEventArgs) Implements IElement.OnPropertyChanged
         RaiseEvent PropertyChanged(Me, e)
     End Sub
 
-    Public Event PropertyChanged As PropertyChangedEventHandler
+    Public Event PropertyChanged As PropertyChangedEventHandler Implements IElement.PropertyChanged
 
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         ' The flag is set on every call. The GDI+ objects are released only by the first call, and

@@ -47,7 +47,7 @@ Namespace AnalogClock
             End Get
         End Property
 
-        Public Property ClockRadius As Single
+        Public Property ClockRadius As Single Implements IElement.ClockRadius
             Get
                 Return _clockRadius
             End Get
@@ -512,7 +512,7 @@ Namespace AnalogClock
             RaiseEvent PropertyChanged(Me, e)
 
             If TypeOf _subscriber Is BigMarkers Then
-                DirectCast(_subscriber, BigMarkers).MarkerOnPropertyChanged(Me, e)
+                DirectCast(_subscriber, BigMarkers).OnMarkerPropertyChanged(Me, e)
                 Return
             End If
 

@@ -11,7 +11,7 @@ Public Class Symbols : Implements IDisposable
 
 #Region " Properties "
 
-    <Editor(GetType(SymbolArrayEditor), GetType(UITypeEditor)), _
+    <Editor(GetType(SymbolCollectionEditor), GetType(UITypeEditor)), _
     Description("Represents an array of clock's symbols."), _
     DesignerSerializationVisibility(DesignerSerializationVisibility.Content)> _
     Public Property Items As Symbol()

@@ -3,7 +3,7 @@ using System.Drawing;
 using System.Drawing.Imaging;
 using System.Windows.Forms;
 using MyApp.FormConfig;
-using MyApp.FormConfig.FormConfigCustomPanel;
+using static MyApp.FormConfig.FormConfigCustomPanel;
 using CommonLib.MaxMeters2;
 namespace MyApp.BaseForm.Controls
 {

@@ -5,7 +5,7 @@ namespace MyApp.BaseForm.Controls
     using System.Windows.Forms;
     using System;
     using System.Drawing.Drawing2D;
-    using MyApp.FormConfig.FormConfigLedDisplay;
+    using static MyApp.FormConfig.FormConfigLedDisplay;
     using CommonLib;
 
     /// <summary>LED Displaye Control</summary>

@@ -14,7 +14,7 @@ namespace CommonLib.MaxMeters2
     [DefaultProperty("Value")]
     [DefaultEvent("ValueChanged")]
     [Description("Base class for meters")]
-    [ToolboxBitmap(typeof(MaxMeters2), "CommonLib.Resources.max_meters_icon")]
+    [ToolboxBitmap(typeof(BaseMeter), "CommonLib.Resources.max_meters_icon")]
     public abstract class BaseMeter : System.Windows.Forms.Control
     {
         #region METER VARS

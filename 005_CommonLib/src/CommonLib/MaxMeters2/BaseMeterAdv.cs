@@ -374,6 +374,10 @@ namespace CommonLib.MaxMeters2
             ValueAndUnit,
             ValueSpaceAndUnit,
             UnitOnly,
+            /// <summary>
+            /// Shows value and unit, as ValueAndUnit.
+            /// </summary>
+            Max = ValueAndUnit,
         }
 
         private Font m_value_font = new Font("Microsoft Sans Serif", 7);
@@ -1307,6 +1311,7 @@ namespace CommonLib.MaxMeters2
 			BottomOnly,
 			BottomRight,
 			Full,
+			All = Full,
 		}
 	}
 

@@ -79,7 +79,7 @@ namespace CommonLib.MaxMeters2
         {
             // Radial space from the outer margin to the numbers. For example, margins of 4 and 4
             // with _bar_len 10 give 20.
-            _bar_dist = _bar_outer_margin + _bar_inner_margin + 2 + _bar_len;
+            _bar_dist = (float)(_bar_outer_margin + _bar_inner_margin + 2 + _bar_len);
             _rr_corrected = ClientRectangle;
 
             float fx = -8;
@@ -99,7 +99,7 @@ namespace CommonLib.MaxMeters2
             _bars_rect = GaugeRoundRect;
             _bars_rect.Inflate(-((float)_border_width + _bar_outer_margin), -((float)_border_width + _bar_outer_margin));
             _bar_dist_rect = _numbers_rect;
-            _bar_dist_rect.Inflate(_bar_inner_margin + _bar_len, _bar_inner_margin + _bar_len);
+            _bar_dist_rect.Inflate((float)(_bar_inner_margin + _bar_len), (float)(_bar_inner_margin + _bar_len));
 
             _half_rect = _numbers_rect;
             _half_rect.Inflate(_bar_inner_margin, _bar_inner_margin);
@@ -132,32 +132,32 @@ namespace CommonLib.MaxMeters2
             switch (VisibleQuadrant)
             {
                 case GaugeQuadrant.TopOnly:
-                    gauge_rect.X += GaugeMargin.Left;
-                    gauge_rect.Y += GaugeMargin.Top;
+                    gauge_rect.X += (float)GaugeMargin.Left;
+                    gauge_rect.Y += (float)GaugeMargin.Top;
                     gauge_rect.Width -= (float)(GaugeMargin.Left + GaugeMargin.Right);
                     gauge_rect.Height -= (float)(GaugeMargin.Top + GaugeMargin.Bottom + GaugeExtension);
                     break;
                 case GaugeQuadrant.LeftOnly:
-                    gauge_rect.X += GaugeMargin.Left;
-                    gauge_rect.Y += GaugeMargin.Top;
+                    gauge_rect.X += (float)GaugeMargin.Left;
+                    gauge_rect.Y += (float)GaugeMargin.Top;
                     gauge_rect.Width -= (float)(GaugeMargin.Left + GaugeMargin.Right + GaugeExtension);
                     gauge_rect.Height -= (float)(GaugeMargin.Top + GaugeMargin.Bottom);
                     break;
                 case GaugeQuadrant.RightOnly:
-                    gauge_rect.X += GaugeMargin.Left + (float)GaugeExtension;
-                    gauge_rect.Y += GaugeMargin.Top;
+                    gauge_rect.X += (float)(GaugeMargin.Left + GaugeExtension);
+                    gauge_rect.Y += (float)GaugeMargin.Top;
                     gauge_rect.Width -= (float)(GaugeMargin.Left + GaugeMargin.Right + GaugeExtension);
                     gauge_rect.Height -= (float)(GaugeMargin.Top + GaugeMargin.Bottom);
                     break;
                 case GaugeQuadrant.BottomOnly:
-                    gauge_rect.X += GaugeMargin.Left;
-                    gauge_rect.Y += GaugeMargin.Top + (float)GaugeExtension;
+                    gauge_rect.X += (float)GaugeMargin.Left;
+                    gauge_rect.Y += (float)(GaugeMargin.Top + GaugeExtension);
                     gauge_rect.Width -= (float)(GaugeMargin.Left + GaugeMargin.Right);
                     gauge_rect.Height -= (float)(GaugeMargin.Top + GaugeMargin.Bottom + GaugeExtension);
                     break;
                 case GaugeQuadrant.Full:
-                    gauge_rect.X += GaugeMargin.Left;
-                    gauge_rect.Y += GaugeMargin.Top;
+                    gauge_rect.X += (float)GaugeMargin.Left;
+                    gauge_rect.Y += (float)GaugeMargin.Top;
                     gauge_rect.Width -= (float)(GaugeMargin.Left + GaugeMargin.Right);
                     gauge_rect.Height -= (float)(GaugeMargin.Top + GaugeMargin.Bottom);
                     break;
@@ -789,7 +789,7 @@ namespace CommonLib.MaxMeters2
             _bars_rect = rect2;
             _bars_rect.Inflate(-((float)_border_width + _bar_outer_margin), -((float)_border_width + _bar_outer_margin));
             _bar_dist_rect = r3;
-            _bar_dist_rect.Inflate(_bar_inner_margin + _bar_len, _bar_inner_margin + _bar_len);
+            _bar_dist_rect.Inflate((float)(_bar_inner_margin + _bar_len), (float)(_bar_inner_margin + _bar_len));
             _half_rect = r3;
             _half_rect.Inflate(_bar_inner_margin, _bar_inner_margin);
 

@@ -8,7 +8,7 @@ using System.Windows.Forms;
 
 using ASAP2Lib;
 using CommonLib;
-using CommonLibVB.Dialog;
+using static CommonLibVB.Dialog;
 
 using M48Lib.Communication.Workers;
 using M48Lib.Controls;
@@ -21,7 +21,6 @@ using MyApp.BaseForm;
 using MyApp.Forms;
 using MyApp.Utils;
 
-using CustomLib = CommonLib;
 
 namespace M48Lib.Forms
 {

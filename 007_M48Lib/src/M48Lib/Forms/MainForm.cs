@@ -11,26 +11,13 @@ using System.Windows.Forms;
 using PubNubMessaging.Core;
 
 using CommonLib;
-using CommonLib.Device;
-using CommonLib.Dlg;
-using CommonLib.Log;
 using CommonLib.Memory;
-using CommonLib.Win32;
-using CommonLib.Utils;
 
-using M48Lib.Common;
-using M48Lib.Authentication;
-using M48Lib.Auxiliary;
 using M48Lib.Controls;
-using M48Lib.Security;
-using M48Lib.Services;
-using M48Lib.Services.Data;
 
 using ASAP2Lib;
 
 using M48Lib.Communication.Workers;
-using M48Lib.Communication.Workers.Program;
-using M48Lib.Communication.Workers.Data;
 
 
 namespace M48Lib.Forms

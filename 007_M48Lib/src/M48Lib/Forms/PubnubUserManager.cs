@@ -94,7 +94,7 @@ namespace M48Lib.Forms
 				chatForm.Invoke(new Action(() => LoadWorkspace(local)));
 				return;
 			}
-			if (local.WorkerType != "")
+			if (local.WorkerType == "")
 			{
 				FinishSession(new BaseWorker.WorkerResult(BaseWorker.WorkerResult.ProcType.ObjectNotFoundError, "No Worker!"));
 				return;

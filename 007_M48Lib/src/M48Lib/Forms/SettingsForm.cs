@@ -5,7 +5,7 @@ using System.Drawing;
 using System.Collections.Generic;
 using M48Lib.Communication.Workers;
 using CommonLib.Memory;
-using CAN_LIB.CAN_HW;
+using static CAN_LIB.CAN_HW;
 
 namespace M48Lib.Forms
 {

@@ -48,7 +48,7 @@ public static class Reflection
     }
 }
 
-namespace GarvaNix.Communication
+namespace M48Lib.Communication
 {
     namespace Data
     {

@@ -53,3 +53,13 @@ namespace MyApp.Actions
         }
     }
 }
+namespace MyApp.Actions
+{
+    /// <summary>An item whose visibility and enabled state an action sets.</summary>
+    public interface IModItem
+    {
+        string Name { get; set; }
+        bool Visible { get; set; }
+        bool Enabled { get; set; }
+    }
+}

@@ -15,7 +15,7 @@ using ASAP2Lib;
 using System.Drawing;
 using MyApp.Actions;
 using System.ComponentModel;
-using ASAP2Lib.ASAP2_SectionsForm;
+using static ASAP2Lib.ASAP2_SectionsForm;
 using TreeNode = ASAP2Lib.ASAP2_SectionsForm.TreeNode;
 
 namespace MyApp.BaseForm
@@ -658,6 +658,7 @@ namespace MyApp.BaseForm
       // This raises AspectModified directly, so it fires even while RestoreInProgress is true.
       AspectModified?.Invoke(this, new EventArgs());
     }
+    protected virtual void _menu_main__edit_mode_Click(object sender, EventArgs e) { }
     protected virtual void _menu_main__font_Click(object sender, EventArgs e)
     {
       AspectModified?.Invoke(this, new EventArgs());
@@ -735,7 +736,7 @@ namespace MyApp.BaseForm
       CollectConfig();
       // The form is serialized as a one-element collection. CollectConfig runs first, so subclass
       // state is included.
-      Clipboard.SetText(Common.Serialize(new FormConfigCollection
+      Clipboard.SetText(MyApp.Utils.Common.Serialize(new FormConfigCollection
       {
         (FormConfigBase)Config
       }));
@@ -953,7 +954,7 @@ namespace MyApp.BaseForm
           // node edited again since then keeps its suffix.
           if (_value == item.PhysValue.Trim())
           {
-            node.Value = _value + FormConfigBase.SEPARATOR;
+            node.Value = _value;
           }
         }
       }
@@ -1151,7 +1152,7 @@ namespace MyApp.BaseForm
       {
         // label2 is shown only when a translator returned a help text, so this click follows from
         // that state.
-        SimpleHelpForm simpleHelpForm = new SimpleHelpForm(this.Text, _translator.GetCOM(HelpItemId));
+        SimpleHelpForm simpleHelpForm = new SimpleHelpForm(labelTitleMain.Text, _translator.GetCOM(HelpItemId));
         // calculate position from object id
         Point formLocation = label2.Location;
         formLocation.Offset(new Point(label2.Width, label2.Height));

@@ -33,12 +33,13 @@ namespace MyApp.Comp
         //Typeからフィールドを取得
         public static object SearchFieldValue(System.Type type, string field_name)
         {
-            FieldInfo[] fieldInfos = type.GetFields(BindingFlags.Public | BindingFlags.Static);
+            FieldInfo[] fieldInfos = type.GetFields(BindingFlags.Public | BindingFlags.Static | BindingFlags.FlattenHierarchy);
             foreach (FieldInfo fi in fieldInfos)
             {
                 if (fi.Name == field_name) {
                     // Returns the first public static field with this exact name, whether const or
-                    // not; null when absent.
+                    // not, the type's own before an inherited one (a config without its own menu
+                    // entry gets the hidden one of FormConfigBase); null when absent.
                     return fi.GetValue(null);
                 }
             }
@@ -77,13 +78,17 @@ namespace MyApp.Comp
             foreach (var asm in live_assys)
             {
                 //FormConfigBaseを継承したクラスだけを取得
-                foreach (Type t in asm.GetTypes().Where(x => x.IsSubclassOf(typeof(FormConfig.FormConfigBase)) && x.IsClass && !x.IsAbstract).ToList())
+                Type[] types;
+                // An assembly whose dependencies are not all present still lists the types it could
+                // load.
+                try { types = asm.GetTypes(); } catch (ReflectionTypeLoadException ex) { types = ex.Types.Where(x => x != null).ToArray(); }
+                foreach (Type t in types.Where(x => x.IsSubclassOf(typeof(FormConfig.FormConfigBase)) && x.IsClass && !x.IsAbstract).ToList())
                 {
                     //StaticFieldからMenuInfoを取得する
-                    object attr_obj = SearchFieldValue(t, "MENU_INFO");
+                    object attr_obj = SearchFieldValue(t, "MyMenuInfo");
                     if (attr_obj != null) { 
                         //StaticFieldのオブジェクトもしくはタイトルからからフォーム名でソースを検索
-                        var base_forms = asm.GetTypes().Where(x => x.IsSubclassOf(typeof(BaseForm.BaseForm)) && x.IsClass && !x.IsAbstract && x.Name.Replace("Base", "") == t.Name.Replace("Config", "")).ToList();
+                        var base_forms = types.Where(x => x.IsSubclassOf(typeof(BaseForm.BaseForm)) && x.IsClass && !x.IsAbstract && x.Name == t.Name.Replace(CompHelper.FORM_CONFIG_SUFFIX, "") + "Form").ToList();
                         // Zero or several matching forms skip the config, and a config whose full
                         // name is already listed is skipped, so the same type seen through both
                         // the file load and the domain list is added once.
@@ -114,9 +119,9 @@ namespace MyApp.Comp
     public class CompItemCollection : List<CompItem>
     {
         public CompItem Find(CompHelper.StandardType t) {
-            // The key is "FormConfig." plus the enum name, for example "FormConfig.Graphic", found
-            // by substring in the full type name.
-            return Find(CompHelper.FORM_CONFIG_SUFFIX +'.'+ t.ToString());
+            // The key is "." + "FormConfig" plus the enum name, for example ".FormConfigGraphic",
+            // found by substring in the full type name.
+            return Find('.' + CompHelper.FORM_CONFIG_SUFFIX + t.ToString());
         }
         public CompItem Find(string form_config_name)
         {

@@ -6,7 +6,7 @@ namespace MyApp.FormConfig {
   using System.Windows.Forms;
   using CommonLib;
   using Newtonsoft.Json;
-  using ASAP2Lib.ASAP2_SectionsForm;
+  using static ASAP2Lib.ASAP2_SectionsForm;
   using System.Drawing.Design;
   using System.Collections.Generic;
   using System.Xml.Schema;
@@ -23,6 +23,9 @@ namespace MyApp.FormConfig {
     public static int BASE_WIDTH = 480;
     /// <summary>デフォルトの Window 表示域の横幅サイズ primary display monitor size</summary>
     public static int DEFAULT_SCREEN_WIDTH = Screen.PrimaryScreen.Bounds.Width;
+
+    /// <summary>Separator of the keys in PageKey.</summary>
+    public static readonly string SEPARATOR = GLB.PAGE_KEY_SEPARATOR.ToString();
 
     /// <summary>メニュー情報</summary>
     public static MenuInfo MyMenuInfo = new MenuInfo();
@@ -170,17 +173,17 @@ namespace MyApp.FormConfig {
     /// </summary>
     /// <returns>最小値</returns>
     public string PageKeyGetLower() {
-      // Assumes every key is "BaseGrp=<n>" with n in the Int16 range, e.g. "BaseGrp=3" gives 3.
+      // Assumes every key is "KEY<n>" with n in the Int16 range, e.g. "KEY3" gives 3.
       // Any other text makes Convert.ToInt16 throw, and with no keys tmp[0] throws
       // IndexOutOfRangeException.
       short[] tmp = new short[this.PageKeyArray.Length];
       for (int i = 0; i < this.PageKeyArray.Length; i++) {
-        tmp[i] = Convert.ToInt16(this.PageKeyArray[i].Replace("BaseGrp=", "").Trim());
+        tmp[i] = Convert.ToInt16(this.PageKeyArray[i].Replace(PageUtilities.PAGE_KEY_PREFIX, "").Trim());
       }
       Array.Sort(tmp);
-      // Sorting numerically makes "BaseGrp=2" lower than "BaseGrp=10", where a string sort would
+      // Sorting numerically makes "KEY2" lower than "KEY10", where a string sort would
       // put 10 first.
-      return "BaseGrp=" + tmp[0].ToString();
+      return PageUtilities.PAGE_KEY_PREFIX + tmp[0].ToString();
     }
 
     //////////////////// CREATING CONFIG GUI  ////////////////////

@@ -6,7 +6,7 @@ namespace MyApp.FormConfig {
   using System.Windows.Forms;
   using System.Collections.ObjectModel;
   using ASAP2Lib;
-  using ASAP2Lib.ASAP2_SectionsForm;
+  using static ASAP2Lib.ASAP2_SectionsForm;
   using MyApp;
   using MyApp.Utils;
   using MyApp.Comp;
@@ -43,10 +43,14 @@ namespace MyApp.FormConfig {
           // An unknown type shows a message and the element is skipped, and loading continues with
           // the next one.
           MessageBox.Show(GLB.UNKNOWN_TYPE + name);
+          reader.Skip();
+          continue;
         } else {
           Type type = Type.GetType(comp.GetTypeNameString());
           if (type == null) {
             MessageBox.Show(GLB.TYPE_NOT_FOUND + name);
+            reader.Skip();
+            continue;
           } else {
             XmlSerializer serializer = new XmlSerializer(type);
             // Steps inside the wrapper element so the serializer reads the inner element that
@@ -55,8 +59,7 @@ namespace MyApp.FormConfig {
             this.Add((IFormConfig)serializer.Deserialize(reader));
           }
         }
-        // Closes the wrapper in every branch. On a skipped element this only succeeds if the
-        // wrapper has no child elements; otherwise it throws and the rest of the load fails.
+        // Closes the wrapper of a read config; a skipped element was passed over whole above.
         reader.ReadEndElement();
       }
       try {

@@ -4,8 +4,6 @@ using System.ComponentModel;
 using System.Diagnostics;
 using CommonLib;
 using CommonLib.Memory;
-using CommunicationCommon;
-using M48Lib.Communication.Adapters;
 using M48Lib.Communication.Data;
 using MyApp;
 using MyApp.BaseForm;

@@ -7,7 +7,7 @@ namespace M48Lib.Communication.Workers
     using System.Threading;
     using System.Windows.Forms;
     using CAN_LIB;
-    using CAN_LIB.CAN_HW;
+    using static CAN_LIB.CAN_HW;
     using CAN_LIB.Peak.Can.Basic;
     using CommonLib;
     using CommonLib.Memory;

@@ -1,0 +1,34 @@
+using System.IO;
+using ASAP2Lib;
+using ASAP2Lib.Sections;
+using Xunit;
+
+public class ParseTests
+{
+    internal static ASAP2 Load() => new ASAP2(File.ReadAllText("test.a2l"), "Engine", true);
+
+    [Fact]
+    public void ParsesObjectsAndConverts()
+    {
+        var a = Load();
+        T_MEASUREMENT m = a.Get_MeasurementObject("EngineTemp");
+        Assert.Equal(0x1000u, m.Get_ECU_ADDRESS__Address());
+        Assert.Equal("degC", m.Get_Unit());
+        // raw 200 (LSB first) * 0.5 - 40 = 60
+        Assert.Equal("60.0", m.Bytes_to_PHYS(new byte[] { 200, 0 }, 0));
+        Assert.Equal(new byte[] { 200, 0 }, m.PHYS_to_Bytes("60.0"));
+        Assert.Equal("ON", a.Get_MeasurementObject("FanState").Bytes_to_PHYS(new byte[] { 1 }, 0));
+        T_CHARACTERISTIC c = a.Get_AdjustableObject("TempLimit");
+        Assert.Equal(E_DataType.Values.T_UWORD, c.Get_DataType());
+        Assert.Equal(1, c.Get_DecimalPlaces());
+        Assert.Equal(E_Type.Values.T_CURVE, a.Get_AdjustableObject("TempCurve").P_Type);
+        Assert.Null(a.Get_AdjustableObject("nothing"));
+    }
+
+    [Fact]
+    public void UnclosedSectionThrows()
+    {
+        var e = Assert.ThrowsAny<System.Exception>(() => new ASAP2("/begin PROJECT P \"\" /begin MODULE M \"\"", "M", true));
+        Assert.Equal("Error: incomplete section", (e.InnerException ?? e).Message);
+    }
+}
