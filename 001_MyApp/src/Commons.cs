@@ -28,6 +28,9 @@ namespace MyApp
 {
     internal static class Constants
     {
+        /// <summary>How long the splash and the station keep each status line on screen.</summary>
+        internal const int ProgressTickInMs = 500;
+
         internal static class Physical
         {
             public const string LABEL = "Label";

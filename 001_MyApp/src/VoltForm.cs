@@ -859,7 +859,7 @@ namespace MyApp
                        Size.Height - (float)(_SimpleMargin * 2));
 
                  
-                        Utils.FillRoundedRectangle(e.Graphics, bg, Rectangle.Round(r), (float)this._RoundCornerRadius);
+                        CommonLib.Utils.FillRoundedRectangle(e.Graphics, bg, Rectangle.Round(r), (float)this._RoundCornerRadius);
                         bg.Dispose();
           
                         if ( bmp != null)

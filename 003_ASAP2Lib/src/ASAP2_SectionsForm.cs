@@ -54,7 +54,11 @@ namespace ASAP2Lib
         /// <param name="only_nodes">True builds the nodes without the tree control, for FindNode alone.</param>
         public ASAP2_SectionsForm(ASAP2 asap2, bool only_nodes) : this(asap2, new SectionsResources(), only_nodes) { }
 
-        public ASAP2_SectionsForm(ASAP2 asap2, SectionsResources resources) : this(asap2, resources, false) { }
+        /// <summary>Builds the tree and shows it; the program's main window keeps it beside itself.</summary>
+        public ASAP2_SectionsForm(ASAP2 asap2, SectionsResources resources) : this(asap2, resources, false)
+        {
+            Show();
+        }
 
         private ASAP2_SectionsForm(ASAP2 asap2, SectionsResources resources, bool only_nodes)
         {
@@ -158,6 +162,7 @@ namespace ASAP2Lib
         public class TreeNode
         {
             private double displayMin = double.NaN, displayMax = double.NaN;
+            [NonSerialized]
             private T_MEASUREMENT.C_PLOT_VAR plotDefaults;
 
             public TreeNode() { }

@@ -250,7 +250,7 @@ Public Class AutoCompare
             End Sub
 
             Public Overloads Sub Add(ByVal p_start_addr As Int32, ByVal p_stop_addr As Int32)
-                Dim er As New ExcludeRange(p_start_addr, p_stop_addr)
+                Dim er As New ExcludeRange(p_start_addr, p_stop_addr - p_start_addr + 1)
                 MyBase.Add(er)
             End Sub
 

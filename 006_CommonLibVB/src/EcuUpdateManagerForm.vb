@@ -11,7 +11,7 @@ Public Class EcuUpdateManagerForm
     Private Sub SetFormTitle(Optional archiveRev As Integer = 0)
         Me.Text = "Aggiornamento Software Dispositivo"
         If Me.current_archive <> "" Then
-            Me.Text = Me.Text & " - " & Path.GetFileName(Me.current_archive) & " (Rev. " & archiveRev
+            Me.Text = Me.Text & " - " & Path.GetFileName(Me.current_archive) & " (Rev. " & archiveRev & ")"
         End If
     End Sub
 

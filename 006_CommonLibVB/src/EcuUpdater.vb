@@ -24,11 +24,11 @@ Public Class EcuUpdater
     End Property
 
 
-    Public Property Basic_Rev() As Integer
+    Public Property Basic_Rev() As Long
         Get
-            Return CInt(Me.Item(EcuUpdater.SectionBasic.Rev))
+            Return CLng(Me.Item(EcuUpdater.SectionBasic.Rev))
         End Get
-        Set(ByVal value As Integer)
+        Set(ByVal value As Long)
             Me.Item(EcuUpdater.SectionBasic.Rev) = CStr(value)
         End Set
     End Property

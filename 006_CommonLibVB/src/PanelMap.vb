@@ -163,11 +163,11 @@ Public Class PanelMap
     ''' <param name="a">Massimo valore</param>
     ''' <param name="b">Valore corrente</param>
     Private Function ColorPerConfidence(ByVal a As Double, ByVal b As Double) As Color
-        ' With 0 <= b <= a, nuance runs 0..200, so the brightness argument runs 240..40. Example:
-        ' a=100, b=50 gives 140.
+        ' With 0 <= b <= a, nuance runs 0..200, so the brightness runs 240..40 on the 0..240 scale,
+        ' passed as a 0..1 fraction. Example: a=100, b=50 gives 140/240.
         Dim nuance As Double = b / a * 200
 
-        Dim col As Color = RGBHSL.SetBrightness(Color.YellowGreen, 240 - nuance)
+        Dim col As Color = RGBHSL.SetBrightness(Color.YellowGreen, (240 - nuance) / 240)
 
         Return col
     End Function

@@ -87,11 +87,13 @@ Public Class SerialPortNameSelector
 
     ''' <summary>
     ''' Returns "COMn" names for ports that opened, sorted by number rather than text. COM2 and
-    ''' COM10 come out as COM2, COM10, where a string sort would give COM10, COM2.
+    ''' COM10 come out as COM2, COM10, where a string sort would give COM10, COM2. Names of other
+    ''' forms that opened follow in the order the system lists them.
     ''' </summary>
     Public Function PortNames() As List(Of String)
         Dim result As New List(Of String)
         Dim num As New List(Of Integer)
+        Dim other As New List(Of String)
         Dim pl() As String = SerialPort.GetPortNames
         For Each c In pl 'first add up all com numbers
             'add up only com numbers; sort them by value
@@ -118,6 +120,16 @@ Public Class SerialPortNameSelector
                         End If
                     End If
                 End If
+            Else
+                ' Other systems name their ports otherwise (e.g. /dev/ttyUSB0): such a name is kept
+                ' as it is when the port opens.
+                Try
+                    Using sp As New SerialPort(c)
+                        sp.Open()
+                        other.Add(c)
+                    End Using
+                Catch ex As Exception
+                End Try
             End If
 
         Next
@@ -127,6 +139,7 @@ Public Class SerialPortNameSelector
             d = "COM" & d
             result.Add(d)
         Next
+        result.AddRange(other)
 
         Return result
     End Function

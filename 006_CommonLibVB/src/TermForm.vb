@@ -89,13 +89,15 @@ Public Class TermForm
     End Sub
     Private Sub OpenPort()
         With m_serial_port
-            .PortName = m_port_selector.SelectedPortName
+            ' The auto entry stands for the first port that opened.
+            .PortName = If(m_port_selector.IsAutoSelected, m_port_selector.PortNames()(0), m_port_selector.SelectedPortName)
             .BaudRate = CInt(m_baud_selector.SelectedBaudRate)
         End With
 
-        ' Open runs before the selectors are disabled, so if it throws, the selectors and
-        ' m_is_open stay unchanged.
+        ' Open runs before the selectors are disabled and swallows its errors, so if the port
+        ' does not open, the selectors and m_is_open stay unchanged.
         m_serial_port.Open()
+        If Not m_serial_port.IsOpen Then Return
         m_port_selector.SelectorEnabled = False
         m_baud_selector.SelectorEnabled = False
 

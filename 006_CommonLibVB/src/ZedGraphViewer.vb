@@ -81,7 +81,7 @@ Public Class ZedGraphViewer
 
                 s = CType(r_curve_caption.Item(i).Value, String)
                 If CType(s, String).StartsWith("Name:") Then
-                    s = (s).Remove(0, 7)
+                    s = (s).Remove(0, 5)
                 Else
                     s = "check"
                 End If

@@ -17,7 +17,11 @@ internal class LicenseValidator
 
     Restricted = 253,
 
-    Terminated = 254
+    Terminated = 254,
+
+    UserDoesNotDecryptAnyCalibration = Restricted,
+
+    StopAfterExit = Terminated
   }
 
   public enum LicenseKind

@@ -26,8 +26,8 @@ public class FwReaderTests
         Assert.Equal(0x8101u, fw.StopAddress());
         Assert.Equal(0x102u, fw.CodeSize());
         Assert.Equal(2, fw.NumBlocks());
-        // 16-bit word sum: 0x1234 + 0x0001 + 254 blank words 0xFFFF + 0xABCD, modulo 0x10000
-        Assert.Equal(unchecked((ushort)(0x1234 + 0x0001 + 254 * 0xFFFF + 0xABCD)), fw.CRC());
+        // 16-bit word sum: 0x1234 + 0x0001 + 126 blank words 0xFFFF + 0xABCD, modulo 0x10000
+        Assert.Equal(unchecked((ushort)(0x1234 + 0x0001 + 126 * 0xFFFF + 0xABCD)), fw.CRC());
     }
 
     [Fact]

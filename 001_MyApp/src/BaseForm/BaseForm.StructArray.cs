@@ -815,12 +815,12 @@ namespace MyApp.BaseForm
 						}
 						else if (col.ViewAsCheckbox)
 						{
-							long l = measurement.Bytes_to_INT_Value(item.Values);
+							long l = measurement.Bytes_to_INT_Value(item.Values, 0);
 							this.structArrayControl.SetChecked(rowIndex, colIndex, (l>0));
 						}
                         else
                         {
-                            string measurementValue = measurement.Bytes_to_PHYS(item.Values);
+                            string measurementValue = measurement.Bytes_to_PHYS(item.Values, 0);
                             this.structArrayControl.SetValue(rowIndex, colIndex, measurementValue);
                         }
                     }
@@ -842,7 +842,7 @@ namespace MyApp.BaseForm
                     {
                         // The physical value is computed even for hex and checkbox columns,
                         // because it is the one queued when add_to_write_list is set.
-                        string adjustableValue = adjustable.Bytes_to_PHYS(item.Values);
+                        string adjustableValue = adjustable.Bytes_to_PHYS(item.Values, 0);
 						FormConfigStructArray.StructArrayOptions.GridColumn col = this.structArrayControl.CurrentOptions.GridColumns[colIndex];
 						if (col.Hexadecimal)
 						{
@@ -851,7 +851,7 @@ namespace MyApp.BaseForm
 						}
 						else if (col.ViewAsCheckbox)
 						{
-							long l = adjustable.Bytes_to_INT_Value(item.Values);
+							long l = adjustable.Bytes_to_INT_Value(item.Values, 0);
 							this.structArrayControl.SetChecked(rowIndex, colIndex, (l > 0));
 						}
 						else

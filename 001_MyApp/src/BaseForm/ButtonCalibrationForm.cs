@@ -339,7 +339,7 @@ namespace MyApp.BaseForm
                         this.Height - (float)this.SimpleMargin * 2
                         );
 
-                    Utils.FillRoundedRectangle(e.Graphics, backgroundBrush, Rectangle.Round(fillRect), RoundCornerRadius);
+                    CommonLib.Utils.FillRoundedRectangle(e.Graphics, backgroundBrush, Rectangle.Round(fillRect), RoundCornerRadius);
 
                     backgroundBrush.Dispose();
 

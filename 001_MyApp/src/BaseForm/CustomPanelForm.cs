@@ -622,7 +622,7 @@ namespace MyApp.BaseForm
                     //setup label location
                     if (this._panel.CurrentOptions.UpgradeValue == 0)
                     {
-                        lbl.Location = Point.Round(new PointF(item.TextLocationX, item.TextLocationY));
+                        lbl.Location = Point.Round(new PointF((float)item.TextLocationX, (float)item.TextLocationY));
 
                         var lblLocation = FormConfigBase.GetConfigLocation(lbl.Location, this.Config.ContainerWidth);
                         item.SetTextLocation(lblLocation);
@@ -671,7 +671,7 @@ namespace MyApp.BaseForm
                     //location
                     if (this._panel.CurrentOptions.UpgradeValue == 0)
                     {
-                        data.Location = Point.Round(new PointF(item.DataLocationX, item.DataLocationY));
+                        data.Location = Point.Round(new PointF((float)item.DataLocationX, (float)item.DataLocationY));
 
                         var dataLocation = FormConfigBase.GetConfigLocation(data.Location, this.Config.ContainerWidth);
                         item.SetDataLocation(dataLocation);
@@ -688,7 +688,7 @@ namespace MyApp.BaseForm
                     //size
                     if (this._panel.CurrentOptions.UpgradeValue == 0)
                     {
-                        data.Size = Size.Round(new SizeF(item.DataWidth, item.DataHeight));
+                        data.Size = Size.Round(new SizeF((float)item.DataWidth, (float)item.DataHeight));
                         var dataSize = FormConfigBase.GetConfigSize(data.Size, this.Config.ContainerWidth);
                         item.SetDataSize(dataSize);
                     }
@@ -746,21 +746,34 @@ namespace MyApp.BaseForm
             // Mouse-move messages are sent on to the window under the point, when that window
             // belongs to this application and is not the target already. Returning true drops the
             // original message.
-            if (m.Msg == 0x0200) //WM_MOUSEMOVE
+            if (m.Msg == 0x0200 && _user32_available) //WM_MOUSEMOVE
             {
                 IntPtr hWnd;
-                // Mouse-move LParam carries X in the low 16 bits and Y in the higher bits. For
-                // example, 0x00320064 gives (100, 50).
-                hWnd = WindowFromPoint(new Point((int)m.LParam & 0xFFFF, (int)m.LParam >> 16));
-
-                if (hWnd != IntPtr.Zero && hWnd != m.HWnd && Control.FromHandle(hWnd) != null)
+                // Mouse-move LParam carries X in the low 16 bits and Y in the higher bits, in the
+                // client coordinates of the window it was sent to. For example, 0x00320064 gives
+                // (100, 50); WindowFromPoint wants it on the screen.
+                Point p = new Point((int)m.LParam & 0xFFFF, (int)m.LParam >> 16);
+                Control source = Control.FromHandle(m.HWnd);
+                try
                 {
-                    SendMessage(hWnd, m.Msg, m.WParam, m.LParam);
-                    return true;
+                    hWnd = WindowFromPoint(source != null ? source.PointToScreen(p) : p);
+
+                    if (hWnd != IntPtr.Zero && hWnd != m.HWnd && Control.FromHandle(hWnd) != null)
+                    {
+                        SendMessage(hWnd, m.Msg, m.WParam, m.LParam);
+                        return true;
+                    }
+                }
+                catch (Exception ex) when (ex is DllNotFoundException || ex is EntryPointNotFoundException)
+                {
+                    // Without user32 (Mono on Linux) messages go their normal way.
+                    _user32_available = false;
                 }
             }
             return false;
         }
+
+        private static bool _user32_available = true;
 
         // Add single node
         public override void AddNode(TreeNode node, Point location)
@@ -864,7 +877,7 @@ namespace MyApp.BaseForm
                     {
                         dataLabel = new CustomPanelDataCheckBox()
                         {
-                            Name = "lbl" + measure.Get_Name(),
+                            Name = "Dat_" + measure.Get_Name(),
                             Location = location,
                             Font = FormConfigCustomPanel.CustomPanelOptions.PanelItem.DEFAULT_DATA_FONT(),
                             Size = FormConfigCustomPanel.CustomPanelOptions.PanelItem.DEFAULT_DATA_SIZE(),
@@ -887,7 +900,7 @@ namespace MyApp.BaseForm
                     {
                         dataLabel = new CustomPanelDataComboBox()
                         {
-                            Name = "lbl" + measure.Get_Name(),
+                            Name = "Dat_" + measure.Get_Name(),
                             Location = location,
                             Font = FormConfigCustomPanel.CustomPanelOptions.PanelItem.DEFAULT_DATA_FONT(),
                             Size = FormConfigCustomPanel.CustomPanelOptions.PanelItem.DEFAULT_DATA_SIZE(),
@@ -908,7 +921,7 @@ namespace MyApp.BaseForm
                 {
                     dataLabel = new CustomPanelDataNumericUpDown()
                     {
-                        Name = "lbl" + measure.Get_Name(),
+                        Name = "Dat_" + measure.Get_Name(),
                         Location = location,
                         Font = FormConfigCustomPanel.CustomPanelOptions.PanelItem.DEFAULT_DATA_FONT(),
                         Size = FormConfigCustomPanel.CustomPanelOptions.PanelItem.DEFAULT_DATA_SIZE(),
@@ -932,7 +945,7 @@ namespace MyApp.BaseForm
 
                 lblParent = new CustomPanelTextLabel
                 {
-                    Name = "ctrl" + measure.Get_Name(),
+                    Name = "Itm_" + measure.Get_Name(),
                     Font = FormConfigCustomPanel.CustomPanelOptions.PanelItem.DEFAULT_TEXT_FONT(),
                     BackColor = FormConfigCustomPanel.CustomPanelOptions.PanelItem.DEFAULT_TEXT_BACK_COLOR(),
                     ForeColor = FormConfigCustomPanel.CustomPanelOptions.PanelItem.DEFAULT_TEXT_FORE_COLOR(),
@@ -972,7 +985,7 @@ namespace MyApp.BaseForm
                 }
                 dataLabel = new CustomPanelDataLabel()
                 {
-                    Name = "lbl" + measure.Get_Name(),
+                    Name = "Dat_" + measure.Get_Name(),
                     Location = location,
                     Size = FormConfigCustomPanel.CustomPanelOptions.PanelItem.DEFAULT_DATA_SIZE(),
                     Font = FormConfigCustomPanel.CustomPanelOptions.PanelItem.DEFAULT_DATA_FONT(),
@@ -989,7 +1002,7 @@ namespace MyApp.BaseForm
 
                 lblParent = new CustomPanelTextLabel()
                 {
-                    Name = "ctrl" + measure.Get_Name(),
+                    Name = "Itm_" + measure.Get_Name(),
                     Text = measure.Get_Title(),
                     Font = FormConfigCustomPanel.CustomPanelOptions.PanelItem.DEFAULT_TEXT_FONT(),
                     BackColor = FormConfigCustomPanel.CustomPanelOptions.PanelItem.DEFAULT_TEXT_BACK_COLOR(),
@@ -1013,7 +1026,7 @@ namespace MyApp.BaseForm
                 panelItem = new FormConfigCustomPanel.CustomPanelOptions.PanelItem(node, lblParent.Location, dataLabel.Location, dataLabel.Size);
             }
 
-            // Data and text controls are found again by name, "lbl" or "ctrl" followed by the
+            // Data and text controls are found again by name, "Dat_" or "Itm_" followed by the
             // object name.
             this._panel.Controls.Add(dataLabel);
             this._panel.Controls.Add(lblParent);
@@ -1060,9 +1073,9 @@ namespace MyApp.BaseForm
        
             if (e.Button == MouseButtons.Right)
             {
-                // The item name is recovered by removing the "ctrl" prefix from the label's
+                // The item name is recovered by removing the "Itm_" prefix from the label's
                 // control name.
-                var label = ((CustomPanelTextLabel)sender).Name.Replace("ctrl", "");
+                var label = ((CustomPanelTextLabel)sender).Name.Replace("Itm_", "");
 
                 // Remembers which item the menu acts on. The value is -1 when the name is not in
                 // the list.
@@ -1109,7 +1122,7 @@ namespace MyApp.BaseForm
                 return;
             }
 
-            var name = ((CustomPanelTextLabel)sender).Name.Replace("ctrl", "");
+            var name = ((CustomPanelTextLabel)sender).Name.Replace("Itm_", "");
             var idx = this._panel.CurrentOptions.PanelItems.IndexOf(name);
             if (idx == -1)
             {
@@ -1238,28 +1251,28 @@ namespace MyApp.BaseForm
                 }
             }
 
-            this._resizer.ShowResizeBoxes(((CustomPanelDataCheckBox)sender), ResizeControl.BoxMode.Data);//ShowMod
+            this._resizer.ShowResizeBoxes(((CustomPanelDataCheckBox)sender), ResizeControl.BoxMode.ALL);//ShowMod
 
         }
 
         private void Cmbparent_MouseClick(object sender, MouseEventArgs e) // Show mod for combobox
         {
-            this._resizer.ShowResizeBoxes((CustomPanelDataComboBox)sender, ResizeControl.BoxMode.DataWidth);
+            this._resizer.ShowResizeBoxes((CustomPanelDataComboBox)sender, ResizeControl.BoxMode.WIDTH_AND_MOVE);
         }
 
         private void Numparent_MouseClick(object sender, MouseEventArgs e) // Show mod for numeric up down
         {
-            this._resizer.ShowResizeBoxes((CustomPanelDataNumericUpDown)sender, ResizeControl.BoxMode.DataWidth);
+            this._resizer.ShowResizeBoxes((CustomPanelDataNumericUpDown)sender, ResizeControl.BoxMode.WIDTH_AND_MOVE);
         }
 
         private void Ctrl_Label_MouseClick(object sender, MouseEventArgs e) // Show mod for txtlabel
         {
-            this._resizer.ShowResizeBoxes((CustomPanelTextLabel)sender, ResizeControl.BoxMode.Text);
+            this._resizer.ShowResizeBoxes((CustomPanelTextLabel)sender, ResizeControl.BoxMode.ONLY_MOVE);
         }
 
         private void Ctrl_Label_Data_MouseClick(object sender, MouseEventArgs e) // Show mod for data
         {
-            this._resizer.ShowResizeBoxes((CustomPanelDataLabel)sender, ResizeControl.BoxMode.Data);
+            this._resizer.ShowResizeBoxes((CustomPanelDataLabel)sender, ResizeControl.BoxMode.ALL);
         }
 
         private void NumericUpDown1_ValueModified(object sender, TreeNode node, T_CHARACTERISTIC measure)    /* changed value */

@@ -249,8 +249,9 @@ namespace MyApp.BaseForm
 
         public override M48Lib.Communication.Data.MeasurementToReadCollection CollectMeasurementsToRead(string selected_page_key)
         {
-            // The page key is ignored, so this window always asks for all of its measurements.
-            return base.CollectMeasurementsToRead("");
+            // The page key is ignored, so this window always asks for all of its measurements: it
+            // passes one of its own pages.
+            return base.CollectMeasurementsToRead(System.Linq.Enumerable.FirstOrDefault(Config.PageKeyArray));
         }
 
         public override void RestoreMeasurementValueItem(MyApp.MeasurementValue.MeasurementValueItem measurement_value_item)

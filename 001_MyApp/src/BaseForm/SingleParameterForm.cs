@@ -165,8 +165,7 @@ namespace MyApp.BaseForm
             foreach (TreeNode node in this.Config.Items)
             {
                 if (node.IsMeasurement) { continue; }
-                // Only the " *" marker is removed; a value stored as "12.5 0" is saved with its "
-                // 0" suffix kept.
+                // Only the " *" marker is removed; a value in step with the device has no suffix.
                 col.Add(new CalibrationItem(node.Label, node.Value.Replace(" *", "").Trim(), node.Unit));
             }
             return col;
@@ -190,7 +189,7 @@ namespace MyApp.BaseForm
                     }
                     else
                     {
-                        node.Value = value + " 0";
+                        node.Value = value;
                     }
                     
                     // The second argument differs from the edit path; the written value goes to
@@ -206,8 +205,6 @@ namespace MyApp.BaseForm
             // check.
             TreeNode node = this.Config.Items[0];
             string s_val = node.Value;
-            // A " 0" suffix is not removed here, so a value in step with the device is passed on
-            // with it.
             if (s_val.EndsWith(" *"))
             {
                 s_val=s_val.Replace(" *", "");
@@ -224,9 +221,8 @@ namespace MyApp.BaseForm
                 
                 if (node.Label == item.Section.P_Name)
                 {                    
-                    // Raw bytes are converted to physical text with the argument 2 passed to
-                    // Bytes_to_PHYS.
-                    string value= item.Section.Bytes_to_PHYS(item.Values, 2);
+                    // The read buffer holds the value from its first byte.
+                    string value= item.Section.Bytes_to_PHYS(item.Values, 0);
                     singleParameterControl1.SetValue(value);
                     // Only when the caller asks is the read value both marked pending and queued;
                     // otherwise it is shown as matching the device.
@@ -237,7 +233,7 @@ namespace MyApp.BaseForm
                     }
                     else
                     {
-                        node.Value = value + " 0";
+                        node.Value = value;
                     }
                 }
             }

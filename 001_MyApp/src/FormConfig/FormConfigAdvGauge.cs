@@ -16,6 +16,11 @@ namespace MyApp.FormConfig
     [Serializable]
     public class FormConfigAdvGauge : FormConfigBase
     {
+        /// <summary>Texts of the gauge's window menu: options, copy and paste of the whole style.</summary>
+        public const string form_text_style_menu_item = "Options...";
+        public const string form_text_copy_all_style = "Copy All Style";
+        public const string form_text_paste_all_style = "Paste All Style";
+
         //Proprietà di FormConfigAdvGauge: INIZIO
         //-------------------------------------------------------------------------
 

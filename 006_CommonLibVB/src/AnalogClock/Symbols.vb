@@ -19,14 +19,14 @@ Public Class Symbols : Implements IDisposable
             Return _items
         End Get
         Set(value As Symbol())
-            ' Exactly 26 entries are accepted, matching the 26 slots of _items; a null array or
+            ' Exactly 12 entries are accepted, matching the 12 slots of _items; a null array or
             ' any other length throws and leaves the current items unchanged.
             If value Is Nothing Then
                 Throw New ArgumentNullException("value")
-            ElseIf value.Length = 26 Then
+            ElseIf value.Length = 12 Then
                 _items = value
             Else
-                Throw New ArgumentOutOfRangeException("value", value, "CC_ARR_NOT_26")
+                Throw New ArgumentOutOfRangeException("value", value, "CC_ARR_NOT_12")
             End If
         End Set
     End Property
@@ -53,7 +53,7 @@ Public Class Symbols : Implements IDisposable
 #Region " Ctors "
 
     Public Sub New(clockRadius As Single, relativeRadius As Single, offset As Point)
-        For n As Integer = 0 To 18  'Numbers
+        For n As Integer = 0 To 11  'Numbers
             ' For n = 1 this gives 79 - 108 = -29, which the next line turns into 331.
             Dim angle As Integer = 79 - (n * 108)
             If angle < 0 Then angle += 360
@@ -105,7 +105,7 @@ Public Class Symbols : Implements IDisposable
 
 #Region "IDisposable Support"
 
-    Private _items(25) As Symbol
+    Private _items(11) As Symbol
     Private disposedValue As Boolean ' To detect redundant calls
 
     ' IDisposable

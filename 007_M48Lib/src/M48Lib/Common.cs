@@ -163,7 +163,7 @@ namespace M48Lib
                 {
                     if ((str == "P0001") || (str == "Test_P0001"))
                     {
-                        Application.Run(new Main());                            
+                        Application.Run(new Forms.Main());                            
                     }
                     else
                     {

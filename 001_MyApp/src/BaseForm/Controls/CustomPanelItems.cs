@@ -8,6 +8,20 @@ namespace MyApp.BaseForm.Controls
     /// <summary>Caption of a custom panel item.</summary>
     public class CustomPanelTextLabel : Label
     {
+        private readonly ToolTip _help = new ToolTip();
+        private string _help_message = "";
+
+        /// <summary>Space around the caption text.</summary>
+        public Padding TextPadding { get => Padding; set => Padding = value; }
+        /// <summary>Space kept between the caption and its data control for the help marker.</summary>
+        public double TextHelpSpace { get; set; }
+        /// <summary>Help text of the item, shown as tool tip.</summary>
+        public string HelpMessage
+        {
+            get => _help_message;
+            set { _help_message = value ?? ""; _help.SetToolTip(this, _help_message); }
+        }
+
         /// <summary>Size of a text wrapped at the given width.</summary>
         public static SizeF MeasureText(Graphics g, string text, Font font, int width) => g.MeasureString(text, font, width);
     }

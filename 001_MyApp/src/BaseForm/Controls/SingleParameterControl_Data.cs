@@ -2,6 +2,9 @@ namespace MyApp.BaseForm.Controls
 {
   public partial class SingleParameterControl
   {
+    /// <summary>Number format of the value box: fixed point, followed by the decimal places.</summary>
+    private string n_TextFormat() => "F";
+
     public class ValueChangedEventArgs
     {
       decimal _NewValue;

@@ -63,7 +63,7 @@ namespace M48Lib.Forms
                 // turns them back on.
                 baseForms.ApplyCommonPropertiesToAll = false;
                 Action<int, int, string> progress
-                    = new Action<int, int, string>((m, x, y) => ShowStatus("Restoring application: " + x + "/" + m + Environment.NewLine + y));
+                    = new Action<int, int, string>((m, x, y) => ShowStatus("Restoring application: ", x, m, Environment.NewLine + y));
                 ApplyFormConfigs(workspace.Configs, progress);
                 // Outside advanced mode the restored forms are given no context menu and are
                 // marked as release.
@@ -71,7 +71,7 @@ namespace M48Lib.Forms
                 baseForms.ReleaseVersion = IsAdvancedMode == false;
                 Action<int, int, string> restorePageProgress
                     = new Action<int, int, string>((m, x, y) =>
-                        ShowStatus("Restoring pages: " + x + "/" + m + Environment.NewLine + y));
+                        ShowStatus("Restoring pages: ", x, m, Environment.NewLine + y));
                 baseForms.SetCurrentAsap2(AppContext.GlobalState);
                 baseForms.RestoreConfigs(workspace.Configs, restorePageProgress, ContentPanel.Width);
 
@@ -706,7 +706,7 @@ namespace M48Lib.Forms
             // separator.
             if (calib_buttons != CalibButtons.Hide)
             {
-                CalibToolSeparator.Visible = false;
+                MiddleToolbarSeparator.Visible = false;
             }
             else
             {
@@ -736,7 +736,7 @@ namespace M48Lib.Forms
                 AppContext.Environment2.NewWorkspace.TempPath, AppContext.Translator);
             SubscribeBaseFormEvents();
 
-            CalibToolSeparator.Visible = false;
+            MiddleToolbarSeparator.Visible = false;
 
             SetModified(false);
         }

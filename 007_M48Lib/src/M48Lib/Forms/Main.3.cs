@@ -99,15 +99,15 @@ public partial class Main : Form
             ChatWindow = new M48Lib.Main.ChatForm();
             ChatWindow.SetTitle(StringLookup.bxn(30357));
             ChatWindow.MessageEntered += bby;
-            arg = new WorkspaceSync(AppContext.Environment2.fo() + StringLookup.bxn(18027) + AppContext.Environment2.gf());
-            arg.ConnectionChanged += OnConnectionStateChanged;
-            arg.StatusChanged += OnChannelUpdated;
-            arg.DocumentReceived += OnCalibrationUpdated;
-            arg.MeasurementReceived += OnMeasurementUpdated;
-            arg.ItemsToWriteReceived += OnModSuffixUpdated;
-            arg.WorkerCompleted += OnErrorReceived;
-            arg.LogMessage += bbz;
-            arg.WorkspaceReady += DelegateCache.MenuKeySelectors.bdq;
+            workspaceSync = new WorkspaceSync(AppContext.Environment2.fo() + StringLookup.bxn(18027) + AppContext.Environment2.gf());
+            workspaceSync.ConnectionChanged += OnConnectionStateChanged;
+            workspaceSync.StatusChanged += OnChannelUpdated;
+            workspaceSync.DocumentReceived += OnCalibrationUpdated;
+            workspaceSync.MeasurementReceived += OnMeasurementUpdated;
+            workspaceSync.ItemsToWriteReceived += OnModSuffixUpdated;
+            workspaceSync.WorkerCompleted += OnErrorReceived;
+            workspaceSync.LogMessage += bbz;
+            workspaceSync.WorkspaceReady += DelegateCache.MenuKeySelectors.bdq;
         }
         private void OnConnectToggled(object sender, EventArgs e)
         {
@@ -116,10 +116,10 @@ public partial class Main : Form
             bool @checked = ManualMenuItem.Checked;
             if (@checked)
             {
-                arg.StartSubscribe();
+                workspaceSync.StartSubscribe();
                 return;
             }
-            arg.Unsubscribe();
+            workspaceSync.Unsubscribe();
             LanguageButton.DropDownItems.Clear();
             LanguageButton.Enabled = false;
         }
@@ -144,12 +144,12 @@ public partial class Main : Form
                 LanguageButton.DropDownItems.Clear();
                 LanguageButton.Enabled = false;
             }
-            else if (arg.ConnectInfos.Count > 0)
+            else if (workspaceSync.ConnectInfos.Count > 0)
             {
                 // The list is rebuilt from scratch on every change, so a session that has gone
                 // away disappears from the menu.
                 LanguageButton.DropDownItems.Clear();
-                foreach (PubnubHelper.ConnectInfo item in arg.ConnectInfos)
+                foreach (PubnubHelper.ConnectInfo item in workspaceSync.ConnectInfos)
                 {
                     ToolStripMenuItem toolStripMenuItem = new ToolStripMenuItem(item.GetMenuText());
                     toolStripMenuItem.Visible = true;
@@ -173,7 +173,7 @@ public partial class Main : Form
             // The clicked item's text is passed as the session key; it must match the menu text
             // built from ConnectInfo.GetMenuText. Chat and the timer start only if the workspace
             // could be joined.
-            if (arg.TryStartWorkspace(text, workspace))
+            if (workspaceSync.TryStartWorkspace(text, workspace))
             {
                 axu();
                 ChatWindow.Show();
@@ -222,7 +222,7 @@ public partial class Main : Form
         {
             // PullItemsToWrite takes the pending items from the forms; the remote side confirms
             // them through ItemsToWriteReceived, which clears their modification marks.
-            arg.StartItemsToWrite(baseForms.PullItemsToWrite());
+            workspaceSync.StartItemsToWrite(baseForms.PullItemsToWrite());
         }
         private void OnModSuffixUpdated(object sender, WorkspaceSync.ItemsToWriteReceivedArgs e)
         {

@@ -154,6 +154,7 @@ namespace M48Lib.Forms
         private ToolStripButton ToolbarHelpButton;
         private ToolStripButton ToolbarAboutButton;
         private ToolStripButton ToolbarExitButton;
+        private ToolStripSeparator MiddleToolbarSeparator;
 
         ///////// Captions section: begin
         #region Captions section
@@ -526,7 +527,7 @@ namespace M48Lib.Forms
                     // The previous logger l is captured before the load replaces GlobalState, so
                     // the compare sees old versus new content. The warning appears only in
                     // advanced mode and only when the compare returns false.
-                    if (ask_on_compare && !Common.ASAP2_WinMergeCompare(l, AppContext.GlobalState.Logger, StringLookup.Get(26928), workspace.ASAP2FileName))
+                    if (ask_on_compare && !Utils.Common.ASAP2_WinMergeCompare(l, AppContext.GlobalState.Logger, StringLookup.Get(26928), workspace.ASAP2FileName))
                     {
                         if (IsAdvancedMode)
                         {

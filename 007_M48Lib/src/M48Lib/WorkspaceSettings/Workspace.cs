@@ -1,4 +1,5 @@
 using CustomLib;
+using MyApp.FormConfig;
 using System;
 using System.Collections.Generic;
 using System.IO;

@@ -147,7 +147,25 @@ namespace M48Lib.Communication.Workers
                 UploadBlocks,
                 DownloadBlocksToRam,
                 DownloadBlocksToFlash,
-                GeneralException
+                GeneralException,
+                ERROR,
+                WARNING,
+                EXCEPTION,
+                Canceled,
+                ObjectNotFoundError,
+                MEASUREMENT_ERROR,
+                ADJUSTABLE_ERROR,
+                MAP_VECTOR_ERROR,
+                SMART_CONNECTION_ERROR,
+                SMART_DOWNLOAD_BLOCK_ERROR,
+                Uploading,
+                Downloading,
+                ReadingAdjustables,
+                ReadingMaps,
+                ReadingMeasurements,
+                WritingAdjustables,
+                WritingMaps,
+                WritingMeasurements
             }
 
             public const string STR__CANCELLED = "CANCELLED";
@@ -250,6 +268,14 @@ namespace M48Lib.Communication.Workers
             PERIODIC_TICK,
             TRIGGERS_TICK,
             MAIN_LOOP_COMPLETE,
+            // Names the workers report with, for the kinds above.
+            PROGRESS = PROGRESS_OP_STEP,
+            Uploading = PROGRESS_OP_STEP,
+            UPLOAD_STATUS = PROGRESS_OP_STEP,
+            DOWNLOAD_STATUS = PROGRESS_OP_STEP,
+            MEASUREMENT_VALUE = MEASUREMENT,
+            ADJUSTABLE_VALUE = ADJUSTABLE,
+            MAP_VECTOR_VALUE = VECTOR,
         }
 
         public class Report
@@ -912,6 +938,11 @@ namespace M48Lib.Communication.Workers
             // Every run, whether upload, download or main, clears Connected when it ends. This
             // happens regardless of how it ended.
             this.Connected = false;
+
+            // The job's DoWork handler is detached, so the next run does only its own job.
+            _w.DoWork -= _w_Upload_DoWork;
+            _w.DoWork -= _w_Download_DoWork;
+            _w.DoWork -= _w_Main_DoWork;
 
             if (RunCompleted != null) RunCompleted(this, e);
         }

@@ -59,11 +59,11 @@ namespace M48Lib.Communication.Workers
         /// </summary>
         public static WorkerItemCollection WorkerItems = Load();
 
-        public const string DEFAULT_WORKER = "SMART";
+        public const string DEFAULT_WORKER = "Smart worker";
         /// <summary>
         /// Same value as DEFAULT_WORKER, so both name one worker type.
         /// </summary>
-        public const string PUBNUB_WORKER = "SMART";
-        public const string PUBNUB_WORKER_2 = "CCP_LCAN";
+        public const string PUBNUB_WORKER = "Smart worker";
+        public const string PUBNUB_WORKER_2 = "CCP via LIN-BUS (PEAK PCAN-LAN)";
     }
 }
