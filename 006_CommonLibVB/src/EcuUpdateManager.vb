@@ -314,7 +314,7 @@ Public Class EcuUpdateManager
 
             nr.Cells(SoftwareSectionColumns.Rev).Value = 0
 
-            nr.Cells(SoftwareSectionColumns.ResetEEflag).Value = ""
+            nr.Cells(SoftwareSectionColumns.ResetEEflag).Value = 0
 
             ' This is the import time in UTC, not the timestamp of the file.
             nr.Cells(SoftwareSectionColumns.DateTime).Value = Date.UtcNow.ToString(CommonLib.UtcDateTimeFormat)

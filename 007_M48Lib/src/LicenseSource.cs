@@ -127,7 +127,8 @@ internal class LicenseSource
             FormsFolder = Path.GetDirectoryName(source.EntryAssemblyLocation);
         }
 
-        internal string cdk { get { return FormsFolder; } }
+        /// <summary>Number of workspace pages.</summary>
+        internal int cdk { get { return source.Settings.PanelResources; } }
         /// <summary>The licence mode.</summary>
         internal int cdm { get { return source.Validator.Mode; } }
         /// <summary>Editing features are offered only under a licence mode.</summary>

@@ -51,9 +51,9 @@ Public Class ConfigManager_Base
 
         Private Function IsUnsigned(ByVal temp As String) As Boolean
             Select Case temp.ToUpper()
-                Case "S8Bit", "S16Bit", "S32Bit"
+                Case "S8BIT", "S16BIT", "S32BIT"
                     Return False
-                Case "U8Bit", "U16Bit", "U32Bit"
+                Case "U8BIT", "U16BIT", "U32BIT"
                     Return True
                 Case Else
                     If temp.StartsWith("U") Then
@@ -65,16 +65,16 @@ Public Class ConfigManager_Base
         End Function
         Private Function CalcSize(ByVal temp As String) As Byte
             Select Case temp.ToUpper()
-                Case "S8Bit", "U8Bit"
+                Case "S8BIT", "U8BIT"
                     Return 1
-                Case "S16Bit", "U16Bit"
+                Case "S16BIT", "U16BIT"
                     Return 2
-                Case "S32Bit", "U32Bit"
+                Case "S32BIT", "U32BIT"
                     Return 4
                 Case Else
-                    If temp.EndsWith("Bit") Then
+                    If temp.EndsWith("BIT") Then
                         Return 1
-                    ElseIf temp.EndsWith("Byte") Then
+                    ElseIf temp.EndsWith("BYTE") Then
                         Return 4
                     Else
                         Return 0
@@ -99,7 +99,7 @@ Public Class ConfigManager_Base
             End If
             Dim temp As String = parts(0).Trim.ToUpper
 
-            If temp.StartsWith("Bit") Then
+            If temp.StartsWith("BIT") Then
                 Me.Size = 1
                 Me.Signed = False
                 Dim bit_len As Integer = Val(temp.Remove(0, 3))
@@ -734,9 +734,9 @@ Public Class ConfigManager_Base
             Dim ris As Integer
             Dim spl() As String = Utils.XmlSplit(Me(ConfigManager_Base.FieldsSectionSetup.Option2))
             For Each s As String In spl
-                If s.Trim.ToUpper.StartsWith("iniettori ") Then
+                If s.Trim.ToUpper.StartsWith("INIETTORI ") Then
                     'Ho trovato l' opzione che mi serve
-                    ris = Val(s.Trim.ToUpper.Replace("iniettori ", ""))
+                    ris = Val(s.Trim.ToUpper.Replace("INIETTORI ", ""))
                     Exit For
                 End If
             Next
@@ -750,7 +750,7 @@ Public Class ConfigManager_Base
             Dim i As Integer
             For i = 0 To spl.Length - 1
                 Select Case spl(i).Trim.ToUpper
-                    Case "Calib_mgm_disable"
+                    Case "CALIB_MGM_DISABLE"
                         'Ho trovato l' opzione che mi serve
                         ris = True
                         Exit For
@@ -766,7 +766,7 @@ Public Class ConfigManager_Base
             Dim i As Integer
             For i = 0 To spl.Length - 1
                 Select Case spl(i).Trim.ToUpper
-                    Case "trac_data_message"
+                    Case "TRAC_DATA_MESSAGE"
                         'Ho trovato l' opzione che mi serve
                         ris = True
                         Exit For
@@ -782,7 +782,7 @@ Public Class ConfigManager_Base
             Dim i As Integer
             For i = 0 To spl.Length - 1
                 Select Case spl(i).Trim.ToUpper
-                    Case "first_param_read_disable"
+                    Case "FIRST_PARAM_READ_DISABLE"
                         'Ho trovato l' opzione che mi serve
                         ris = True
                         Exit For
@@ -798,7 +798,7 @@ Public Class ConfigManager_Base
             Dim i As Integer
             For i = 0 To spl.Length - 1
                 Select Case spl(i).Trim.ToUpper
-                    Case "full_param_info"
+                    Case "FULL_PARAM_INFO"
                         'Ho trovato l' opzione che mi serve
                         ris = True
                         Exit For
@@ -1090,8 +1090,8 @@ Public Class ConfigManager_Base
         Select Case s
             Case Section.SETUP
                 Me._ds.Tables(sn).Rows.Add()
-                Dim list() As String = System.Enum.GetNames(GetType(FieldsSectionFixedPanel))
-                For i As Integer = 0 To list.Length - 1
+                Dim list() As String = System.Enum.GetNames(GetType(FieldsSectionSetup))
+                For i As Integer = 0 To SectionSetup_Default.Length - 1
                     Dim nome_field As String = list(i)
                     Me._ds.Tables(sn).Columns.Add(nome_field, GetType(System.String))
                     Me._ds.Tables(sn).Rows(0).Item(nome_field) = SectionSetup_Default(i)

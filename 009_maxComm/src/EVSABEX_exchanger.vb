@@ -350,6 +350,7 @@ Public Class EVSABEX_exchanger
         Me.socketUdp = New UdpClient()
         Me.socketUdp.Connect(p_host, p_port)
         Me.gcmder.SetUdpClient(Me.socketUdp)
+        Return True
 
     End Function
 

@@ -6,7 +6,7 @@ Public Class LC02_message_received
     Public local_buffer(90) As Byte
     Public local_buffer_len As UInt16 = 0
     Public start_offset As UInt16 = 0
-    Public read_time(1) As Byte
+    Public read_time(3) As Byte
 
     Public rx_buffer(225) As Byte
     Public rx_index As UInt16 = 0

@@ -1,14 +1,85 @@
+Imports CommonLibVB
+
 Public Class FormsTests
+    Private Shared Function Find(Of T As Control)(ByVal c As Control, ByVal name As String) As T
+        Return CType(c.Controls.Find(name, True).Single(), T)
+    End Function
+
     <Fact>
-    Public Sub Probe()
-        Dim errs As New List(Of String)
-        For Each t In New Type() {GetType(CommonLibVB.DialogBoxInfoLink), GetType(CommonLibVB.FormSelection), GetType(CommonLibVB.MemeDialogForm), GetType(CommonLibVB.TermForm), GetType(CommonLibVB.TextBrowseFile), GetType(CommonLibVB.ZedGraphParams), GetType(CommonLibVB.HorizontalTabbedPanel), GetType(CommonLibVB.VerticalTabbedPanel), GetType(CommonLibVB.AddressForm), GetType(CommonLibVB.DialogBoxMemory), GetType(CommonLibVB.EcuUpdateManagerForm), GetType(CommonLibVB.EditTextForm), GetType(CommonLibVB.RecentlyUsedForm), GetType(CommonLibVB.MaxTabbedPanelHoriz), GetType(CommonLibVB.MaxTabbedPanelVert), GetType(CommonLibVB.AnalogClock.Clock), GetType(CommonLibVB.PanelMap), GetType(CommonLibVB.CheckBoxPlus)}
-            Try
-                Activator.CreateInstance(t)
-            Catch ex As Exception
-                errs.Add(t.Name & ": " & If(ex.InnerException, ex).GetType().Name & " " & If(ex.InnerException, ex).Message)
-            End Try
+    Public Sub FormsAndControlsLoadTheirResources()
+        For Each make As Func(Of IDisposable) In New Func(Of IDisposable)() {
+                Function() New TermForm(), Function() New TextBrowseFile(), Function() New ZedGraphParams(),
+                Function() New HorizontalTabbedPanel(), Function() New VerticalTabbedPanel(), Function() New ZedGraphViewer(""),
+                Function() New FormSelection(New List(Of String) From {"a", "b"}), Function() New CheckBoxPlus()}
+            make().Dispose()
         Next
-        Assert.True(errs.Count = 0, String.Join(vbLf, errs))
+        Using m As New MemeDialogForm(MemeDialogForm.MemeType.COOL, False, "wait")
+            Assert.NotNull(CType(Member(m, "MemePicture"), PictureBox).Image)
+        End Using
+        Using clock As New AnalogClock.Clock() With {.Size = New Size(120, 120)}
+            Using bmp As New Bitmap(120, 120)
+                clock.DrawToBitmap(bmp, New Rectangle(0, 0, 120, 120))
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SmallDialogsReportTheChoice()
+        Using f As New AddressForm("127.0.0.1", 5000)
+            f.Show()
+            Find(Of Button)(f, "btnOk").PerformClick()
+            Assert.Equal(DialogResult.OK, f.DialogResult)
+            Assert.Equal(5000, f.CurrentPort)
+        End Using
+        Using f As New AddressForm()
+            Assert.Equal("127.0.0.1", Find(Of TextBox)(f, "textBoxAddress").Text)
+        End Using
+        Using d As New DialogBoxMemory("Overwrite?")
+            d.Show()
+            Find(Of Button)(d, "YesToAll_Button").PerformClick()
+            Assert.Equal(DialogBoxMemory.Result.YesToAll, d.DialogResult)
+        End Using
+        Using d As New DialogBoxInfoLink("Update", "Get it here", 7, 4, "http://127.0.0.1/")
+            Dim link As LinkLabel = Member(d, "LabelLink")
+            Assert.Equal("http://127.0.0.1/", link.Links.Cast(Of LinkLabel.Link)().Single().LinkData)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PanelMapShadesTilesByValueAndReloads()
+        Dim file As String = Path.Combine(NewDir(), "map.bin")
+        Using f As New Form With {.Size = New Size(400, 300)}
+            Dim map As New PanelMap() With {.Dock = DockStyle.Fill}
+            f.Controls.Add(map)
+            map.AddItem("low", 10)
+            map.AddItem("high", 100)
+            Dim colors = map.Controls.Cast(Of Control)().Select(Function(c) c.BackColor.ToArgb()).Distinct().ToArray()
+            Assert.Equal(2, colors.Length)
+            Assert.DoesNotContain(Color.White.ToArgb(), colors)
+            Dim err As String = Nothing
+            Assert.True(map.Save(file, err))
+            map.RemoveItem(0)
+            Assert.True(map.Load(file, err))
+            Assert.Equal(2, map.Items.Count)
+            Assert.False(map.Load(file & ".none", err))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SerialPortsThatCannotOpenAreSkipped()
+        ' Mono opens no pseudo-terminal as a serial port (the DTR ioctl fails) and never raises
+        ' DataReceived, so on this machine only the paths that skip a port can be shown.
+        Dim names As List(Of String) = New SerialPortNameSelector().PortNames()
+        Assert.All(names, Sub(n)
+                              Using p As New IO.Ports.SerialPort(n)
+                                  p.Open()
+                              End Using
+                          End Sub)
+        Using sp As New SerialPortEx(False)
+            sp.PortName = Path.Combine(NewDir(), "none")
+            sp.Open()
+            Assert.False(sp.IsOpen)
+            sp.Close()
+        End Using
     End Sub
 End Class

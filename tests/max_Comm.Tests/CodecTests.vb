@@ -24,7 +24,7 @@ Public Class CodecTests
     Public Sub EepromDumpIsSplitIntoDescribedBlocks()
         Dim desc As String = Path.GetTempFileName()
         File.WriteAllText(desc, "/begin" & vbLf & "5" & vbLf & "A 0 2 U16" & vbLf & "B 2 1 U8" & vbLf & "/begin" & vbLf & "6" & vbLf & "C 0 4 U32" & vbLf)
-        Dim dump(&H100) As Byte
+        Dim dump(&H1FF) As Byte
         ' block 5: ID, Len, header checksum, Last = FFFF (valid), data checksum, then 3 data bytes
         Dim blk() As Byte = {5, 0, 3, 0, 0, 0, &HFF, &HFF, 0, 0, &H34, &H12, &H7F}
         blk.CopyTo(dump, &HE2)

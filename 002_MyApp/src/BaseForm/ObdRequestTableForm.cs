@@ -145,7 +145,7 @@ namespace MyApp.BaseForm
 			// A click with nothing bound is ignored. Each click queues one more write entry and
 			// does not replace the earlier one.
 			if ((Config.Items.Count() != 0) && (_base_map != null))
-				MapVectorsToWrite.Add(MapVectorToWrite.BuildWriteItem(_base_map.C, _obd.GetByteArray()));
+				MapVectorsToWrite.Add(MapVectorToWrite.BuildItem(_base_map.C, _obd.GetByteArray()));
 		}
 
 		private void _obd_ButtonCancelClicked(object sender, System.EventArgs e)
@@ -215,7 +215,7 @@ namespace MyApp.BaseForm
 				if (_base_map.C.Name == calibration_item.Name)
 				{
 					_obd.Update(calibration_item.PhysValues);
-					MapVectorsToWrite.Add(MapVectorToWrite.BuildWriteItem(_base_map.C, _obd.GetByteArray()));
+					MapVectorsToWrite.Add(MapVectorToWrite.BuildItem(_base_map.C, _obd.GetByteArray()));
 				}
 			}
 		}
@@ -224,7 +224,7 @@ namespace MyApp.BaseForm
 		{
 			MapVectorToWriteCollection ret = new MapVectorToWriteCollection();
 
-			if (_base_map != null) ret.Add(MapVectorToWrite.BuildWriteItem(_base_map.C, _obd.GetByteArray()));			
+			if (_base_map != null) ret.Add(MapVectorToWrite.BuildItem(_base_map.C, _obd.GetByteArray()));			
 
 			return ret;
 		}
@@ -262,7 +262,7 @@ namespace MyApp.BaseForm
 
 					// Only when add_to_write_list is set does a read value also get queued for
 					// writing back.
-					if (add_to_write_list) MapVectorsToWrite.Add(MapVectorToWrite.BuildWriteItem(_base_map.C, _obd.GetByteArray()));
+					if (add_to_write_list) MapVectorsToWrite.Add(MapVectorToWrite.BuildItem(_base_map.C, _obd.GetByteArray()));
 				}
 			}
 		}

@@ -311,7 +311,7 @@ namespace M48Lib.Controls
         /// <summary>
         /// Sets button status from fast check.
         /// </summary>
-        public void SetButtonsStatus(Document doc, string item_name, string phys)
+        public void SetButtonsStatus(MyApp.Actions.Document doc, string item_name, string phys)
         {
             if (doc.ActionItems == null)
                 return;

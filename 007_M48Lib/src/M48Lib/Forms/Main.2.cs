@@ -624,7 +624,7 @@ namespace M48Lib.Forms
             Show();
             // The start-minimized option is honoured only when the command line parsed without
             // errors.
-            if (CommandLine.Error == CommandLineError.None && CommandLine.StartMinimized)
+            if (CommandLine.Error == CommandLineParams.ErrorType.OK && CommandLine.StartMinimized)
             {
                 WindowState = FormWindowState.Minimized;
             }

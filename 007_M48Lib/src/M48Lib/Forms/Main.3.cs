@@ -107,7 +107,7 @@ public partial class Main : Form
             workspaceSync.ItemsToWriteReceived += OnModSuffixUpdated;
             workspaceSync.WorkerCompleted += OnErrorReceived;
             workspaceSync.LogMessage += bbz;
-            workspaceSync.WorkspaceReady += DelegateCache.MenuKeySelectors.bdq;
+            workspaceSync.WorkspaceReady += OnWorkspaceReady;
         }
         private void OnConnectToggled(object sender, EventArgs e)
         {
@@ -187,7 +187,7 @@ public partial class Main : Form
                 Invoke(new Action(() => OnChannelUpdated(sender, e)));
                 return;
             }
-            axx((bk)1, e.StatusText);
+            axx(Connects.ReportType.AdminLog, e.StatusText);
         }
         /// <summary>
         /// Applies a full calibration document from the remote side, which replaces local state;
@@ -201,7 +201,7 @@ public partial class Main : Form
                 Invoke(new Action(() => OnCalibrationUpdated(sender, e)));
                 return;
             }
-            baq(e.Document.CalibrationItems, false, true);
+            ApplyCalibrationItems(e.Document.CalibrationItems, false, true);
             baseForms.ClearAdjustablesToWrite();
             baseForms.ClearMapVectorsToWrite();
             baseForms.UpdateConnectedStatus(true);

@@ -34,7 +34,7 @@ namespace M48Lib.Forms
 
         private ContextMenuStrip PageContextMenu;
         private BaseFormCollection baseForms;
-        private Workspace workspace;
+        internal Workspace workspace;
         private MyApp.Actions.Document ActionDocument;
         private Dictionary<string, string> Translations;
         private MyApp.Calibration2.Document CalibrationDocument;

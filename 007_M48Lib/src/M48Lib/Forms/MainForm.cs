@@ -33,7 +33,7 @@ namespace M48Lib.Forms
             WorkspaceFileName = "";
             CommandLine = new CommandLineParams();
             RecentFiles = new List<string>();
-            autoConnect = AutoConnect.ALWAYS;
+            autoConnect = AutoConnect.On;
             PendingFiles = new List<string>();
             LastMouseLocation = new Point(0, 0);
             ExpandedNodes = new List<string>();
@@ -88,7 +88,7 @@ namespace M48Lib.Forms
             InitializePubnub();
             string[] args = Environment.GetCommandLineArgs();
             CommandLine = new CommandLineParams(args);
-            azx(false);
+            SetModified(false);
         }
 
         protected override void OnHandleCreated(EventArgs e)
@@ -561,7 +561,7 @@ namespace M48Lib.Forms
                     UploadMap(memoryMap);
                     break;
                 case CommandLineParams.ServiceType.CONNECT:
-                    axt(this, new EventArgs());
+                    OnConnectClick(this, new EventArgs());
                     break;
                 default:
                     break;

@@ -35,7 +35,7 @@ namespace M48Lib.Utils
             // silently and returns only the entries read up to that point, possibly none.
             try
             {
-                using (ZipFile zip = ZipFile.Read(b))
+                using (ZipFile zip = ZipFile.Read(new MemoryStream(b)))
                 {
                     // An empty password leaves the archive's own settings untouched, so only
                     // unencrypted entries can be read then.

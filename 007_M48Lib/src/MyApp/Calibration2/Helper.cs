@@ -5,7 +5,7 @@ using MyApp.Utils;
 using System;
 using System.Windows.Forms;
 using System.IO;
-using CommonLibVB.Dialog;
+using static CommonLibVB.Dialog;
 using System.Diagnostics;
 
 namespace MyApp.Calibration2

@@ -104,7 +104,7 @@ namespace MyApp.BaseForm
             f.Location = f.Config.GetFormLocation();
             f.Size = f.Config.GetFormSize();
             f.Loading = false;
-            f.SetTranslator(_translator);
+            if (_translator != null) f.SetTranslator(_translator);
             if (ReleaseVersion) f.CreateReleaseVersion();
             if (DisableContextMenu) f.DisableContextMenu();
             Attach(f);
@@ -145,8 +145,13 @@ namespace MyApp.BaseForm
                 var ch = _current_asap2?.Get_AdjustableObject(nodes[0].Label);
                 type = ch == null || ch.Is_Type_VALUE || ch.Is_Type_ASCII ? CompHelper.StandardType.Parameter : CompHelper.StandardType.MapNumeric;
             }
-            var f = CreateBaseForm(CompHelper.CompItems.Find(type), container_width, location);
-            foreach (var node in nodes) f.AddNode(node);
+            // The form is built bound to the first node, as a restored one; the others are added to it.
+            IFormConfig config = CompHelper.CompItems.CreateFormConfigInstance(type, NewId(), SelectedPageKey, container_width);
+            config.SetConfigLocation(location);
+            config.Items.Add(nodes[0]);
+            var f = AddForm(config, container_width);
+            foreach (var node in nodes.Skip(1)) f.AddNode(node);
+            f.ModifyAspect();
             return f;
         }
 

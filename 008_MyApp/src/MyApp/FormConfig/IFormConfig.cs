@@ -19,6 +19,7 @@ namespace MyApp.FormConfig
     public interface IFormConfigPageKey
     {
         bool PageKeyIsIn(string selected_page_key);
+        string PageKeyGetLower();
     }
 
     /// <summary>The settings of a form: identity, pages, ASAP2 items, place and aspect.</summary>

@@ -276,6 +276,19 @@ namespace M48Lib.Communication.Workers
             MEASUREMENT_VALUE = MEASUREMENT,
             ADJUSTABLE_VALUE = ADJUSTABLE,
             MAP_VECTOR_VALUE = VECTOR,
+            RTE_MEASUREMENT = MEASUREMENT,
+            PROGRESS_MEASUREMENT = MEASUREMENT,
+            MeasurementRead = MEASUREMENT,
+            ADJUSTABLE_READ = ADJUSTABLE,
+            PROGRESS_ADJUSTABLE = ADJUSTABLE,
+            AdjustableRead = ADJUSTABLE,
+            MAP_READ = VECTOR,
+            PROGRESS_MAP = VECTOR,
+            MapVectorRead = VECTOR,
+            CONNECTION_STATUS = ECU_VERSION_READ,
+            CCP_STATION_ID = ECU_VERSION_READ,
+            Connect = ECU_VERSION_READ,
+            SMART_INFO = ECU_VERSION_READ,
         }
 
         public class Report
