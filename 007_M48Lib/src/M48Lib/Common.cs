@@ -4,6 +4,7 @@ using System.Windows.Forms;
 using System.Security.Cryptography;
 using System.Diagnostics;
 using M48Lib.Forms;
+using M48Lib.Forms.Connects;
 using M48Lib.Properties;
 using System.Reflection;
 using System.IO;

@@ -68,6 +68,8 @@ namespace M48Lib.Properties
 
 		internal static Bitmap BitmapResource7 => (Bitmap)ResourceManagerInstance.GetObject("pbTargetDialogOff", resourceCulture);
 
+		internal static string last_calibration_filename => ResourceManagerInstance.GetString("last_calibration_filename", resourceCulture);
+
 		internal static Bitmap BitmapResource8 => (Bitmap)ResourceManagerInstance.GetObject("pbInitialValuesOff", resourceCulture);
 
 		internal Resources()

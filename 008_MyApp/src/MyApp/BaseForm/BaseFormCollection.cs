@@ -101,6 +101,8 @@ namespace MyApp.BaseForm
             f.TempFolder = TempPath;
             f.RestoreInProgress = true;
             f.Loading = true;
+            // A new config has no size yet: the form's default size is taken into it.
+            if (((FormConfigBase)f.Config).Size.IsEmpty) f.Config.SetConfigSize(f.GetDefaultSize());
             f.Location = f.Config.GetFormLocation();
             f.Size = f.Config.GetFormSize();
             f.Loading = false;

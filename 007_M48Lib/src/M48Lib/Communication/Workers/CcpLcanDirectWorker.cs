@@ -13,6 +13,7 @@ namespace M48Lib.Communication.Workers
     using CommonLib.Memory;
     using Data;
     using Drivers;
+    using static Drivers.LcanDriver;
     using AppContext = global::AppContext;
     using MyApp;
     using ASAP2Lib;
