@@ -194,6 +194,8 @@ namespace ASAP2Lib
             public string Label { get; set; } = "";
             /// <summary>The translated label when there is one, else the label.</summary>
             public string LabelText { get { return string.IsNullOrEmpty(Translation) ? Label : Translation; } }
+            /// <summary>The caption of an item: LabelText and, when there is one, the unit, as "Speed [km/h]".</summary>
+            public string TranslationWithUnit() { return string.IsNullOrWhiteSpace(Unit) ? LabelText : LabelText + " [" + Unit + "]"; }
             public string Value { get; set; } = "";
             public string IntValue { get; set; } = "";
             public string HexValue { get; set; } = "";

@@ -16,7 +16,7 @@ internal class LicenseSource
     private readonly FileVersionInfo version;
     private readonly ReleaseInfo release;
 
-    internal LicenseValidator Validator;
+    private LicenseValidator validator;
     internal ReportItem fa;
     internal string IniFile;
     internal readonly ProgramInfo ProgInfo;
@@ -29,7 +29,12 @@ internal class LicenseSource
         release = info;
         ProgInfo = new ProgramInfo(Path.Combine(Path.GetTempPath(), fo()));
         CurrentSettings = new ProgramSettings(this);
-        Validator = new LicenseValidator(LicensePath, this);
+    }
+
+    /// <summary>The licence is read when it is first asked for, and again after the splash.</summary>
+    internal LicenseValidator Validator
+    {
+        get { return validator ?? (validator = new LicenseValidator(LicensePath, this)); }
     }
 
     internal string LicensePath
@@ -69,10 +74,9 @@ internal class LicenseSource
     /// <summary>The registration page.</summary>
     internal string fl() { return release.HomePageUrl; }
 
-    /// <summary>The licence is read again once the splash (and its update check) is over.</summary>
     internal void EndFromSplashScreen()
     {
-        Validator = new LicenseValidator(LicensePath, this);
+        validator = new LicenseValidator(LicensePath, this);
     }
 
     /// <summary>Installs a licence file the user picks, if the validator accepts it.</summary>
@@ -86,7 +90,7 @@ internal class LicenseSource
             return false;
         }
         File.Copy(dialog.FileName, LicensePath, true);
-        Validator = new LicenseValidator(LicensePath, this);
+        validator = new LicenseValidator(LicensePath, this);
         return true;
     }
 

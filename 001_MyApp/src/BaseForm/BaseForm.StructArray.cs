@@ -371,10 +371,9 @@ namespace MyApp.BaseForm
 
         private void structArrayControl_CheckboxCellChanged(object sender, StructArrayControl.CheckboxCellChangedEventArgs e)
         {
-            int rowIndex = e.GridRowIndex;
-            int colIndex = e.GridColIndex;
-            // Unlike the edit-request event, these indices are used on the matrices without
-            // subtracting one.
+            // Grid indices count the header row and column, as in GridCellModRequested.
+            int rowIndex = e.GridRowIndex - 1;
+            int colIndex = e.GridColIndex - 1;
             T_MEASUREMENT m = m_measurements_matrix[rowIndex, colIndex];
             T_CHARACTERISTIC c = m_characteristics_matrix[rowIndex, colIndex];
             if (m != null)

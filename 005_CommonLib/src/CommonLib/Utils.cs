@@ -335,11 +335,11 @@ namespace CommonLib {
                         // matches the requested flavour.
                         foreach (string c in clients) {
                             if (majorVersion == 4 && minorVersion == 0) {
-                                if (client == true && c == "Client") {
+                                if (client == true && string.Equals(c, "Client", StringComparison.OrdinalIgnoreCase)) {
                                     // The Install value is cast straight to int, so a value of
                                     // another type throws.
                                     return (int)Registry.GetValue("HKEY_LOCAL_MACHINE\\SOFTWARE\\Microsoft\\NET Framework Setup\\NDP\\v4\\Client", "Install", null) == 1;
-                                } else if (client == false && c == "Full") {
+                                } else if (client == false && string.Equals(c, "Full", StringComparison.OrdinalIgnoreCase)) {
                                     return (int)Registry.GetValue("HKEY_LOCAL_MACHINE\\SOFTWARE\\Microsoft\\NET Framework Setup\\NDP\\v4\\Full", "Install", null) == 1;
                                 }
                             } else if (majorVersion == 4 && minorVersion == 5) {

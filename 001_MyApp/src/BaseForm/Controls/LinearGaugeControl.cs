@@ -425,8 +425,8 @@ namespace MyApp.BaseForm.Controls
         public void SetMinValue()
         {
             // This resets the displayed value to the minimum, which puts the arrow at the bottom
-            // of the scale.
-            strValue = minValue.ToString(strFormat);
+            // of the scale. The value text is read back as a number when painting.
+            strValue = minValue.ToString(System.Globalization.CultureInfo.InvariantCulture);
 
             Invalidate();
         }

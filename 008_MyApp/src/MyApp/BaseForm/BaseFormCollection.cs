@@ -105,7 +105,6 @@ namespace MyApp.BaseForm
             if (((FormConfigBase)f.Config).Size.IsEmpty) f.Config.SetConfigSize(f.GetDefaultSize());
             f.Location = f.Config.GetFormLocation();
             f.Size = f.Config.GetFormSize();
-            f.Loading = false;
             if (_translator != null) f.SetTranslator(_translator);
             if (ReleaseVersion) f.CreateReleaseVersion();
             if (DisableContextMenu) f.DisableContextMenu();
@@ -117,6 +116,8 @@ namespace MyApp.BaseForm
                 _container.Add(f);
                 f.SetLocation(f.Config.GetFormLocation());
             }
+            // Placing the form is not an edit of its config.
+            f.Loading = false;
             f.RestoreInProgress = false;
             RebuildItemDict();
             BaseFormCreated?.Invoke(this, new FormCreatedEventArgs(f));

@@ -1,0 +1,91 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Runtime.Serialization;
+using System.Windows.Forms;
+using ASAP2Lib;
+using M48Lib;
+using M48Lib.Forms;
+using MyApp.BaseForm;
+using MyApp.FormConfig;
+using Xunit;
+
+// The launcher, the licence and the main window of 007, as the program joins them.
+public class M48LibTests
+{
+    internal const string A2L = "ASAP2_VERSION 1 61\n/begin PROJECT P \"\"\n /begin MODULE M \"\"\n" +
+        "  /begin COMPU_METHOD CM \"\" LINEAR \"%6.1\" \"degC\"\n   COEFFS_LINEAR 0.5 -40\n  /end COMPU_METHOD\n" +
+        "  /begin RECORD_LAYOUT RL\n   FNC_VALUES 1 UWORD COLUMN_DIR DIRECT\n  /end RECORD_LAYOUT\n" +
+        "  /begin MEASUREMENT EngineTemp \"\" UWORD CM 0 0 -40 150\n   ECU_ADDRESS 0x1000\n  /end MEASUREMENT\n" +
+        "  /begin CHARACTERISTIC TempLimit \"\" VALUE 0x2000 RL 0 CM -40 150\n  /end CHARACTERISTIC\n /end MODULE\n/end PROJECT\n";
+
+    static LicenseSource NewSource()
+    {
+        string exe = typeof(M48Lib.Common).Assembly.Location;
+        return new LicenseSource(FileVersionInfo.GetVersionInfo(exe), new ReleaseInfo { ProductId = "P0001", ProductName = "M48Test", Release = "1", LicenseMode = "level3required" });
+    }
+
+    /// <summary>
+    /// Tests begin behind the licence, where the launcher's splash-less start leaves it: a
+    /// validator in mode 3 (its constructor, which reads the licence, is not run).
+    /// </summary>
+    internal static void BehindLicence()
+    {
+        if (AppContext.Environment2 != null) return;
+        AppContext.Environment2 = NewSource();
+        LicenseValidator v = (LicenseValidator)FormatterServices.GetUninitializedObject(typeof(LicenseValidator));
+        v.Mode = 3;
+        typeof(LicenseSource).GetField("validator", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(AppContext.Environment2, v);
+    }
+
+    internal static object Call(object o, string method, params object[] args)
+    {
+        return o.GetType().GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Public).Invoke(o, args);
+    }
+
+    internal static T Field<T>(object o, string name)
+    {
+        return (T)o.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);
+    }
+
+    /// <summary>The main window after the part of its Load that follows the .NET version check.</summary>
+    internal static Main OpenMain()
+    {
+        BehindLicence();
+        Main main = new Main();
+        Call(main, "PopulateDropDownMenu");
+        Call(main, "BuildWorkspacePanels");
+        Call(main, "BuildContextMenu");
+        main.CreateControl();
+        return main;
+    }
+
+    internal static string WriteWorkspace(string worker_type)
+    {
+        MyApp.Workspace ws = new MyApp.Workspace(true) { ASAP2Text = A2L, MainModuleName = "M", WorkerType = worker_type };
+        FormConfigData data = new FormConfigData(1, "KEY1", 800);
+        data.Items.Add(new ASAP2_SectionsForm.TreeNode("EngineTemp"));
+        ws.Configs.Add(data);
+        MyApp.FormConfig.FormConfigParameter parameter = new MyApp.FormConfig.FormConfigParameter(2, "KEY1", 800);
+        parameter.Items.Add(new ASAP2_SectionsForm.TreeNode("TempLimit"));
+        ws.Configs.Add(parameter);
+        string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + StringLookup.Get(17973));
+        Assert.True(MyApp.Workspace.Save(file, ws, true));
+        return file;
+    }
+
+    [Fact]
+    public void MainWindowOpensAWorkspaceAndShowsItsForms()
+    {
+        Main main = OpenMain();
+        Assert.True((bool)Call(main, "OpenWorkspace", WriteWorkspace("")));
+        Call(main, "OpenPage", "KEY1");
+        BaseFormCollection forms = Field<BaseFormCollection>(main, "baseForms");
+        Assert.Equal(2, forms.Count);
+        Assert.All(forms, f => Assert.True(f.Visible));
+        Assert.NotNull(AppContext.GlobalState.Get_MeasurementObject("EngineTemp"));
+        main.Dispose();
+    }
+}
