@@ -155,6 +155,21 @@ public class FormsTests : IDisposable
     }
 
     [Fact]
+    public void DataListInEditModeQueuesMeasurementWrite()
+    {
+        var f = Restore(Config("Data"));
+        // The window menu's "Use Edit Mode".
+        f.GetType().GetMethod("_menu_main__edit_mode_Click", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+            .Invoke(f, new object[] { new ToolStripMenuItem(), EventArgs.Empty });
+        var list = Find<BaseListControl>(f);
+        Assert.True(list.EditMode);
+        list.StartCellEdit((BrightIdeasSoftware.OLVListItem)list.Items[0], list.Columns.IndexOfKey(BaseListControl.PHYS_COL_NAME));
+        Find<NumericUpDown>(list).Value = 12;
+        list.FinishCellEdit(false);
+        Assert.Equal(new byte[] { 104, 0 }, A2.Get_MeasurementObject("EngineTemp").PHYS_to_Bytes(forms.PullMeasurementsToWrite().Single().PhysValue));
+    }
+
+    [Fact]
     public void SingleParameterAddButtonQueuesValue()
     {
         var f = Restore(Config("SingleParameter"));
@@ -263,7 +278,7 @@ public class FormsTests : IDisposable
         {
             t.Tick += (s, e) =>
             {
-                foreach (var box in Application.OpenForms.Cast<Form>().Where(x => x != host).ToList())
+                foreach (var box in Application.OpenForms.Cast<Form>().Where(x => x.GetType().Name == "MessageBoxForm").ToList())
                 {
                     shown.Add((string)box.GetType().GetField("msgbox_text", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)?.GetValue(box));
                     box.Close();

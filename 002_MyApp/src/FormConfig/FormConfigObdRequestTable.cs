@@ -8,11 +8,6 @@ namespace MyApp.FormConfig
         public FormConfigObdRequestTable() : base() { }
 
         public FormConfigObdRequestTable(int form_id, string page_key, int p_container_width)
-            : base(form_id, page_key, p_container_width)
-        {
-            Title = _DEFAULT_TITLE;
-        }
-
-        public override object Clone() => base.Clone();
+            : base(form_id, page_key, p_container_width) { }
     }
 }

@@ -58,24 +58,24 @@ namespace MyApp.BaseForm.Controls
         {
             double currentFactor = (double)490 / (double)640;
 
-            int usableWidth = this.Width - meter1.LeftMargin * 2;
-            int usableHeight = this.Height - meter1.TopMargin * 2;
+            int usableWidth = this.Width - uk.LeftMargin * 2;
+            int usableHeight = this.Height - uk.TopMargin * 2;
             // A usable height of zero makes this ratio infinite rather than throwing, so the
             // height-bound branch is taken.
             double gaugeFactor = (double)usableWidth / (double)usableHeight;
             if (currentFactor < gaugeFactor)
             {
-                meter1.Height = usableHeight;
-                meter1.Width = (int)(currentFactor * usableHeight);
-                meter1.Left = (usableWidth - meter1.Width) / 2;
-                meter1.Top = meter1.TopMargin;
+                uk.Height = usableHeight;
+                uk.Width = (int)(currentFactor * usableHeight);
+                uk.Left = (usableWidth - uk.Width) / 2;
+                uk.Top = uk.TopMargin;
             }
             else
             {
-                meter1.Width = usableWidth;
-                meter1.Height = (int)(usableWidth / currentFactor);
-                meter1.Left = meter1.LeftMargin;
-                meter1.Top = (usableHeight - meter1.Height) / 2;
+                uk.Width = usableWidth;
+                uk.Height = (int)(usableWidth / currentFactor);
+                uk.Left = uk.LeftMargin;
+                uk.Top = (usableHeight - uk.Height) / 2;
             }
         }
         /// <summary>
@@ -83,19 +83,19 @@ namespace MyApp.BaseForm.Controls
         /// </summary>
         public void Init(float min, float max, string format_string, string unit)
         {
-            meter1.Min = min;
-            meter1.Max = max;
-            meter1.FormatString = format_string;
-            meter1.Unit = unit;
-            meter1.Value = min;
+            uk.Min = min;
+            uk.Max = max;
+            uk.FormatString = format_string;
+            uk.Unit = unit;
+            uk.Value = min;
         }
         public void Init()
         {
-            meter1.Min = 0;
-            meter1.Max = 100;
-            meter1.FormatString = "{0:###.0}";
-            meter1.Unit = "";
-            meter1.Value = 0;
+            uk.Min = 0;
+            uk.Max = 100;
+            uk.FormatString = "{0:###.0}";
+            uk.Unit = "";
+            uk.Value = 0;
         }
         /// <summary>
         /// Parsing uses the current culture. Text that does not parse shows Min instead of keeping
@@ -106,14 +106,14 @@ namespace MyApp.BaseForm.Controls
             float data;
             if (!float.TryParse(v, out data))
             {
-                data = meter1.Min;
+                data = uk.Min;
             }
-            meter1.Value = data;
+            uk.Value = data;
         }
 
         public void SetMinValue()
         {
-            meter1.Value = meter1.Min;
+            uk.Value = uk.Min;
         }
 
         protected override void Dispose(bool disposing)
@@ -133,43 +133,43 @@ namespace MyApp.BaseForm.Controls
         /// </summary>
         private void InitializeComponent()
         {
-            this.meter1 = new AdvGaugeControl.MeterEx();
+            this.uk = new AdvGaugeControl.MeterEx();
             this.SuspendLayout();
             // 
-            // meter1
+            // uk
             // 
-            this.meter1.BackColor = System.Drawing.Color.HotPink;
-            this.meter1.EnableBackColorChanges = false;
-            this.meter1.EnableMaxValueArrow = false;
-            this.meter1.Font = new System.Drawing.Font("Tahoma", 20F);
-            this.meter1.HiThValue = 15F;
-            this.meter1.LeftMargin = 2;
-            this.meter1.Location = new System.Drawing.Point(2, 2);
-            this.meter1.LoThValue = 5F;
-            this.meter1.GaugeMargin = new CommonLib.PaddingF(7F);
-            this.meter1.Max = 100F;
-            this.meter1.MaxValue = 0F;
-            this.meter1.MaxValueArrowColor = System.Drawing.Color.Red;
-            this.meter1.MaxValueReturnDelay = 30;
-            this.meter1.Min = 0F;
-            this.meter1.Name = "meter1";
-            this.meter1.OverThBackColor = System.Drawing.Color.Red;
-            this.meter1.Size = new System.Drawing.Size(300, 300);
-            this.meter1.StartAngle = 225;
-            this.meter1.StopAngle = 315;
-            this.meter1.TabIndex = 0;
-            this.meter1.TopMargin = 2;
-            this.meter1.UnderThBackColor = System.Drawing.Color.Red;
-            this.meter1.Unit = "°F";
-            this.meter1.Value = 0F;
-            this.meter1.ValueColor = System.Drawing.Color.Black;
-            this.meter1.ValueFormat = null;
+            this.uk.BackColor = System.Drawing.Color.HotPink;
+            this.uk.EnableBackColorChanges = false;
+            this.uk.EnableMaxValueArrow = false;
+            this.uk.Font = new System.Drawing.Font("Tahoma", 20F);
+            this.uk.HiThValue = 15F;
+            this.uk.LeftMargin = 2;
+            this.uk.Location = new System.Drawing.Point(2, 2);
+            this.uk.LoThValue = 5F;
+            this.uk.GaugeMargin = new CommonLib.PaddingF(7F);
+            this.uk.Max = 100F;
+            this.uk.MaxValue = 0F;
+            this.uk.MaxValueArrowColor = System.Drawing.Color.Red;
+            this.uk.MaxValueReturnDelay = 30;
+            this.uk.Min = 0F;
+            this.uk.Name = "uk";
+            this.uk.OverThBackColor = System.Drawing.Color.Red;
+            this.uk.Size = new System.Drawing.Size(300, 300);
+            this.uk.StartAngle = 225;
+            this.uk.StopAngle = 315;
+            this.uk.TabIndex = 0;
+            this.uk.TopMargin = 2;
+            this.uk.UnderThBackColor = System.Drawing.Color.Red;
+            this.uk.Unit = "°F";
+            this.uk.Value = 0F;
+            this.uk.ValueColor = System.Drawing.Color.Black;
+            this.uk.ValueFormat = null;
             // 
             // AdvGaugeControl
             // 
             this.AutoScaleDimensions = new System.Drawing.SizeF(6F, 13F);
             this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font;
-            this.Controls.Add(this.meter1);
+            this.Controls.Add(this.uk);
             this.Name = "FourCylDashBord";
             this.Size = new System.Drawing.Size(320, 300);
             this.ResumeLayout(false);
@@ -178,6 +178,6 @@ namespace MyApp.BaseForm.Controls
 
         #endregion
 
-        internal AdvGaugeControl.MeterEx meter1;
+        internal AdvGaugeControl.MeterEx uk;
     }
 }

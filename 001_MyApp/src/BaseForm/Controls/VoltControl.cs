@@ -44,7 +44,7 @@ namespace MyApp.BaseForm.Controls
         {
             InitializeComponent();
             // A margin change re-fits the meter just as a resize does.
-            this._Volt_Options.MarginChanged += uk_MarginChanged;
+            this.ur.MarginChanged += uk_MarginChanged;
         }
         void uk_MarginChanged(object sender, EventArgs e)
         {
@@ -62,24 +62,24 @@ namespace MyApp.BaseForm.Controls
         {
             double currentFactor = (double)640 / (double)490;
 
-            int usableWidth = this.Width - _Volt_Options.LeftMargin * 2;
-            int usableHeight = this.Height - _Volt_Options.TopMargin * 2;
+            int usableWidth = this.Width - ur.LeftMargin * 2;
+            int usableHeight = this.Height - ur.TopMargin * 2;
             // A usable height of zero makes this ratio infinite rather than throwing, so the
             // height-bound branch is taken.
             double gaugeFactor = (double)usableWidth / (double)usableHeight;
             if (currentFactor < gaugeFactor)
             {
-                _Volt_Options.Height = usableHeight;
-                _Volt_Options.Width = (int)(currentFactor * usableHeight);
-                _Volt_Options.Left = (usableWidth - _Volt_Options.Width) / 2;
-                _Volt_Options.Top = _Volt_Options.TopMargin;
+                ur.Height = usableHeight;
+                ur.Width = (int)(currentFactor * usableHeight);
+                ur.Left = (usableWidth - ur.Width) / 2;
+                ur.Top = ur.TopMargin;
             }
             else
             {
-                _Volt_Options.Width = usableWidth;
-                _Volt_Options.Height = (int)(usableWidth / currentFactor);
-                _Volt_Options.Left = _Volt_Options.LeftMargin;
-                _Volt_Options.Top = (usableHeight - _Volt_Options.Height) / 2;
+                ur.Width = usableWidth;
+                ur.Height = (int)(usableWidth / currentFactor);
+                ur.Left = ur.LeftMargin;
+                ur.Top = (usableHeight - ur.Height) / 2;
             }
         }
         /// <summary>
@@ -87,17 +87,17 @@ namespace MyApp.BaseForm.Controls
         /// </summary>
         public void Init(float min, float max, string unit)
         {
-            _Volt_Options.Min = min;
-            _Volt_Options.Max = max;
-            _Volt_Options.Unit = unit;
-            _Volt_Options.Value = min;
+            ur.Min = min;
+            ur.Max = max;
+            ur.Unit = unit;
+            ur.Value = min;
         }
         public void Init()
         {
-            _Volt_Options.Min = 0;
-            _Volt_Options.Max = 100;
-            _Volt_Options.Unit = "";
-            _Volt_Options.Value = 0;
+            ur.Min = 0;
+            ur.Max = 100;
+            ur.Unit = "";
+            ur.Value = 0;
         }
         /// <summary>
         /// Parsing uses the current culture. Text that does not parse shows Min instead of keeping
@@ -108,14 +108,14 @@ namespace MyApp.BaseForm.Controls
             float data;
             if (!float.TryParse(v, out data))
             {
-                data = _Volt_Options.Min;
+                data = ur.Min;
             }
-            _Volt_Options.Value = data;
+            ur.Value = data;
         }
 
         public void SetMinValue()
         {
-            _Volt_Options.Value = _Volt_Options.Min;
+            ur.Value = ur.Min;
         }
         /// <summary>
         /// The meter is re-fitted before the base raises SizeChanged, so handlers already see the
@@ -143,40 +143,40 @@ namespace MyApp.BaseForm.Controls
         /// </summary>
         private void InitializeComponent()
         {
-            this._Volt_Options = new VoltControl.MeterEx();
+            this.ur = new VoltControl.MeterEx();
             this.SuspendLayout();
             // 
-            // _Volt_Options
+            // ur
             // 
-            this._Volt_Options.ArrowAngleSpan = 5;
-            this._Volt_Options.BackColor = System.Drawing.Color.Transparent;
-            this._Volt_Options.OverThBackColor = System.Drawing.Color.Red;
-            this._Volt_Options.BorderWidth = 2;
-            this._Volt_Options.EnableBackColorChanges = false;
-            this._Volt_Options.Font = new System.Drawing.Font("Tahoma", 20F);
-            this._Volt_Options.ForeColor = System.Drawing.Color.Crimson;
-            this._Volt_Options.ValueFormat = null;
-            this._Volt_Options.Location = new System.Drawing.Point(263, 57);
-            this._Volt_Options.Max = 16F;
-            this._Volt_Options.Min = 8F;
-            this._Volt_Options.Name = "_Volt_Options";
-            this._Volt_Options.Size = new System.Drawing.Size(400, 300);
-            this._Volt_Options.StartAngle = 45;
-            this._Volt_Options.StopAngle = 314;
-            this._Volt_Options.MaxValue = 0F;
-            this._Volt_Options.EnableMaxValueArrow = false;
-            this._Volt_Options.MaxValueArrowColor = System.Drawing.Color.Red;
-            this._Volt_Options.TabIndex = 0;
-            this._Volt_Options.ValueColor = System.Drawing.Color.Black;
-            this._Volt_Options.Unit = "V";
-            this._Volt_Options.HiThValue = 0F;
-            this._Volt_Options.Value = 0F;
+            this.ur.ArrowAngleSpan = 5;
+            this.ur.BackColor = System.Drawing.Color.Transparent;
+            this.ur.OverThBackColor = System.Drawing.Color.Red;
+            this.ur.BorderWidth = 2;
+            this.ur.EnableBackColorChanges = false;
+            this.ur.Font = new System.Drawing.Font("Tahoma", 20F);
+            this.ur.ForeColor = System.Drawing.Color.Crimson;
+            this.ur.ValueFormat = null;
+            this.ur.Location = new System.Drawing.Point(263, 57);
+            this.ur.Max = 16F;
+            this.ur.Min = 8F;
+            this.ur.Name = "ur";
+            this.ur.Size = new System.Drawing.Size(400, 300);
+            this.ur.StartAngle = 45;
+            this.ur.StopAngle = 314;
+            this.ur.MaxValue = 0F;
+            this.ur.EnableMaxValueArrow = false;
+            this.ur.MaxValueArrowColor = System.Drawing.Color.Red;
+            this.ur.TabIndex = 0;
+            this.ur.ValueColor = System.Drawing.Color.Black;
+            this.ur.Unit = "V";
+            this.ur.HiThValue = 0F;
+            this.ur.Value = 0F;
             // 
             // VoltControl
             // 
             this.AutoScaleDimensions = new System.Drawing.SizeF(6F, 13F);
             this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font;
-            this.Controls.Add(this._Volt_Options);
+            this.Controls.Add(this.ur);
             this.Name = "Volt";
             this.Size = new System.Drawing.Size(423, 318);
             this.Load += new System.EventHandler(this.VoltControl_Load);
@@ -186,7 +186,7 @@ namespace MyApp.BaseForm.Controls
 
         #endregion
 
-        internal VoltControl.MeterEx _Volt_Options;
+        internal VoltControl.MeterEx ur;
 
     }
 }

@@ -1,0 +1,114 @@
+using System;
+using System.ComponentModel;
+using System.IO;
+using System.Linq;
+using System.Threading;
+using System.Windows.Forms;
+using ASAP2Lib;
+using CAN_LIB.Peak.Can.Basic;
+using M48Lib.Communication.Workers;
+using MyApp.BaseForm;
+using Xunit;
+
+// The ECU workers against their stand-ins, with the forms of a workspace as the program joins them.
+public class M48LibWorkerTests
+{
+    const string CcpSetting = "cro=0x600;dto=0x601;station=0x10;id=FW1";
+
+    /// <summary>The workspace of M48LibTests.WriteWorkspace, restored into forms as the main window does.</summary>
+    static BaseFormCollection Forms(MyApp.Workspace ws)
+    {
+        M48LibTests.BehindLicence();
+        SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
+        AppContext.GlobalState = new ASAP2(ws.ASAP2Text, ws.MainModuleName, ws.LeastSignificantByteFirst);
+        BaseFormCollection forms = new BaseFormCollection(AppContext.Environment2.fe.cdk, Path.GetTempPath(), null);
+        ws.Configs.RefreshNodes(new ASAP2_SectionsForm(AppContext.GlobalState, true).FindNode);
+        forms.SetCurrentAsap2(AppContext.GlobalState);
+        forms.RestoreConfigs(ws.Configs, null, 800);
+        return forms;
+    }
+
+    static MyApp.Workspace CcpWorkspace(string type)
+    {
+        MyApp.Workspace ws = MyApp.Workspace.OpenCx(M48LibTests.WriteWorkspace(type), true);
+        ws.CCP_CRO = 0x600; ws.CCP_DTO = 0x601; ws.CCP_StationId = 0x10; ws.ExpectedFirmwareVersion = "FW1";
+        ws.MemoryMaps.Add(new CommonLib.Memory.Map("RAM") { Ranges = new CommonLib.Memory.RangeCollection { new CommonLib.Memory.Range(0x1000, 0x100F) } });
+        return ws;
+    }
+
+    static void Pump(Func<bool> done, int ms = 20000)
+    {
+        DateTime end = DateTime.Now.AddMilliseconds(ms);
+        while (!done() && DateTime.Now < end) { Application.DoEvents(); Thread.Sleep(10); }
+        Assert.True(done());
+    }
+
+    static string Shown(BaseFormCollection forms, string name)
+    {
+        return forms.CollectMeasurementValueItems().Where(i => i.Name == name).Select(i => i.PhysValues[0]).FirstOrDefault();
+    }
+
+    [Theory]
+    [InlineData("ccp_pcan")]
+    [InlineData("CCP via LIN-BUS (PEAK PCAN-LAN)")]
+    public void CcpWorkersShowMeasurementsAndWriteParameters(string type)
+    {
+        using (CcpEcu ecu = CcpEcu.Start(CcpSetting))
+        {
+            ecu.Load(new byte[] { 0x00, 0xFA }, 0x1000); // 250 * 0.5 - 40 = 85 degC
+            MyApp.Workspace ws = CcpWorkspace(type);
+            BaseFormCollection forms = Forms(ws);
+            BaseWorker worker = WorkerHelper.WorkerItems.CreateInstance(type, ws, forms);
+            Assert.True(worker.RunMain());
+            Pump(() => (Shown(forms, "EngineTemp") ?? "").Contains("85"));
+
+            MyApp.Calibration2.CalibrationItemCollection items = new MyApp.Calibration2.CalibrationItemCollection();
+            items.Add(new MyApp.Calibration2.CalibrationItem("TempLimit", "90", "degC"));
+            forms.RestoreCalibration2Items(items, true);
+            Pump(() => ecu.Peek(0x2000) == 0x01 && ecu.Peek(0x2001) == 0x04); // (90 + 40) / 0.5 = 0x0104
+            worker.Cancel();
+            Pump(() => !worker.IsBusy());
+        }
+    }
+
+    [Fact]
+    public void CcpWorkerUploadsAndDownloadsAMemoryMap()
+    {
+        using (CcpEcu ecu = CcpEcu.Start(CcpSetting))
+        {
+            ecu.Load(Enumerable.Range(1, 16).Select(i => (byte)i).ToArray(), 0x1000);
+            MyApp.Workspace ws = CcpWorkspace("ccp_pcan");
+            BaseWorker worker = WorkerHelper.WorkerItems.CreateInstance("ccp_pcan", ws, Forms(ws));
+            RunWorkerCompletedEventArgs done = null;
+            worker.RunCompleted += (s, e) => done = e;
+            Assert.True(worker.RunUpload(new BaseWorker.UploadParams(ws.MemoryMaps[0])));
+            Pump(() => done != null);
+            BaseWorker.UploadResult up = (BaseWorker.UploadResult)done.Result;
+            Assert.False(up.CurrentWorkerResult.HasError, up.CurrentWorkerResult.ErrorString());
+            Assert.Equal(Enumerable.Range(1, 16).Select(i => (byte)i), up.Blocks.GetBytes(0x1000, 16));
+
+            string s19 = Path.GetTempFileName() + ".s19";
+            up.Blocks.SetBytes(0x1004, 2, new byte[] { 0xAB, 0xCD });
+            new CommonLib.BinaryConverterMotorolaS19(up.Blocks).Save(s19);
+            done = null;
+            Assert.True(worker.RunDownload(new BaseWorker.DownloadParams(M48Lib.Utils.Common.GetFileFormat(s19), ws.MemoryMaps[0]) { Tag = File.ReadAllText(s19) }));
+            Pump(() => done != null);
+            Assert.False(((BaseWorker.WorkerResult)done.Result).HasError);
+            Assert.Equal(0xAB, ecu.Peek(0x1004));
+            Assert.Equal(0x05, ecu.Peek(0x1003));
+        }
+    }
+
+    [Fact]
+    public void ConnectWithNoEcuEndsWithAnError()
+    {
+        MyApp.Workspace ws = CcpWorkspace("ccp_pcan");
+        BaseWorker worker = WorkerHelper.WorkerItems.CreateInstance("ccp_pcan", ws, Forms(ws));
+        RunWorkerCompletedEventArgs done = null;
+        worker.RunCompleted += (s, e) => done = e;
+        Assert.True(worker.RunMain());
+        Pump(() => done != null, 60000);
+        Assert.True(((BaseWorker.WorkerResult)done.Result).HasError);
+        Assert.False(worker.Connected);
+    }
+}
