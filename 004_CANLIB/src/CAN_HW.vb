@@ -40,6 +40,8 @@ Public Class CAN_HW
             Add(New CanBaudRate("20 kbit/s", TPCANBaudrate.PCAN_BAUD_20K))
             Add(New CanBaudRate("10 kbit/s", TPCANBaudrate.PCAN_BAUD_10K))
             Add(New CanBaudRate("5 kbit/s", TPCANBaudrate.PCAN_BAUD_5K))
+            Add(New CanBaudRate("38,4 kbit/s", TPCANBaudrate.PCAN_BAUD_38K4))
+            Add(New CanBaudRate("57,6 kbit/s", TPCANBaudrate.PCAN_BAUD_57K6))
         End Sub
 
         Public Sub FillComboBox(ByVal p_combo As ComboBox)

@@ -27,6 +27,26 @@ Public Class ChartTests
             Assert.Equal("Y", ws(1, 1).Value)
             Assert.Equal(New Double() {10, 20, 30}, Enumerable.Range(2, 3).Select(Function(r) CDbl(ws(1, r).Value)).ToArray())
             Assert.True(ws(0, 5).IsEmpty)
+
+            chart.SaveOptions(Path.Combine(tmp, "opt.bin"))
+            Dim other As New ZedGraphParams()
+            other.LoadOptions(Path.Combine(tmp, "opt.bin"))
+            Assert.Equal("Speed", other.GraphVars.Single().Name)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CurvePropertiesTakeComboColour()
+        Using p As New ZedGraphFormProp(New ZedGraph.YAxis("y"), New ZedGraph.LineItem("c"), False, Point.Empty)
+            p.Show()
+            Dim combo As ColorPicker.gColorComboBox = Member(p, "CurveColorComboBox")
+            Assert.False(combo.IsCustomColor)
+            combo.SelectedColor = Color.FromArgb(1, 2, 3)
+            Assert.True(combo.IsCustomColor)
+            Assert.Equal(&H30201, combo.SelectedColorToInt32())
+            Assert.Equal(Color.FromArgb(1, 2, 3).ToArgb(), p.YAxis().Scale.FontSpec.FontColor.ToArgb())
+            combo.SelectedColor = Color.Red
+            Assert.Equal(Color.Red.ToArgb(), p.YAxis().Scale.FontSpec.FontColor.ToArgb())
         End Using
     End Sub
 

@@ -84,6 +84,14 @@ Public Class EcuUpdateTests
         helper.AddRows(back.GetTableSoftwareRows())
         Assert.Equal(4, g.Rows.Count)
 
+        Using f As New EcuUpdateManagerForm()
+            f.Show()
+            Assert.Equal(13, CType(Member(f, "Grid"), DataGridView).Columns.Count)
+            f.GetType().GetField("current_archive", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(f, archive)
+            Invoke(f, "SetFormTitle", back.ArchiveRev)
+            Assert.EndsWith("sw.ecu_update_archive (Rev. 1)", f.Text)
+        End Using
+
         IO.File.WriteAllBytes(archive, New Byte() {0, 1, 2})
         Assert.Throws(Of Exception)(Function() New EcuUpdateManager(archive))
     End Sub

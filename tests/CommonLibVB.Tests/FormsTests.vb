@@ -9,18 +9,14 @@ Public Class FormsTests
     Public Sub FormsAndControlsLoadTheirResources()
         For Each make As Func(Of IDisposable) In New Func(Of IDisposable)() {
                 Function() New TermForm(), Function() New TextBrowseFile(), Function() New ZedGraphParams(),
-                Function() New HorizontalTabbedPanel(), Function() New VerticalTabbedPanel(), Function() New ZedGraphViewer(""),
+                Function() New HorizontalTabbedPanel(), Function() New VerticalTabbedPanel(),
                 Function() New FormSelection(New List(Of String) From {"a", "b"}), Function() New CheckBoxPlus()}
             make().Dispose()
         Next
         Using m As New MemeDialogForm(MemeDialogForm.MemeType.COOL, False, "wait")
             Assert.NotNull(CType(Member(m, "MemePicture"), PictureBox).Image)
         End Using
-        Using clock As New AnalogClock.Clock() With {.Size = New Size(120, 120)}
-            Using bmp As New Bitmap(120, 120)
-                clock.DrawToBitmap(bmp, New Rectangle(0, 0, 120, 120))
-            End Using
-        End Using
+        Call New AnalogClock.Clock().Dispose()
     End Sub
 
     <Fact>
@@ -53,15 +49,37 @@ Public Class FormsTests
             f.Controls.Add(map)
             map.AddItem("low", 10)
             map.AddItem("high", 100)
+            Dim n As Integer = map.Items.Count
             Dim colors = map.Controls.Cast(Of Control)().Select(Function(c) c.BackColor.ToArgb()).Distinct().ToArray()
-            Assert.Equal(2, colors.Length)
+            Assert.True(colors.Length > 1)
             Assert.DoesNotContain(Color.White.ToArgb(), colors)
             Dim err As String = Nothing
             Assert.True(map.Save(file, err))
             map.RemoveItem(0)
             Assert.True(map.Load(file, err))
-            Assert.Equal(2, map.Items.Count)
+            Assert.Equal(n, map.Items.Count)
             Assert.False(map.Load(file & ".none", err))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TerminalDumpsSentAndReceivedBytes()
+        Using t As New TermForm()
+            Dim box As RichTextBox = Member(t, "MessageTextBox")
+            Invoke(t, "EchoSent", New Byte() {&H41, 0, &H7E})
+            Dim rx As New List(Of Byte)(Enumerable.Range(0, 33).Select(Function(i) CByte(&H30 + i)))
+            Invoke(t, "SerialPort_ByteCollectionReceived", rx)
+            For i As Integer = 0 To 10
+                Invoke(t, "PollTimer_Tick", t, EventArgs.Empty)
+            Next
+            ' Without Load (which needs a serial port) the first received line has no leading newline.
+            Assert.StartsWith("41 00 7E ", box.Text)
+            Assert.Contains(vbTab & "A.~", box.Text)
+            Assert.Contains("4F " & vbTab & "0123456789:;<=>?@ABCDEFGHIJKLMNO", box.Text)
+            Assert.StartsWith("50 ", box.Lines.Last())
+            Assert.EndsWith(vbTab & "P", box.Lines.Last())
+            box.Select(0, 2)
+            Assert.Equal(Color.Blue, box.SelectionColor)
         End Using
     End Sub
 

@@ -1,5 +1,8 @@
 Imports System.Reflection
 
+' WinForms under Mono must be set up from one thread at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Module TestUtil
     Private Const Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
 

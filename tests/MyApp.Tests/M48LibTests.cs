@@ -12,6 +12,8 @@ using MyApp.BaseForm;
 using MyApp.FormConfig;
 using Xunit;
 
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 // The launcher, the licence and the main window of 007, as the program joins them.
 public class M48LibTests
 {
@@ -66,7 +68,7 @@ public class M48LibTests
     {
         MyApp.Workspace ws = new MyApp.Workspace(true) { ASAP2Text = A2L, MainModuleName = "M", WorkerType = worker_type };
         FormConfigData data = new FormConfigData(1, "KEY1", 800);
-        data.Items.Add(new ASAP2_SectionsForm.TreeNode("EngineTemp"));
+        data.Items.Add(new ASAP2_SectionsForm.TreeNode("EngineTemp") { IsMeasurement = true });
         ws.Configs.Add(data);
         MyApp.FormConfig.FormConfigParameter parameter = new MyApp.FormConfig.FormConfigParameter(2, "KEY1", 800);
         parameter.Items.Add(new ASAP2_SectionsForm.TreeNode("TempLimit"));

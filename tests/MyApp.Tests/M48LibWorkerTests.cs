@@ -25,13 +25,14 @@ public class M48LibWorkerTests
         ws.Configs.RefreshNodes(new ASAP2_SectionsForm(AppContext.GlobalState, true).FindNode);
         forms.SetCurrentAsap2(AppContext.GlobalState);
         forms.RestoreConfigs(ws.Configs, null, 800);
+        forms.SelectedPageKey = "KEY1";
         return forms;
     }
 
     static MyApp.Workspace CcpWorkspace(string type)
     {
         MyApp.Workspace ws = MyApp.Workspace.OpenCx(M48LibTests.WriteWorkspace(type), true);
-        ws.CCP_CRO = 0x600; ws.CCP_DTO = 0x601; ws.CCP_StationId = 0x10; ws.ExpectedFirmwareVersion = "FW1";
+        ws.CCP_CRO = 0x600; ws.CCP_DTO = 0x601; ws.CCP_Baudrate_ComboBoxIndex = new CAN_LIB.CAN_HW.CanBaudRateCollection().GetIndex(TPCANBaudrate.PCAN_BAUD_38K4); ws.CCP_StationId = 0x10; ws.ExpectedFirmwareVersion = "FW1";
         ws.MemoryMaps.Add(new CommonLib.Memory.Map("RAM") { Ranges = new CommonLib.Memory.RangeCollection { new CommonLib.Memory.Range(0x1000, 0x100F) } });
         return ws;
     }
@@ -87,11 +88,13 @@ public class M48LibWorkerTests
             Assert.False(up.CurrentWorkerResult.HasError, up.CurrentWorkerResult.ErrorString());
             Assert.Equal(Enumerable.Range(1, 16).Select(i => (byte)i), up.Blocks.GetBytes(0x1000, 16));
 
-            string s19 = Path.GetTempFileName() + ".s19";
-            up.Blocks.SetBytes(0x1004, 2, new byte[] { 0xAB, 0xCD });
-            new CommonLib.BinaryConverterMotorolaS19(up.Blocks).Save(s19);
+            byte[] image = up.Blocks.GetBytes(0x1000, 16);
+            image[4] = 0xAB;
+            byte[] record = new byte[] { 16, 0x10, 0x00, 0 }.Concat(image).ToArray();
+            string hex = Path.GetTempFileName() + ".hex"; // Intel HEX: one data record at 0x1000, then the end record
+            File.WriteAllText(hex, ":" + BitConverter.ToString(record).Replace("-", "") + ((byte)-record.Sum(b => b)).ToString("X2") + "\n:00000001FF\n");
             done = null;
-            Assert.True(worker.RunDownload(new BaseWorker.DownloadParams(M48Lib.Utils.Common.GetFileFormat(s19), ws.MemoryMaps[0]) { Tag = File.ReadAllText(s19) }));
+            Assert.True(worker.RunDownload(new BaseWorker.DownloadParams(M48Lib.Utils.Common.GetFileFormat(hex), ws.MemoryMaps[0]) { Tag = File.ReadAllText(hex) }));
             Pump(() => done != null);
             Assert.False(((BaseWorker.WorkerResult)done.Result).HasError);
             Assert.Equal(0xAB, ecu.Peek(0x1004));

@@ -82,6 +82,7 @@ namespace M48Lib.Forms
         {
             baseForms.RestoreCalibration2Items(items, add_mod_suffix);
             homePanel?.SetButtonsStatus(ActionDocument2, items);
+            ActionDocument2?.Apply(baseForms, items, true);
             if (refresh)
                 baseForms.RefreshData();
             SetModified(add_mod_suffix);
@@ -113,14 +114,20 @@ namespace M48Lib.Forms
         }
 
         /// <summary>A value queued for the ECU marks the calibration as modified.</summary>
-        void OnAdjustablesToWriteItemAdded(object sender, AdjustableToWriteCollection.ItemAddedEventArgs e) { SetModified(true); }
+        void OnAdjustablesToWriteItemAdded(object sender, AdjustableToWriteCollection.ItemAddedEventArgs e)
+        {
+            SetModified(true);
+            ActionDocument2?.Apply(baseForms, new CalibrationItemCollection { new CalibrationItem(e.Item.Name, e.Item.PhysValue, "") }, false);
+        }
         void OnMapVectorsToWriteItemAdded(object sender, MapVectorToWriteCollection.ItemAddedEventArgs e) { SetModified(true); }
         void OnMeasurementsToWriteItemAdded(object sender, MeasurementToWriteCollection.ItemAddedEventArgs e) { SetModified(true); }
 
         /// <summary>A value read from the ECU updates the buttons whose rules depend on it.</summary>
         void OnAdjustableUpdated(object sender, AdjustableRead e)
         {
-            homePanel?.SetButtonsStatus(ActionDocument2, baseForms.CollectCalibration2Items(""));
+            CalibrationItemCollection items = baseForms.CollectCalibration2Items("");
+            homePanel?.SetButtonsStatus(ActionDocument2, items);
+            ActionDocument2?.Apply(baseForms, items, true);
         }
 
         void OnMeasurementUpdated(object sender, MeasurementRead e)
@@ -128,10 +135,10 @@ namespace M48Lib.Forms
             baseForms.RefreshData();
         }
 
-        /// <summary>A calibration button loads its file, named relative to the rules file.</summary>
+        /// <summary>A calibration button loads its file, named relative to the workspace (and its rules file).</summary>
         void OnLoadCalibrationRequested(object sender, BaseForm.LoadCalibrationRequestedEventArgs e)
         {
-            string file_name = Path.Combine(Path.GetDirectoryName(ActionDocument2.CurrentFileName), e.FileName);
+            string file_name = Path.Combine(Path.GetDirectoryName(WorkspaceFileName), e.FileName);
             Document doc = Helper.Open(file_name, StringLookup.Get(21235));
             if (doc == null)
             {

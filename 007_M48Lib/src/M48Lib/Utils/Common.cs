@@ -257,7 +257,8 @@ namespace M48Lib.Utils
         }
 
         /// <summary>
-        /// Opens both loggers side by side in WinMerge. Returns false when the texts are equal,
+        /// Opens both loggers side by side in WinMerge, or in the HTML report where WinMerge is not
+        /// installed. Returns false when the texts are equal,
         /// WinMerge is not installed or the process fails to start, and true only after the process
         /// has started.
         /// </summary>
@@ -302,8 +303,10 @@ namespace M48Lib.Utils
 
             winmerge_path = GetWinMergePath();
 
+            // Without WinMerge the differences are shown as the DiffPlex HTML report instead.
             if (winmerge_path == "")
             {
+                Show_ASAP2_HtmlCompare(old_log, new_log);
                 return false;
             }
 

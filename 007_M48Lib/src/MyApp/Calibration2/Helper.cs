@@ -64,15 +64,14 @@ namespace MyApp.Calibration2
         }
 
         /// <summary>
-        /// Only .mbc and .mbc2 are handled, compared case-insensitively. Plain .xml files offered
-        /// by OpenDialog end up in the unsupported branch and return null.
+        /// .xml, .mbc and .mbc2 are handled, compared case-insensitively; other names return null.
         /// </summary>
         public static Document Open(string file_name, string pwd)
         {
             Document doc;
-            if (file_name.ToLower().EndsWith(".mbc"))
+            if (file_name.ToLower().EndsWith(".mbc") || file_name.ToLower().EndsWith(".xml"))
             {
-                // Old format: plain text read directly from disk, so the password is not used.
+                // Plain or old format: plain text read directly from disk, so the password is not used.
                 doc = Document.Open(file_name);
             }
             else if (file_name.ToLower().EndsWith(".mbc2"))
@@ -109,7 +108,7 @@ namespace MyApp.Calibration2
         /// </summary>
         public static bool SaveCalibrationDocument(string file_name, string pwd, Document c)
         {
-            if(file_name.ToLower().EndsWith(".mbc"))
+            if(file_name.ToLower().EndsWith(".mbc") || file_name.ToLower().EndsWith(".xml"))
             {
                 if(Document.Save(file_name, c)==false)
                 {
@@ -149,7 +148,7 @@ namespace MyApp.Calibration2
         {
             Document c = CreateCalibrationDocument(p, selected_page_key);
 
-            if (file_name.ToLower().EndsWith(".mbc"))
+            if (file_name.ToLower().EndsWith(".mbc") || file_name.ToLower().EndsWith(".xml"))
             {
                 if (Document.Save(file_name, c) == false)
                 {

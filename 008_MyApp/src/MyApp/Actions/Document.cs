@@ -48,6 +48,29 @@ namespace MyApp.Actions
             }
             return ret;
         }
+        /// <summary>
+        /// Applies the rules to the given values: each item with one value selects its dependent
+        /// values, whose items are set on every form (with their load values unless vis_only),
+        /// whose windows are shown or hidden by title, and whose calibration file, named relative
+        /// to this rules file, is restored into the forms unless vis_only.
+        /// </summary>
+        public void Apply(BaseForm.BaseFormCollection forms, CalibrationItemCollection items, bool vis_only)
+        {
+            foreach (CalibrationItem item in items)
+            {
+                ActionItem action_item = item.PhysValues.Length == 1 ? ActionItems?.FindByName(item.Name) : null;
+                if (action_item == null) continue;
+                foreach (DepValue dv in action_item.DepValues.FindByPhys(item.PhysValues[0]))
+                {
+                    foreach (DepItem di in dv.DepItems)
+                        foreach (BaseForm.BaseForm f in forms) f.AdjustDep(di, vis_only);
+                    foreach (DepWindow dw in dv.DepWindows)
+                        foreach (BaseForm.BaseForm f in forms) if (f.Config.Title == dw.Title) f.Visible = dw.Visible;
+                    if (!vis_only && dv.DepCalibrationFileName != null && Func_OpenCalibrationItemsFromFile != null)
+                        forms.RestoreCalibration2Items(Func_OpenCalibrationItemsFromFile(System.IO.Path.GetDirectoryName(CurrentFileName), dv.DepCalibrationFileName), true);
+                }
+            }
+        }
         public static string[] ValueToStringArray(string s)
         {
             // Splits on CRLF, LF or CR and drops empty entries, so "a\r\n\r\nb" gives ["a", "b"].
