@@ -174,8 +174,9 @@ Public Class CAN_HW
             ' selected.
             cbbChannel.SelectedIndex = cbbChannel.Items.Count - 1
         Catch ex As DllNotFoundException
-            ' A missing PCANBasic.dll leaves the channel list empty, so Connect fails.
             MsgBox("Unable to find the library: PCANBasic.dll !", MsgBoxStyle.Exclamation, "Error!")
+            ' A missing PCANBasic.dll ends the whole process here.
+            Environment.Exit(-1)
         End Try
     End Sub
 

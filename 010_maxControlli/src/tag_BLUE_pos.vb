@@ -13,7 +13,6 @@ Public Class tag_BLUE_pos
 
     Private INDEX() As Integer = {}
     Public IsParametro As Boolean = False
-    Private m_barra As Boolean = False
 
     Public Sub New()
         Dim CTRLS() As String = [Enum].GetNames(GetType(CTRL_ID))
@@ -27,18 +26,10 @@ Public Class tag_BLUE_pos
     ''' The cell belongs to the bar, not to a tab.
     ''' </summary>
     Public Sub SetBarra()
-        m_barra = True
         clear("id_tab")
     End Sub
 
     Public Sub SetTabIndex(ByVal id_tab As Integer)
-        m_barra = False
         add("id_tab", id_tab.ToString)
     End Sub
-
-    Public ReadOnly Property IsBarra() As Boolean
-        Get
-            Return m_barra
-        End Get
-    End Property
 End Class

@@ -134,11 +134,12 @@ namespace Drivers
             return 0;
         }
 
+        /// <summary>Reads length bytes at address; moved tells how far the transfer address went.</summary>
         public static int ShortUpload(byte length, byte extension, uint address, ref int moved, byte[] data)
         {
             if (ccp == null || length > USB_UPLOAD_BUFFER_SIZE || !ccp.SHORT_UP(length, address, lsb)) return Error;
             Array.Copy(ccp.ReceivedMsg.Message.DATA, 3, data, 0, length);
-            moved = length;
+            moved = 0; // SHORT_UP leaves the transfer address where it was
             return 0;
         }
 

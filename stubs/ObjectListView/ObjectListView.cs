@@ -73,8 +73,7 @@ namespace BrightIdeasSoftware
     /// <summary>Marks the cell being edited (kept; the stand-in draws the editor only).</summary>
     public class EditingCellBorderDecoration : IDecoration
     {
-        public EditingCellBorderDecoration(bool useLightbox) { UseLightbox = useLightbox; }
-        public bool UseLightbox { get; set; }
+        public EditingCellBorderDecoration(bool useLightbox) { }
     }
 
     public interface IDragSource
@@ -96,8 +95,7 @@ namespace BrightIdeasSoftware
 
     public class RearrangingDropSink : SimpleDropSink
     {
-        public RearrangingDropSink(bool acceptDropsFromOtherLists) { AcceptExternal = acceptDropsFromOtherLists; }
-        public bool AcceptExternal { get; set; }
+        public RearrangingDropSink(bool acceptDropsFromOtherLists) { }
     }
 
     /// <summary>The data of a drag started from a list: the dragged models and their list.</summary>
@@ -249,8 +247,6 @@ namespace BrightIdeasSoftware
             get { return DragSource != null; }
             set { DragSource = value ? new SimpleDragSource() : null; }
         }
-
-        public IEnumerable Objects { get { return objects; } }
 
         public IList SelectedObjects
         {

@@ -24,12 +24,10 @@ namespace PubnubApi
     public class PNStatus
     {
         public bool Error { get; set; }
-        public string ErrorText { get; set; }
     }
 
     public class PNPublishResult
     {
-        public long Timetoken { get; set; }
     }
 
     public class PNPresenceEventResult
@@ -140,12 +138,11 @@ namespace PubnubApi
             {
                 pn.Send("P", channel, json);
             }
-            catch (Exception ex)
+            catch (Exception)
             {
                 status.Error = true;
-                status.ErrorText = ex.Message;
             }
-            callback.Callback(new PNPublishResult { Timetoken = DateTime.UtcNow.Ticks }, status);
+            callback.Callback(new PNPublishResult(), status);
         }
     }
 

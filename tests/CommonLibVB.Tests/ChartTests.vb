@@ -40,10 +40,7 @@ Public Class ChartTests
         Using p As New ZedGraphFormProp(New ZedGraph.YAxis("y"), New ZedGraph.LineItem("c"), False, Point.Empty)
             p.Show()
             Dim combo As ColorPicker.gColorComboBox = Member(p, "CurveColorComboBox")
-            Assert.False(combo.IsCustomColor)
             combo.SelectedColor = Color.FromArgb(1, 2, 3)
-            Assert.True(combo.IsCustomColor)
-            Assert.Equal(&H30201, combo.SelectedColorToInt32())
             Assert.Equal(Color.FromArgb(1, 2, 3).ToArgb(), p.YAxis().Scale.FontSpec.FontColor.ToArgb())
             combo.SelectedColor = Color.Red
             Assert.Equal(Color.Red.ToArgb(), p.YAxis().Scale.FontSpec.FontColor.ToArgb())

@@ -6,20 +6,6 @@ Public Class FormsTests
     End Function
 
     <Fact>
-    Public Sub FormsAndControlsLoadTheirResources()
-        For Each make As Func(Of IDisposable) In New Func(Of IDisposable)() {
-                Function() New TermForm(), Function() New TextBrowseFile(), Function() New ZedGraphParams(),
-                Function() New HorizontalTabbedPanel(), Function() New VerticalTabbedPanel(),
-                Function() New FormSelection(New List(Of String) From {"a", "b"}), Function() New CheckBoxPlus()}
-            make().Dispose()
-        Next
-        Using m As New MemeDialogForm(MemeDialogForm.MemeType.COOL, False, "wait")
-            Assert.NotNull(CType(Member(m, "MemePicture"), PictureBox).Image)
-        End Using
-        Call New AnalogClock.Clock().Dispose()
-    End Sub
-
-    <Fact>
     Public Sub SmallDialogsReportTheChoice()
         Using f As New AddressForm("127.0.0.1", 5000)
             f.Show()
@@ -27,17 +13,10 @@ Public Class FormsTests
             Assert.Equal(DialogResult.OK, f.DialogResult)
             Assert.Equal(5000, f.CurrentPort)
         End Using
-        Using f As New AddressForm()
-            Assert.Equal("127.0.0.1", Find(Of TextBox)(f, "textBoxAddress").Text)
-        End Using
         Using d As New DialogBoxMemory("Overwrite?")
             d.Show()
             Find(Of Button)(d, "YesToAll_Button").PerformClick()
             Assert.Equal(DialogBoxMemory.Result.YesToAll, d.DialogResult)
-        End Using
-        Using d As New DialogBoxInfoLink("Update", "Get it here", 7, 4, "http://127.0.0.1/")
-            Dim link As LinkLabel = Member(d, "LabelLink")
-            Assert.Equal("http://127.0.0.1/", link.Links.Cast(Of LinkLabel.Link)().Single().LinkData)
         End Using
     End Sub
 

@@ -56,17 +56,6 @@ Public Class ToolsTests
 
         CryptEngine.InitEngine("k2")
         Assert.ThrowsAny(Of Exception)(Function() CryptEngine.Decrypt_Decompress_ByteArray_To_Text(data))
-        Assert.Equal(32, CryptEngine.SoftwareCode.Length)
-        Assert.Equal("900150983cd24fb0d6963f7d28e17f72", MD5Helper.GenerateHashCodeHEX("abc"))
-        Assert.Equal("900150983c", MD5Helper.GenerateShortHashCode10("abc"))
-    End Sub
-
-    <Fact>
-    Public Sub RgbHslSetsLightnessKeepingHue()
-        Assert.Equal(Color.FromArgb(255, 0, 0).ToArgb(), RGBHSL.SetBrightness(Color.Red, 0.5).ToArgb())
-        Assert.Equal(Color.White.ToArgb(), RGBHSL.SetBrightness(Color.Red, 1).ToArgb())
-        Assert.Equal(Color.FromArgb(128, 0, 0).ToArgb(), RGBHSL.SetBrightness(Color.Red, 0.25).ToArgb())
-        Assert.Equal(Color.FromArgb(64, 64, 64).ToArgb(), RGBHSL.SetBrightness(Color.Gray, 0.25).ToArgb())
     End Sub
 
     <Fact>

@@ -98,7 +98,7 @@ public class M48LibWorkerTests
             Pump(() => done != null);
             Assert.False(((BaseWorker.WorkerResult)done.Result).HasError);
             Assert.Equal(0xAB, ecu.Peek(0x1004));
-            Assert.Equal(0x05, ecu.Peek(0x1003));
+            Assert.Equal(0x04, ecu.Peek(0x1003));
         }
     }
 
@@ -113,5 +113,82 @@ public class M48LibWorkerTests
         Pump(() => done != null, 60000);
         Assert.True(((BaseWorker.WorkerResult)done.Result).HasError);
         Assert.False(worker.Connected);
+    }
+
+    /// <summary>Fills in and confirms the address dialog the socket worker asks with.</summary>
+    static void AnswerAddressDialog(string address, int port)
+    {
+        System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 100 };
+        timer.Tick += (s, e) =>
+        {
+            Form f = Application.OpenForms.OfType<CommonLibVB.AddressForm>().FirstOrDefault();
+            if (f == null) return;
+            timer.Stop();
+            f.Controls.Find("textBoxAddress", true)[0].Text = address;
+            f.Controls.Find("textBoxPort", true)[0].Text = port.ToString();
+            ((Button)f.Controls.Find("btnOk", true)[0]).PerformClick();
+        };
+        timer.Start();
+    }
+
+    [Fact]
+    public void SmartSocketWorkerShowsMeasurementsOfTheEvsabexEcu()
+    {
+        EvsabexEcu.EvsabexEcu ecu = new EvsabexEcu.EvsabexEcu(0, "FW1", 16);
+        try
+        {
+            ecu.Memory[0x1000] = 0x00; ecu.Memory[0x1001] = 0xFA;
+            MyApp.Workspace ws = CcpWorkspace("SmartEmbeddedSocket");
+            ws.FirmwareVersionMaxLength = 16; ws.MaxSerialReadErrors = 3;
+            ws.ReadBufferMaxLength = ws.ReadMultiBufferMaxLength = ws.WriteBufferMaxLength = 16;
+            BaseFormCollection forms = Forms(ws);
+            AnswerAddressDialog("127.0.0.1", ecu.Port);
+            BaseWorker worker = WorkerHelper.WorkerItems.CreateInstance("SmartEmbeddedSocket", ws, forms);
+            Assert.True(worker.RunMain());
+            Pump(() => (Shown(forms, "EngineTemp") ?? "").Contains("85"));
+            worker.Cancel();
+            Pump(() => !worker.IsBusy());
+        }
+        finally
+        {
+            ecu.Stop();
+        }
+    }
+
+    /// <summary>
+    /// Only the parameter form: with a measurement to read, max_Comm's MultiAddr (base address
+    /// masked through its number placeholder) makes ToMultiAddrs loop without end.
+    /// </summary>
+    [Fact]
+    public void ProcomWorkerReadsAndWritesParametersOfTheLc02Peer()
+    {
+        string pty = Path.Combine(Path.GetTempPath(), "lc02_" + Guid.NewGuid().ToString("N").Substring(0, 8));
+        System.Diagnostics.Process socat = System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("socat", "pty,raw,echo=0,link=" + pty + "a pty,raw,echo=0,link=" + pty + "b") { UseShellExecute = false });
+        try
+        {
+            Pump(() => File.Exists(pty + "a") && File.Exists(pty + "b"), 5000);
+            Lc02Peer.Lc02Peer peer = new Lc02Peer.Lc02Peer(pty + "b", "FW1");
+            peer.Memory[0x2000] = 0x00; peer.Memory[0x2001] = 0xFA;
+            new max_Comm.UserSettings(StringLookup.Get(13056)).Save_LastValidCom(pty + "a"); // the port the exchanger tries first
+            MyApp.Workspace ws = CcpWorkspace("Procom");
+            ws.MaxSerialReadErrors = 3;
+            ws.ReadBufferMaxLength = ws.ReadMultiBufferMaxLength = ws.WriteBufferMaxLength = 16;
+            ws.Configs.RemoveAt(0);
+            BaseFormCollection forms = Forms(ws);
+            BaseWorker worker = WorkerHelper.WorkerItems.CreateInstance("Procom", ws, forms);
+            Assert.True(worker.RunMain());
+            Pump(() => forms.CollectCalibration2Items("").Any(i => i.PhysValues[0].StartsWith("85")));
+            MyApp.Calibration2.CalibrationItemCollection items = new MyApp.Calibration2.CalibrationItemCollection();
+            items.Add(new MyApp.Calibration2.CalibrationItem("TempLimit", "90", "degC"));
+            forms.RestoreCalibration2Items(items, true);
+            Pump(() => peer.Memory[0x2000] == 0x01 && peer.Memory[0x2001] == 0x04);
+            worker.Cancel();
+            Pump(() => !worker.IsBusy());
+            peer.Close();
+        }
+        finally
+        {
+            socat.Kill();
+        }
     }
 }

@@ -1,23 +1,25 @@
 using System;
 using System.Linq;
 using System.Threading;
-using M48Lib.Communication.Data;
-using MyApp.MeasurementValue;
 using System.Windows.Forms;
-using Timer = System.Windows.Forms.Timer;
+using ASAP2Lib;
+using CAN_LIB.Peak.Can.Basic;
+using M48Lib.Communication.Data;
+using M48Lib.Communication.Workers;
 using M48Lib.Forms;
+using MyApp.FormConfig;
 using Xunit;
 
-// Remote calibration: the admin side (the main window's WorkspaceSync) and the station side
-// (PubnubMessenger, run by PubnubUserManager) meet through the PubnubApi stand-in, in one process.
+// Remote calibration: the admin side (WorkspaceSync, as the main window creates it) and the station
+// side (PubnubUserManager, as the connect window creates it, running CcpLcanDirectWorker against the
+// CCP ECU stand-in) meet through the PubnubApi stand-in, in one process.
 public class PubnubTests
 {
-    const string A2L = "ASAP2_VERSION 1 61\n/begin PROJECT P \"\"\n /begin MODULE M \"\"\n /end MODULE\n/end PROJECT\n";
-
-    static void WaitFor(Func<bool> done, int ms = 20000)
+    /// <summary>Waits on this thread, which runs the station's invokes and the admin's timer meanwhile.</summary>
+    static void Pump(Func<bool> done, int seconds = 15)
     {
-        DateTime end = DateTime.Now.AddMilliseconds(ms);
-        while (!done() && DateTime.Now < end) Thread.Sleep(20);
+        DateTime end = DateTime.Now.AddSeconds(seconds);
+        while (!done() && DateTime.Now < end) { Application.DoEvents(); Thread.Sleep(10); }
         Assert.True(done());
     }
 
@@ -26,111 +28,97 @@ public class PubnubTests
         WorkspaceSync admin = new WorkspaceSync("ADMIN");
         admin.StartSubscribe();
         start();
-        WaitFor(() => { publishConnectInfo(fw, 7); Thread.Sleep(100); return admin.ConnectInfos.Count == 1; });
-        if (AppContext.GlobalState == null) AppContext.GlobalState = new ASAP2Lib.ASAP2(A2L, "M", true, null, "");
+        Pump(() => { publishConnectInfo(fw, 7); Thread.Sleep(100); return admin.ConnectInfos.Count == 1; });
+        AppContext.GlobalState = new ASAP2(M48LibTests.A2L, "M", false, null, "");
         return admin;
     }
 
-    static WorkspaceSync StartAdmin(PubnubMessenger station, string fw)
+    static PubnubUserManager NewStation(M48Lib.Main.ChatForm chat)
     {
-        return StartAdmin(station.Connect, station.PublishConnectInfo, fw);
-    }
-
-    static T Field<T>(object o, string name)
-    {
-        return M48LibTests.Field<T>(o, name);
-    }
-
-    /// <summary>Waits on the main window's thread, which runs the window's invokes and timers meanwhile.</summary>
-    static void Pump(Func<bool> done)
-    {
-        DateTime end = DateTime.Now.AddSeconds(15);
-        while (!done() && DateTime.Now < end) { Application.DoEvents(); Thread.Sleep(10); }
-        Assert.True(done());
+        M48LibTests.BehindLicence();
+        IntPtr handle = chat.Handle; // the connect window's thread, where the station builds its worker
+        return new PubnubUserManager((type, status) => { }, chat);
     }
 
     [Fact]
-    public void TheAdminWindowAndAStationExchangeASession()
+    public void AdminAndStationRunASessionAgainstTheEcu()
     {
-        Main main = M48LibTests.OpenMain();
-        Assert.True((bool)M48LibTests.Call(main, "OpenWorkspace", M48LibTests.WriteWorkspace("")));
-        M48LibTests.Call(main, "OpenPage", "KEY1");
-        MyApp.BaseForm.BaseFormCollection forms = Field<MyApp.BaseForm.BaseFormCollection>(main, "baseForms");
-        MyApp.Workspace sent = Field<MyApp.Workspace>(main, "workspace");
-        PubnubMessenger station = new PubnubMessenger("PRG", "SW_SESSION");
-        station.Connect();
-        Field<ToolStripMenuItem>(main, "ManualMenuItem").PerformClick();
-        ToolStripItemCollection list = Field<ToolStripDropDownButton>(main, "LanguageButton").DropDownItems;
-        Pump(() => { station.PublishConnectInfo("FW1.02", 7); return list.Count == 1; });
-        Assert.Equal("00000007, cS : SW_SESSION, Fw : FW1.02", list[0].Text);
+        using (CcpEcu ecu = CcpEcu.Start("cro=0x6A0;dto=0x6A1;station=0x21;id=FW1.02"))
+        {
+            ecu.Load(new byte[] { 0x00, 0xFA }, 0x1000); // EngineTemp 85
+            ecu.Load(new byte[] { 0x00, 0xB4 }, 0x2000); // TempLimit 50
+            M48Lib.Main.ChatForm chat = new M48Lib.Main.ChatForm();
+            PubnubUserManager station = NewStation(chat);
+            WorkspaceSync admin = StartAdmin(station.Start, station.PublishConnectInfo, "FW1.02");
+            Assert.Equal("00000007, cS : " + AppContext.Environment2.gf() + ", Fw : FW1.02", admin.ConnectInfos[0].GetMenuText());
 
-        MyApp.Workspace received = null;
-        bool standby = false;
-        station.WorkspaceReceived += (s, e) => received = e.Workspace;
-        Field<WorkspaceSync>(main, "workspaceSync").StatusChanged += (s, e) => standby |= e.StatusText == Strings.PC_Sensor_Standby;
-        list[0].PerformClick();
-        Pump(() => received != null && standby);
-        Assert.Equal(sent.ASAP2Text, received.ASAP2Text);
-        Assert.Equal(sent.Configs.Count, received.Configs.Count);
-        Thread.Sleep(200); // the admin readies itself for the calibration just after that status
+            MyApp.Workspace ws = new MyApp.Workspace(true)
+            {
+                ASAP2Text = M48LibTests.A2L, MainModuleName = "M", WorkerType = "CCP via LIN-BUS (PEAK PCAN-LAN)", ExpectedFirmwareVersion = "FW1",
+                CCP_CRO = 0x6A0, CCP_DTO = 0x6A1, CCP_StationId = 0x21, CCP_Baudrate_ComboBoxIndex = 14
+            };
+            FormConfigData data = new FormConfigData(1, "KEY1", 800);
+            data.Items.Add(new ASAP2_SectionsForm.TreeNode("EngineTemp") { IsMeasurement = true });
+            ws.Configs.Add(data);
+            FormConfigParameter parameter = new FormConfigParameter(2, "KEY1", 800);
+            parameter.Items.Add(new ASAP2_SectionsForm.TreeNode("TempLimit"));
+            ws.Configs.Add(parameter);
+            admin.SetCurrentPageKey("KEY1");
+            MyApp.Calibration2.Document calibration = null;
+            MyApp.MeasurementValue.Document measured = null;
+            admin.DocumentReceived += (s, e) => calibration = e.Document;
+            admin.MeasurementReceived += (s, e) => measured = e.Measurement;
+            Assert.True(admin.TryStartWorkspace(admin.ConnectInfos[0].GetMenuText(), ws));
+            Pump(() => calibration != null && measured != null && measured.MeasurementValueItems.Any(i => i.HasPhysValues()));
+            Assert.Equal("50.0", calibration.CalibrationItems.Single(i => i.Name == "TempLimit").PhysValues[0].Trim());
+            Assert.Equal("85.0", measured.MeasurementValueItems.Single(i => i.Name == "EngineTemp").PhysValues[0].Trim());
 
-        bool connected = false;
-        station.CalibrationCompleted += (s, e) => connected = true;
-        MyApp.Calibration2.CalibrationItemCollection items = new MyApp.Calibration2.CalibrationItemCollection();
-        items.Add(new MyApp.Calibration2.CalibrationItem("TempLimit", "90.0", "degC"));
-        station.StartCalibration(new MyApp.Calibration2.Document(items));
-        Pump(() => connected && station.IsConnected && forms.CollectCalibration2Items("").Any(i => i.PhysValues[0] == "90.0"));
+            bool acknowledged = false;
+            admin.ItemsToWriteReceived += (s, e) => acknowledged = true;
+            AdjustableToWriteCollection adjustables = new AdjustableToWriteCollection();
+            adjustables.Add(new AdjustableToWrite("TempLimit", "95"));
+            admin.StartItemsToWrite(new ItemsToWrite(adjustables, new MapVectorToWriteCollection(), new MeasurementToWriteCollection()));
+            Pump(() => acknowledged && ecu.Peek(0x2000) == 0x01 && ecu.Peek(0x2001) == 0x0E);
 
-        MeasurementValueItemCollection values = new MeasurementValueItemCollection();
-        values.Add(new MeasurementValueItem("EngineTemp", "85.5", "degC"));
-        station.StartMeasurement(new MyApp.MeasurementValue.Document(values));
-        Pump(() => forms.CollectMeasurementValueItems().Any(i => i.Name == "EngineTemp" && i.PhysValues[0] == "85.5"));
+            string toAdmin = null;
+            admin.LogMessage += (s, e) => toAdmin = e.Text;
+            admin.SendAdminChat("hello station");
+            M48LibTests.Field<TextBox>(chat, "input").Text = "hello admin";
+            M48LibTests.Field<Button>(chat, "send").PerformClick();
+            Pump(() => toAdmin == "hello admin" && M48LibTests.Field<TextBox>(chat, "log").Text.Contains("hello station"));
 
-        ItemsToWrite toStation = null;
-        station.ItemsToWriteReceived += (s, e) => toStation = e.ItemsToWrite;
-        AdjustableToWriteCollection adjustables = new AdjustableToWriteCollection();
-        adjustables.Add(new AdjustableToWrite("TempLimit", "95"));
-        forms.SetAdjustablesToBePulledForWrite(adjustables);
-        Pump(() => toStation != null);
-        Assert.Equal("95", toStation.AdjustablesToWrite.Single().PhysValue);
+            WorkspaceSync.WorkerCompletedArgs done = null;
+            admin.WorkerCompleted += (s, e) => done = e;
+            M48LibTests.Field<BaseWorker>(station, "worker").Cancel();
+            Pump(() => done != null && !admin.IsBusy && !station.IsStarted());
+        }
+    }
 
-        string fromAdmin = null;
-        station.ChatReceived += (s, e) => fromAdmin = e.Text;
-        M48LibTests.Call(main, "bby", null, new M48Lib.Main.ChatForm.MessageEnteredEventArgs("hello station"));
-        station.SendChatMessage("hello admin");
-        Pump(() => fromAdmin == "hello station" && Field<TextBox>(Field<M48Lib.Main.ChatForm>(main, "ChatWindow"), "log").Text.Contains("hello admin"));
-
-        station.Disconnect(new M48Lib.Communication.Workers.BaseWorker.WorkerResult());
-        Pump(() => !Field<WorkspaceSync>(main, "workspaceSync").IsBusy && !Field<Timer>(main, "AutoSaveTimer").Enabled);
-        main.Dispose();
+    [Fact]
+    public void TheStationRefusesAWorkspaceWithoutWorkerAndTheAdminHearsIt()
+    {
+        PubnubUserManager station = NewStation(new M48Lib.Main.ChatForm());
+        WorkspaceSync admin = StartAdmin(station.Start, station.PublishConnectInfo, "FW3");
+        WorkspaceSync.WorkerCompletedArgs done = null;
+        admin.WorkerCompleted += (s, e) => done = e;
+        Assert.True(admin.TryStartWorkspace(admin.ConnectInfos[0].GetMenuText(), new MyApp.Workspace(true) { ExpectedFirmwareVersion = "FW3" }));
+        Pump(() => done != null);
+        Assert.Equal("No Worker!", done.Result.Message);
+        Assert.False(station.IsStarted());
     }
 
     [Fact]
     public void AWorkspacePartNotAcknowledgedEndsTheSessionWithAnError()
     {
         PubnubMessenger station = new PubnubMessenger("PRG", "SW_LOST");
-        WorkspaceSync admin = StartAdmin(station, "FW2");
-        station.Disconnect(new M48Lib.Communication.Workers.BaseWorker.WorkerResult());
+        WorkspaceSync admin = StartAdmin(station.Connect, station.PublishConnectInfo, "FW2");
+        station.Disconnect(new BaseWorker.WorkerResult());
         WorkspaceSync.WorkerCompletedArgs done = null;
         admin.WorkerCompleted += (s, e) => done = e;
         Assert.True(admin.TryStartWorkspace(admin.ConnectInfos[0].GetMenuText(), new MyApp.Workspace(true) { ExpectedFirmwareVersion = "FW2" }));
-        WaitFor(() => done != null);
+        Pump(() => done != null, 20);
         Assert.True(done.Result.HasError);
         Assert.Equal(Strings.PC_Workspace_SendFail, done.Result.Message);
         Assert.False(admin.IsBusy);
-    }
-
-    [Fact]
-    public void TheStationRefusesAWorkspaceWithoutWorkerAndTheAdminHearsIt()
-    {
-        M48LibTests.BehindLicence();
-        M48Lib.Forms.PubnubUserManager station = new M48Lib.Forms.PubnubUserManager((type, status) => { }, new M48Lib.Main.ChatForm());
-        WorkspaceSync admin = StartAdmin(station.Start, station.PublishConnectInfo, "FW3");
-        WorkspaceSync.WorkerCompletedArgs done = null;
-        admin.WorkerCompleted += (s, e) => done = e;
-        Assert.True(admin.TryStartWorkspace(admin.ConnectInfos[0].GetMenuText(), new MyApp.Workspace(true) { ExpectedFirmwareVersion = "FW3" }));
-        WaitFor(() => done != null);
-        Assert.Equal("No Worker!", done.Result.Message);
-        Assert.False(station.IsStarted());
     }
 }

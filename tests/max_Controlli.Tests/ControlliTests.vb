@@ -63,7 +63,6 @@ Public Class ControlliTests
         Assert.Equal(New Drawing.Size(8, 6), ui(4))
         Assert.Equal(9, ui.Barra_W_Cols)
         Assert.Equal("PV_Glavni", ui.Tab(0).text(tag_BLUE_tab.CTRL_ID.GLOBAL_LABEL))
-        Assert.True(ui.Pos(0).IsBarra)
         Assert.Equal({"12", "1", "1", "3"}, ui.Pos(1).value)
         Assert.True(ui.Pos(1).IsParametro)
     End Sub

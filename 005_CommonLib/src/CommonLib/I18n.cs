@@ -3,19 +3,19 @@ using System;
 namespace CommonLib.I18n
 {
     /// <summary>
-    /// Texts of the map and grid forms.
+    /// Texts of the map and grid forms; placeholders that hold their keys, the field names.
     /// </summary>
     public static class I18nBase
     {
         public static string Unknown = "Unknown";
-        public static string SelectObjectsGrid = "Select the objects of the grid";
-        public static string ObjGridError = "Error in the objects of the grid";
-        public static string GridError = "Grid error";
+        public static string SelectObjectsGrid = "SelectObjectsGrid";
+        public static string ObjGridError = "ObjGridError";
+        public static string GridError = "GridError";
         public static string Options = "Options";
         public static string Copy = "Copy";
         public static string Paste = "Paste";
-        public static string SomePropertysCopiedNotAvailableThisForm = "Some of the copied properties are not available in this form";
-        public static string ObjectErrorToRead = "Error reading the object ";
+        public static string SomePropertysCopiedNotAvailableThisForm = "SomePropertysCopiedNotAvailableThisForm";
+        public static string ObjectErrorToRead = "ObjectErrorToRead";
     }
 }
 
@@ -36,7 +36,7 @@ namespace CommonLib.MultiLanguages
     }
 
     /// <summary>
-    /// Labels named by the LBL* enums; the text of a label is its name with spaces for '_'.
+    /// Labels named by the LBL* enums; a placeholder that returns the label's key, its name.
     /// </summary>
     public class Translator
     {
@@ -45,7 +45,7 @@ namespace CommonLib.MultiLanguages
 
         public string GetLBL(Enum id)
         {
-            return id.ToString().Replace('_', ' ');
+            return id.ToString();
         }
     }
 }

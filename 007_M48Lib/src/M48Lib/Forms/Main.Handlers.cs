@@ -133,6 +133,7 @@ namespace M48Lib.Forms
         void OnMeasurementUpdated(object sender, MeasurementRead e)
         {
             baseForms.RefreshData();
+            ActionDocument2?.Apply(baseForms, new CalibrationItemCollection { new CalibrationItem(e.Section.P_Name, e.Section.Bytes_to_PHYS(e.Values, 0), "") }, true);
         }
 
         /// <summary>A calibration button loads its file, named relative to the workspace (and its rules file).</summary>

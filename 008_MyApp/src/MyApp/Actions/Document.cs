@@ -52,7 +52,8 @@ namespace MyApp.Actions
         /// Applies the rules to the given values: each item with one value selects its dependent
         /// values, whose items are set on every form (with their load values unless vis_only),
         /// whose windows are shown or hidden by title, and whose calibration file, named relative
-        /// to this rules file, is restored into the forms unless vis_only.
+        /// to this rules file, is restored into the forms unless vis_only. A measurement's value
+        /// selects its trigger, whose items and windows are shown or hidden the same way.
         /// </summary>
         public void Apply(BaseForm.BaseFormCollection forms, CalibrationItemCollection items, bool vis_only)
         {
@@ -69,6 +70,12 @@ namespace MyApp.Actions
                     if (!vis_only && dv.DepCalibrationFileName != null && Func_OpenCalibrationItemsFromFile != null)
                         forms.RestoreCalibration2Items(Func_OpenCalibrationItemsFromFile(System.IO.Path.GetDirectoryName(CurrentFileName), dv.DepCalibrationFileName), true);
                 }
+                TriggerValue tv = action_item.TriggerValues?.FindByPhys(item.PhysValues[0]);
+                if (tv == null) continue;
+                foreach (ModItem mi in tv.ModItems)
+                    foreach (BaseForm.BaseForm f in forms) f.AdjustDep(new DepItem(mi), true);
+                foreach (ModWindow mw in tv.ModWindows)
+                    foreach (BaseForm.BaseForm f in forms) if (f.Config.Title == mw.Title) f.Visible = mw.Visible;
             }
         }
         public static string[] ValueToStringArray(string s)
