@@ -83,9 +83,10 @@ public class PubnubTests
             string toAdmin = null;
             admin.LogMessage += (s, e) => toAdmin = e.Text;
             admin.SendAdminChat("hello station");
+            Pump(() => chat.Visible && M48LibTests.Field<TextBox>(chat, "log").Text.Contains("hello station"));
             M48LibTests.Field<TextBox>(chat, "input").Text = "hello admin";
             M48LibTests.Field<Button>(chat, "send").PerformClick();
-            Pump(() => toAdmin == "hello admin" && M48LibTests.Field<TextBox>(chat, "log").Text.Contains("hello station"));
+            Pump(() => toAdmin == "hello admin");
 
             WorkspaceSync.WorkerCompletedArgs done = null;
             admin.WorkerCompleted += (s, e) => done = e;

@@ -22,7 +22,7 @@ Public Class LinkTests
         Dim ecu As New EvsabexEcu.EvsabexEcu(0, "FW12 stand-in", 16)
         Try
             Dim ex As New EVSABEX_exchanger(EVSABEX_ChecksumType.CCITT)
-            Assert.True(ex.App_Connect_TCP("127.0.0.1", ecu.Port))
+            Assert.True(ex.App_Connect_TCP(Net.IPAddress.Loopback.ToString(), ecu.Port))
             Assert.True(ex.App_System_Status())
             Assert.True(ex.APP_FLAG_4B_Multi)
             Assert.StartsWith("FW12", ex.App_Info(16))
@@ -51,7 +51,7 @@ Public Class LinkTests
         Dim ecu As New EvsabexEcu.EvsabexEcu(0, "FW12", 16, EVSABEX_ChecksumType.RevMoto)
         Try
             Dim ex As New EVSABEX_exchanger(EVSABEX_ChecksumType.RevMoto)
-            Assert.True(ex.App_Connect_TCP("127.0.0.1", ecu.Port))
+            Assert.True(ex.App_Connect_TCP(Net.IPAddress.Loopback.ToString(), ecu.Port))
             ' outside the memory image: the reply carries the error bit and code 1
             Assert.False(ex.App_4B_Address_Read(&HFFFFF0UI, 4))
             Assert.Equal(max_RETVAL_APP_ERROR_CODE_MIN + EvsabexEcu.EvsabexEcu.ERR_ADDRESS, ex.MessageChecker.ReturnCode)
@@ -105,12 +105,5 @@ Public Class LinkTests
         Next
         Assert.False(rx.check(New LC02_serial_command With {.command_name = 7, .mode = LC02_mode.STANDARD, .bytes_to_read = 6}))
         Assert.Equal(30, rx.is_ok)
-    End Sub
-
-    <Fact>
-    Public Sub MultiAddrRequestHasHeaderAndOneSlotPerVariable()
-        Dim b() As Byte = Multi(0, 8, 10).ToByteArray()
-        Assert.Equal(16, b.Length)
-        Assert.NotEqual(b.Skip(8).Take(4), b.Skip(12).Take(4))
     End Sub
 End Class

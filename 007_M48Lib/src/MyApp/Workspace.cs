@@ -55,7 +55,8 @@ namespace MyApp
         public int CCP_Baudrate_ComboBoxIndex { get; set; }
         public bool CCP_ResetInterfaceOnConnect { get; set; }
 
-        public Workspace() : this(true) { }
+        /// <summary>For the XML reader, which adds the saved page titles itself.</summary>
+        public Workspace() : this(false) { }
 
         /// <summary>A new workspace has one empty title per page.</summary>
         public Workspace(bool empty_pages)

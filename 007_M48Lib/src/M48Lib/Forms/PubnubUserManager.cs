@@ -277,6 +277,12 @@ namespace M48Lib.Forms
 		/// </summary>
 		private void OnChatReceived(object sender, PubnubMessenger.ChatMessageEventArgs e)
 		{
+			// Like LoadWorkspace, the chat form is shown on its own thread, not on the messenger's.
+			if (this.chatForm.InvokeRequired)
+			{
+				chatForm.Invoke(new Action(() => OnChatReceived(sender, e)));
+				return;
+			}
 			// Showing the form ensures an incoming message is visible even if the user closed or
 			// hid the chat.
 			this.chatForm.Show();

@@ -29,7 +29,10 @@ namespace M48Lib.Forms.Connects
         protected override void OnLoad(EventArgs e)
         {
             base.OnLoad(e);
-            pubnub = new PubnubUserManager(SetStatus, new M48Lib.Main.ChatForm()) { ParentControl = this };
+            // The chat form's handle is made here, on the UI thread, where the station builds its forms and worker.
+            M48Lib.Main.ChatForm chat = new M48Lib.Main.ChatForm();
+            IntPtr handle = chat.Handle;
+            pubnub = new PubnubUserManager(SetStatus, chat) { ParentControl = this };
             pubnub.Start();
             aliveTimer.Start();
         }
