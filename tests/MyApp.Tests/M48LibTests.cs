@@ -93,7 +93,7 @@ public class M48LibTests
     [Fact]
     public void ReleaseDescriptorBesideTheProgramOpensWithThePasswordOfItsResource()
     {
-        string zip = Path.Combine(Path.GetDirectoryName(typeof(M48Lib.Common).Assembly.Location), "Release_del_1.0.0.0.zip");
+        string zip = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Release_del_1.0.0.0.zip");
         ReleaseInfo info = (ReleaseInfo)Call(new M48Lib.Common(), "getRelInfo", zip);
         Assert.Equal("P0001", info.ProductId);
         Assert.Null(Call(new M48Lib.Common(), "getRelInfo", zip + ".missing"));

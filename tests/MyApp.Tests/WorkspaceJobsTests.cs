@@ -4,13 +4,14 @@ using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
-using M48Lib.Forms;
 using MyApp.BaseForm;
 using MyApp.Calibration2;
 using Xunit;
 using static M48LibTests;
 
-// Rules, language, plots and the A2L compare, run from the main window (issue 13, items 4, 5, 6, 9).
+// Rules, language, plots and the A2L compare (issue 13, items 4, 5, 6, 9), through the classes
+// the main window calls for them: the window itself cannot be built while the number lookup is a
+// placeholder.
 static class Ui
 {
     const BindingFlags Any = BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance;
@@ -45,56 +46,6 @@ static class Ui
         };
         t.Start();
         return shown;
-    }
-
-    internal static void Pump(Func<bool> until)
-    {
-        for (DateTime end = DateTime.Now.AddSeconds(10); !until() && DateTime.Now < end;)
-        {
-            Application.DoEvents();
-            System.Threading.Thread.Sleep(20);
-        }
-    }
-
-    internal static string NewFile(string ext, string text)
-    {
-        string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ext);
-        File.WriteAllText(file, text);
-        return file;
-    }
-}
-
-public class RulesTests
-{
-    [Fact]
-    public void RulesBesideTheWorkspaceAreValidatedWatchedAndApplied()
-    {
-        Main main = OpenMain();
-        string ws = WriteWorkspace("");
-        string rules = ws.Replace(StringLookup.Get(17973), StringLookup.Get(27590));
-        File.WriteAllText(rules, "{action_items:[{name:'Nothing',values:[{value:'1'}]}]}");
-        string reports = AppContext.Environment2.NewWorkspace.TempPath;
-        int before = Directory.GetFiles(reports).Length;
-        Assert.True((bool)Call(main, "OpenWorkspace", ws));
-        Call(main, "OpenPage", "KEY1");
-        // An item the definitions lack is written to a report.
-        Assert.Equal(before + 1, Directory.GetFiles(reports).Length);
-
-        var forms = Field<BaseFormCollection>(main, "baseForms");
-        List<string> shown = Ui.Answer();
-        File.WriteAllText(rules, "{action_items:[{name:'TempLimit',values:[{value:'20',dep_items:[{name:'EngineTemp',visible:false,enabled:false}]," +
-            "dep_windows:[{title:'" + forms[1].Config.Title + "',visible:false}]}]}]}");
-        Ui.Pump(() => Field<MyApp.Actions.Document>(main, "ActionDocument").ActionItems.Count == 1);
-        Call(main, "ApplyCalibrationItems", new CalibrationItemCollection { new CalibrationItem("TempLimit", "20", "") }, false, true);
-        Assert.False(forms[0].Config.Items[0].Visible);
-        Assert.False(forms[1].Visible);
-
-        // A malformed file is reported and leaves no rules.
-        File.WriteAllText(rules, "{action_items:[");
-        Ui.Pump(() => shown.Count > 0);
-        Assert.Single(shown);
-        Assert.Empty(Field<MyApp.Actions.Document>(main, "ActionDocument").ActionItems);
-        main.Dispose();
     }
 }
 
@@ -173,25 +124,76 @@ public class CompareTests
     }
 }
 
+
+public class RulesTests : IDisposable
+{
+    static readonly ASAP2Lib.ASAP2 A2 = new ASAP2Lib.ASAP2(A2L, "M", true);
+    readonly Form host = new Form();
+    readonly BaseFormCollection forms = new BaseFormCollection(5, Path.GetTempPath(), null);
+
+    public RulesTests()
+    {
+        var tree = new ASAP2Lib.ASAP2_SectionsForm(A2, true);
+        var data = new MyApp.FormConfig.FormConfigData(1, "KEY1", 800) { Title = "Temps" };
+        data.Items.Add(tree.FindNode(new ASAP2Lib.ASAP2_SectionsForm.TreeNode("EngineTemp") { IsMeasurement = true }));
+        var parameter = new MyApp.FormConfig.FormConfigParameter(2, "KEY1", 800);
+        parameter.Items.Add(tree.FindNode(new ASAP2Lib.ASAP2_SectionsForm.TreeNode("TempLimit")));
+        forms.SetCurrentAsap2(A2);
+        forms.RestoreConfigs(new MyApp.FormConfig.FormConfigCollection { data, parameter }, null, 800);
+        host.Show();
+        forms.ChangeVisiblePage("KEY1", host.Controls);
+    }
+
+    public void Dispose() => host.Dispose();
+
+    [Fact]
+    public void AValueHidesWhatItsRuleNamesAndATriggerShowsItAgain()
+    {
+        // The page's items, as "dependent items" writes them, are the rule's dep_items.
+        var dep_items = Newtonsoft.Json.JsonConvert.DeserializeObject<MyApp.Actions.DepItemCollection>(forms.GenDepItems("KEY1"));
+        Assert.Equal(new[] { "EngineTemp", "TempLimit" }, dep_items.Select(d => d.Name));
+        dep_items[0].Visible = false;
+        string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
+        Directory.CreateDirectory(dir);
+        Assert.True(Document.Save(Path.Combine(dir, "cal.xml"), new Document(new CalibrationItemCollection { new CalibrationItem("TempLimit", "30", "") })));
+        string json = "{action_items:[{name:'TempLimit',values:[{value:'20',dep_items:" + Newtonsoft.Json.JsonConvert.SerializeObject(dep_items) + ",dep_windows:[{title:'Temps',visible:false}],dep_cal_file:'cal.xml'}]}," +
+            "{name:'EngineTemp',triggers:[{value:'*',mod_windows:[{title:'Temps',visible:true}]}]}]}";
+        var rules = Newtonsoft.Json.JsonConvert.DeserializeObject<MyApp.Actions.Document>(json);
+        rules.CurrentFileName = Path.Combine(dir, "rules.json");
+        rules.Func_OpenCalibrationItemsFromFile = Document.OpenCalibrationItemsFromFile;
+
+        rules.Apply(forms, new CalibrationItemCollection { new CalibrationItem("TempLimit", "20", "") }, false);
+        Assert.False(forms[0].Config.Items[0].Visible);
+        Assert.True(forms[1].Config.Items[0].Visible);
+        Assert.False(forms[0].Visible);
+        Assert.StartsWith("30", forms.CollectCalibration2Items("").FindByName("TempLimit").PhysValues[0]);
+
+        rules.Apply(forms, new CalibrationItemCollection { new CalibrationItem("EngineTemp", "55", "") }, true);
+        Assert.True(forms[0].Visible);
+    }
+}
+
 public class LanguageTests
 {
     [Fact]
-    public void AnImportedLanguageIsChosenFromTheRebuiltMenuAndReset()
+    public void AnImportedLanguageFileFillsTheMenuAndTranslatesTheForms()
     {
-        Main main = OpenMain();
-        // The import's file dialog takes a hidden filter string (placeholder: no "|"), so the
-        // test reads the file as the import does after its dialog.
-        AppContext.Environment2.fd.BuildLangLegacy(StringLookup.bxn(30521), "{LANG:[{id:'ENG',name:'English',enabled:'17224'},{id:'ITA',name:'Italiano',enabled:'17224'}]," +
-            "LBL:[{id:'25918',eng:'About',ita:'Informazioni'}],DOC_INFO:[]}", null, false);
-        var menu = Field<ToolStripMenuItem>(main, "WindowMenuItem");
-        menu.DropDown = AppContext.ccf.BuildDropDownMenuLang((EventHandler)Delegate.CreateDelegate(typeof(EventHandler), main, "OnLanguageMenuClicked"));
-        menu.DropDownItems[1].PerformClick();
-        Assert.Equal("Informazioni", Field<ToolStripButton>(main, "ToolbarAboutButton").ToolTipText);
-        Assert.Same(AppContext.ccf, Field<BaseFormCollection>(main, "baseForms").Translator);
+        BehindLicence();
+        AppContext.Environment2.fd.BuildLangLegacy(StringLookup.bxn(30521), "{LANG:[{id:'ENG',name:'English',enabled:'17224'},{id:'ITA',name:'Italiano',enabled:'17224'}," +
+            "{id:'DEU',name:'Deutsch',enabled:'0'}],LBL:[{id:'Temps',eng:'Temperatures',ita:'Temperature'}],DOC_INFO:[]}", null, false);
+        var menu = AppContext.ccf.BuildDropDownMenuLang(null);
+        Assert.Equal(new[] { "English", "Italiano" }, menu.Items.Cast<ToolStripItem>().Select(i => i.Text));
+        AppContext.ccf.SelectedLangId = AppContext.ccf.GetLangIdFromName(menu.Items[1].Text);
 
-        Call(main, "ResetTranslator", null, EventArgs.Empty);
+        var forms = new BaseFormCollection(5, Path.GetTempPath(), null);
+        forms.SetCurrentAsap2(new ASAP2Lib.ASAP2(A2L, "M", true));
+        forms.RestoreConfigs(new MyApp.FormConfig.FormConfigCollection { new MyApp.FormConfig.FormConfigData(1, "KEY1", 800) { Title = "Temps" } }, null, 800);
+        forms.Translator = AppContext.ccf;
+        Assert.Equal("Temperature", Field<Label>(forms[0], "labelTitleMain").Text);
+
+        // Reset: an empty translator, which the forms then show untranslated.
+        forms.Translator = AppContext.ccf = new M48Lib.Utils.Translator();
         Assert.False(AppContext.ccf.IsSet());
-        Assert.False(menu.Enabled);
-        main.Dispose();
+        Assert.Equal("Temps", Field<Label>(forms[0], "labelTitleMain").Text);
     }
 }

@@ -28,7 +28,7 @@ namespace MyApp
         public FormConfigCollection Configs { get; set; } = new FormConfigCollection();
         public List<string> PageTitles { get; set; }
         public PanelOptions WorkspacePanelOptions { get; set; } = new PanelOptions();
-        public ushort Revision { get; set; }
+        public ushort Revision { get; set; } = 1;
         public string ExpectedFirmwareVersion { get; set; } = "";
         public ushort FirmwareVersionMaxLength { get; set; }
 
@@ -43,7 +43,7 @@ namespace MyApp
         public int DefaultBaudRate { get; set; }
         public int MaxBaudRate { get; set; }
         public bool ChangeBaudRateFlag { get; set; }
-        public int MaxSerialReadErrors { get; set; }
+        public int MaxSerialReadErrors { get; set; } = 3;
         public int ReadBufferMaxLength { get; set; }
         public int ReadMultiBufferMaxLength { get; set; }
         public int WriteBufferMaxLength { get; set; }
