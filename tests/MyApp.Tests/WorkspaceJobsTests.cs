@@ -47,10 +47,14 @@ static class Ui
         t.Start();
         return shown;
     }
+
+    internal static void Stop() => timer?.Dispose();
 }
 
-public class PlotTests
+public class PlotTests : IDisposable
 {
+    public void Dispose() => Ui.Stop();
+
     static object Member(object o, string name) =>
         (object)o.GetType().GetProperty(name, BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance)?.GetValue(o) ?? Field<object>(o, name);
 
@@ -73,6 +77,15 @@ public class PlotTests
         var chart = (CommonLibVB.ZedGraphParams)Member(viewer, "GraphControl");
         Assert.Equal("Temp", chart.GraphVars[0].Name);
         Assert.Equal(20.0, ((ZedGraph.ZedGraphControl)Member(chart, "GraphControl")).GraphPane.CurveList[0].Points[2].Y);
+        viewer.Dispose();
+
+        // A file that holds no workbook is reported and leaves the viewer empty.
+        File.WriteAllText(file, "t;v\n0;1\n");
+        var shown = Ui.Answer(file);
+        M48Lib.Utils.PlotViewerHelper.Open();
+        viewer = Application.OpenForms.OfType<CommonLibVB.ZedGraphViewer>().Single();
+        Assert.Single(shown);
+        Assert.Empty(((CommonLibVB.ZedGraphParams)Member(viewer, "GraphControl")).GraphVars);
         viewer.Dispose();
     }
 
@@ -123,7 +136,6 @@ public class CompareTests
         Assert.Contains("OilTemp", html);
     }
 }
-
 
 public class RulesTests : IDisposable
 {
