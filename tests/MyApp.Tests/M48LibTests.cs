@@ -7,7 +7,6 @@ using System.Runtime.Serialization;
 using System.Windows.Forms;
 using ASAP2Lib;
 using M48Lib;
-using M48Lib.Forms;
 using MyApp.BaseForm;
 using MyApp.FormConfig;
 using Xunit;
@@ -52,18 +51,6 @@ public class M48LibTests
         return (T)o.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);
     }
 
-    /// <summary>The main window after the part of its Load that follows the .NET version check.</summary>
-    internal static Main OpenMain()
-    {
-        BehindLicence();
-        Main main = new Main();
-        Call(main, "PopulateDropDownMenu");
-        Call(main, "BuildWorkspacePanels");
-        Call(main, "BuildContextMenu");
-        main.CreateControl();
-        return main;
-    }
-
     internal static string WriteWorkspace(string worker_type)
     {
         MyApp.Workspace ws = new MyApp.Workspace(true) { ASAP2Text = A2L, MainModuleName = "M", WorkerType = worker_type };
@@ -76,18 +63,6 @@ public class M48LibTests
         string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + StringLookup.Get(17973));
         Assert.True(MyApp.Workspace.Save(file, ws, true));
         return file;
-    }
-
-    [Fact(Skip = "Main.InitializeComponent throws: DeviceLabel.TextAlign = (ContentAlignment)NumberLookup.GetInt(95), a number placeholder")]
-    public void MainWindowOpensAWorkspaceAndShowsItsForms()
-    {
-        Main main = OpenMain();
-        Assert.True((bool)Call(main, "OpenWorkspace", WriteWorkspace("")));
-        Call(main, "OpenPage", "KEY1");
-        BaseFormCollection forms = Field<BaseFormCollection>(main, "baseForms");
-        Assert.Equal(2, forms.Count);
-        Assert.All(forms, f => Assert.True(f.Visible));
-        main.Dispose();
     }
 
     [Fact]
@@ -137,6 +112,10 @@ public class M48LibTests
         Assert.Equal("ccp_pcan", back.WorkerType);
         Assert.Equal("Engine", back.PageTitles[0]);
         Assert.Equal("RAM", back.MemoryMaps.Single().Name);
+        // Its page shows its forms, restored and brought to front as the main window's LoadWorkspace and OpenPage do.
+        BaseFormCollection forms = M48LibWorkerTests.Forms(back);
+        new M48Lib.Controls.WorkspacePanel("pageView", 1, AppContext.Environment2.Settings.PanelResources).BringPageToFront(forms, "KEY1");
+        Assert.Equal(2, forms.Count(f => f.Visible && f.Parent != null));
         File.WriteAllText(plain, "not a workspace");
         Assert.Null(MyApp.Workspace.OpenCx(plain, true));
     }

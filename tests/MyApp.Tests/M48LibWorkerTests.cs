@@ -16,7 +16,7 @@ public class M48LibWorkerTests
     const string CcpSetting = "cro=0x600;dto=0x601;station=0x10;id=FW1";
 
     /// <summary>The workspace of M48LibTests.WriteWorkspace, restored into forms as the main window does.</summary>
-    static BaseFormCollection Forms(MyApp.Workspace ws)
+    internal static BaseFormCollection Forms(MyApp.Workspace ws)
     {
         M48LibTests.BehindLicence();
         SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
@@ -131,19 +131,32 @@ public class M48LibWorkerTests
         timer.Start();
     }
 
-    [Fact]
-    public void SmartSocketWorkerShowsMeasurementsOfTheEvsabexEcu()
+    /// <summary>The socket worker asks for the stand-in's port; the plain one takes the serial line that
+    /// worked last, here a pty that socat joins to the stand-in's port.</summary>
+    [Theory]
+    [InlineData("SmartEmbeddedSocket")]
+    [InlineData("Smart worker")]
+    public void SmartWorkersShowMeasurementsOfTheEvsabexEcu(string type)
     {
         EvsabexEcu.EvsabexEcu ecu = new EvsabexEcu.EvsabexEcu(0, "FW1", 16);
+        string pty = Path.Combine(Path.GetTempPath(), "evs_" + Guid.NewGuid().ToString("N").Substring(0, 8));
+        System.Diagnostics.Process socat = null;
         try
         {
             ecu.Memory[0x1000] = 0x00; ecu.Memory[0x1001] = 0xFA;
-            MyApp.Workspace ws = CcpWorkspace("SmartEmbeddedSocket");
-            ws.FirmwareVersionMaxLength = 16; ws.MaxSerialReadErrors = 3;
+            MyApp.Workspace ws = CcpWorkspace(type);
+            ws.FirmwareVersionMaxLength = 16; ws.MaxSerialReadErrors = 3; ws.DefaultBaudRate = 115200;
             ws.ReadBufferMaxLength = ws.ReadMultiBufferMaxLength = ws.WriteBufferMaxLength = 16;
             BaseFormCollection forms = Forms(ws);
-            AnswerAddressDialog("127.0.0.1", ecu.Port);
-            BaseWorker worker = WorkerHelper.WorkerItems.CreateInstance("SmartEmbeddedSocket", ws, forms);
+            if (type == "SmartEmbeddedSocket")
+                AnswerAddressDialog("127.0.0.1", ecu.Port);
+            else
+            {
+                socat = System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("socat", "pty,raw,echo=0,link=" + pty + " tcp:127.0.0.1:" + ecu.Port) { UseShellExecute = false });
+                Pump(() => File.Exists(pty), 5000);
+                new max_Comm.UserSettings("evsabex_serial_exchanger").Save_LastValidCom(pty);
+            }
+            BaseWorker worker = WorkerHelper.WorkerItems.CreateInstance(type, ws, forms);
             Assert.True(worker.RunMain());
             Pump(() => (Shown(forms, "EngineTemp") ?? "").Contains("85"));
             worker.Cancel();
@@ -151,6 +164,8 @@ public class M48LibWorkerTests
         }
         finally
         {
+            socat?.Kill();
+            File.Delete(pty);
             ecu.Stop();
         }
     }
