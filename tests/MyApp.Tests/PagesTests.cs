@@ -24,6 +24,9 @@ public class PagesTests : IDisposable
     readonly WorkspacePanel panel = new WorkspacePanel("pageView", 1, AppContext.Environment2.Settings.PanelResources) { Dock = DockStyle.Fill };
     readonly Form host = new Form { Size = new Size(800, 600) };
 
+    // The page width the forms were restored for (M48LibWorkerTests.Forms), as Main uses ContentPanel.Width throughout.
+    const int W = 800;
+
     public PagesTests()
     {
         host.Controls.Add(panel);
@@ -69,9 +72,9 @@ public class PagesTests : IDisposable
     void Paste(int variant, bool pinned = false)
     {
         var configs = MyApp.Utils.Common.Deserialize<FormConfigCollection>(Clipboard.GetText());
-        if (variant == 0) forms.AddCopied(configs, new Point(96, 48), panel.Width);
-        else if (variant == 1) forms.AddCopied(configs, new Point(0, 0), panel.Width);
-        else forms.AddCopied(configs, panel.Width, pinned);
+        if (variant == 0) forms.AddCopied(configs, new Point(96, 48), W);
+        else if (variant == 1) forms.AddCopied(configs, new Point(0, 0), W);
+        else forms.AddCopied(configs, W, pinned);
     }
 
     [Fact]
@@ -90,7 +93,7 @@ public class PagesTests : IDisposable
         panel.BringPageToFront(forms, "KEY2");
         // The kinds of Main's "insert into open page" menu; a struct array's options are built from hidden numbers.
         var kinds = CompHelper.CompItems.Where(c => c.MenuInfo.Visible && c.BaseFormType != typeof(StructArrayForm)).OrderBy(c => c.MenuInfo.Text).ToList();
-        foreach (CompItem ci in kinds) forms.CreateBaseForm(ci, panel.Width, new Point(10, 20));
+        foreach (CompItem ci in kinds) forms.CreateBaseForm(ci, W, new Point(10, 20));
         Assert.Equal(kinds.Select(k => k.BaseFormType), Shown().Select(f => f.GetType()));
         Assert.All(Shown(), f => Assert.Equal("KEY2", f.Config.PageKey));
         Assert.Equal(Enumerable.Range(3, kinds.Count), Shown().Select(f => f.Config.Id));
@@ -101,11 +104,11 @@ public class PagesTests : IDisposable
     {
         var node = new ASAP2Lib.ASAP2_SectionsForm(AppContext.GlobalState, true).FindNode(new ASAP2Lib.ASAP2_SectionsForm.TreeNode("EngineTemp") { IsMeasurement = true });
         var e = new DragEventArgs(new OLVDataObject(null, new[] { node }), 0, 10, 10, DragDropEffects.Copy, DragDropEffects.Copy);
-        BaseForm meter = forms.CreateBaseForm(CompHelper.CompItems.Find(".FormConfigMeter"), panel.Width);
+        BaseForm meter = forms.CreateBaseForm(CompHelper.CompItems.Find(".FormConfigMeter"), W);
         typeof(Control).GetMethod("OnDragDrop", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(meter, new object[] { e });
         Assert.Equal("EngineTemp", meter.Config.Items.Single().Label);
         // Dropped on the page (Main.OnWorkspaceDragDrop), they make a data list there.
-        forms.CreateBaseForm(BaseForm.DragEventArgsToASAP2TreeNodes(e).ToArray(), new Point(5, 5), panel.Width);
+        forms.CreateBaseForm(BaseForm.DragEventArgsToASAP2TreeNodes(e).ToArray(), new Point(5, 5), W);
         Assert.IsType<DataForm>(forms.Last());
         Assert.Equal("EngineTemp", forms.Last().Config.Items.Single().Label);
         Assert.Contains(forms.Last(), Shown());
@@ -165,6 +168,15 @@ public class PagesTests : IDisposable
         Item(WindowMenu(data), "Apply Common Attributes To All Windows").PerformClick();
         Assert.Equal(new Padding(7), parameter.Config.BorderSize);
         Assert.Equal(Color.Red.ToArgb(), parameter.Config.TitleBackColor_.ToArgb());
+        // "Add Page..." opens the common properties of the form; each grid edit applies at once.
+        Answering(f =>
+        {
+            ((FormConfigCommonProperties)((MyApp.Forms.WindowOptionsForm)f).CurrentObject).HideWindowId = true;
+            f.GetType().GetMethod("propertyGrid_PropertyValueChanged", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(f, new object[] { null, null });
+            return DialogResult.OK;
+        }, () => WindowMenu(data)[0].PerformClick());
+        Assert.True(data.Config.HideWindowId);
+        Assert.False(parameter.Config.HideWindowId);
 
         Answering(f => { f.Controls.OfType<TextBox>().Single().Text = "Temps"; return DialogResult.OK; },
             () => Item(WindowMenu(data), "Rename...").PerformClick());

@@ -100,6 +100,7 @@ namespace M48Lib.Forms
                 baseForms.ClearMapVectorsToWrite();
 
                 RefreshEditState();
+                SetBusyState(false);
 
                 result = true;
             }
