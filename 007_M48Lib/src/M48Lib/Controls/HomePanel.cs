@@ -281,14 +281,14 @@ namespace M48Lib.Controls
         }
 
         /// <summary>
-        /// Sets all buttons back to enabled and visible, until the rules say otherwise.
+        /// Sets all buttons disabled and not visible.
         /// </summary>
         public void ClearButtonStatus()
         {
             foreach (PagePanel panel in PagePanels)
             {
-                panel.Enabled = true;
-                panel.Visible = true;
+                panel.Enabled = false;
+                panel.Visible = false;
             }
         }
 
