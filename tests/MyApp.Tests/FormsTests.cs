@@ -149,9 +149,9 @@ public class FormsTests : IDisposable
         var w = forms.PullAdjustablesToWrite().Single();
         Assert.Equal(new byte[] { 140, 0 }, c.PHYS_to_Bytes(w.PhysValue));
         Assert.Equal("30.0" + BaseForm.MOD_SUFFIX, f.Config.Items[0].Value);
-        // The ECU confirms the write: the mark goes.
+        // The ECU confirms the write: the mark goes (the value gets the separator instead).
         forms.ClearModSuffix(new ItemsToWrite(new AdjustableToWriteCollection(w), new MapVectorToWriteCollection(), new MeasurementToWriteCollection()));
-        Assert.Equal("30.0", f.Config.Items[0].Value);
+        Assert.Equal("30.0" + FormConfigBase.SEPARATOR, f.Config.Items[0].Value);
     }
 
     [Fact]
@@ -176,8 +176,8 @@ public class FormsTests : IDisposable
         var c = A2.Get_AdjustableObject("TempLimit");
         ReadAdjustable("TempLimit", c.PHYS_to_Bytes("20"));
         Assert.Equal("20.0", All(f).OfType<TextBox>().First(t => t.Name.EndsWith("prg_Value")).Text);
-        // A value in step with the ECU has no "modified" mark.
-        Assert.Equal("20.0", f.Config.Items[0].Value);
+        // A value in step with the ECU carries the " 0" mark, not the "modified" one.
+        Assert.Equal("20.0 0", f.Config.Items[0].Value);
 
         All(f).OfType<NumericUpDown>().First(n => n.Name.EndsWith("ValueAdd")).Value = 1;
         Click(All(f).First(b => b.Name.EndsWith("btn_ValueAdd")));

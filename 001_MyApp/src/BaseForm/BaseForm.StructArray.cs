@@ -371,9 +371,10 @@ namespace MyApp.BaseForm
 
         private void structArrayControl_CheckboxCellChanged(object sender, StructArrayControl.CheckboxCellChangedEventArgs e)
         {
-            // Grid indices count the header row and column, as in GridCellModRequested.
-            int rowIndex = e.GridRowIndex - 1;
-            int colIndex = e.GridColIndex - 1;
+            int rowIndex = e.GridRowIndex;
+            int colIndex = e.GridColIndex;
+            // Unlike the edit-request event, these indices are used on the matrices without
+            // subtracting one.
             T_MEASUREMENT m = m_measurements_matrix[rowIndex, colIndex];
             T_CHARACTERISTIC c = m_characteristics_matrix[rowIndex, colIndex];
             if (m != null)

@@ -749,14 +749,11 @@ namespace MyApp.BaseForm
             if (m.Msg == 0x0200 && _user32_available) //WM_MOUSEMOVE
             {
                 IntPtr hWnd;
-                // Mouse-move LParam carries X in the low 16 bits and Y in the higher bits, in the
-                // client coordinates of the window it was sent to. For example, 0x00320064 gives
-                // (100, 50); WindowFromPoint wants it on the screen.
-                Point p = new Point((int)m.LParam & 0xFFFF, (int)m.LParam >> 16);
-                Control source = Control.FromHandle(m.HWnd);
                 try
                 {
-                    hWnd = WindowFromPoint(source != null ? source.PointToScreen(p) : p);
+                    // Mouse-move LParam carries X in the low 16 bits and Y in the higher bits. For
+                    // example, 0x00320064 gives (100, 50).
+                    hWnd = WindowFromPoint(new Point((int)m.LParam & 0xFFFF, (int)m.LParam >> 16));
 
                     if (hWnd != IntPtr.Zero && hWnd != m.HWnd && Control.FromHandle(hWnd) != null)
                     {

@@ -165,7 +165,8 @@ namespace MyApp.BaseForm
             foreach (TreeNode node in this.Config.Items)
             {
                 if (node.IsMeasurement) { continue; }
-                // Only the " *" marker is removed; a value in step with the device has no suffix.
+                // Only the " *" marker is removed; a value stored as "12.5 0" is saved with its "
+                // 0" suffix kept.
                 col.Add(new CalibrationItem(node.Label, node.Value.Replace(" *", "").Trim(), node.Unit));
             }
             return col;
@@ -189,7 +190,7 @@ namespace MyApp.BaseForm
                     }
                     else
                     {
-                        node.Value = value;
+                        node.Value = value + " 0";
                     }
                     
                     // The second argument differs from the edit path; the written value goes to
@@ -205,6 +206,8 @@ namespace MyApp.BaseForm
             // check.
             TreeNode node = this.Config.Items[0];
             string s_val = node.Value;
+            // A " 0" suffix is not removed here, so a value in step with the device is passed on
+            // with it.
             if (s_val.EndsWith(" *"))
             {
                 s_val=s_val.Replace(" *", "");
@@ -233,7 +236,7 @@ namespace MyApp.BaseForm
                     }
                     else
                     {
-                        node.Value = value;
+                        node.Value = value + " 0";
                     }
                 }
             }

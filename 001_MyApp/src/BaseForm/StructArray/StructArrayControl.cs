@@ -9,8 +9,9 @@ namespace MyApp.BaseForm.StructArray
 {
     /// <summary>
     /// The grid of a struct array: one column per ASAP2 item of CurrentOptions.GridColumns, one row
-    /// per element (GridRows). Matrix indices (row, col) start at 0; the grid indices in the event
-    /// arguments count the header row and column, so they are the matrix indices plus 1.
+    /// per element (GridRows). Matrix indices (row, col) start at 0; the grid indices of a cell edit
+    /// request count the header row and column (matrix indices plus 1), a check box change gives
+    /// the matrix indices.
     /// </summary>
     public class StructArrayControl : UserControl
     {
@@ -55,7 +56,7 @@ namespace MyApp.BaseForm.StructArray
                 {
                     bool v = !(_grid[e.ColumnIndex, e.RowIndex].Value as bool? ?? false);
                     SetChecked(e.RowIndex, e.ColumnIndex, v);
-                    CheckboxCellChanged?.Invoke(this, new CheckboxCellChangedEventArgs { GridRowIndex = e.RowIndex + 1, GridColIndex = e.ColumnIndex + 1, IsChecked = v });
+                    CheckboxCellChanged?.Invoke(this, new CheckboxCellChangedEventArgs { GridRowIndex = e.RowIndex, GridColIndex = e.ColumnIndex, IsChecked = v });
                 }
                 else GridCellModRequested?.Invoke(this, new GridCellModRequestedEventArgs { GridRowIndex = e.RowIndex + 1, GridColIndex = e.ColumnIndex + 1 });
             };

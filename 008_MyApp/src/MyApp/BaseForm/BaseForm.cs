@@ -954,7 +954,7 @@ namespace MyApp.BaseForm
           // node edited again since then keeps its suffix.
           if (_value == item.PhysValue.Trim())
           {
-            node.Value = _value;
+            node.Value = _value + FormConfigBase.SEPARATOR;
           }
         }
       }
