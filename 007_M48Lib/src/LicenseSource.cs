@@ -11,7 +11,7 @@ using Newtonsoft.Json;
 /// software code, and the licence validator that decides what it may do. The short names (fo, gf,
 /// fd, fe, ccc, ...) are the second naming layer of the same members.
 /// </summary>
-internal class LicenseSource
+internal partial class LicenseSource
 {
     private readonly FileVersionInfo version;
     private readonly ReleaseInfo release;
@@ -148,22 +148,13 @@ internal class LicenseSource
         internal ASAP2Lib.SectionsResources SectionsResources = new ASAP2Lib.SectionsResources();
     }
 
-    /// <summary>The update server's report on this release.</summary>
-    internal class ReportItem
+    /// <summary>The update server's report on this release (its query, gg, is in stubs/UpdateServer).</summary>
+    internal partial class ReportItem
     {
         internal enum RepErrors { NoError = 0, NoConnection, TimeOut, ServerError }
 
         internal RepErrors err;
         internal string prod_version;
         internal bool reg;
-
-        /// <summary>
-        /// Stand-in of the update and registration server, which cannot be reached here: it
-        /// always answers that there is no connection.
-        /// </summary>
-        internal static ReportItem gg(LicenseSource source)
-        {
-            return new ReportItem { err = RepErrors.NoConnection, prod_version = source.ccd };
-        }
     }
 }
