@@ -79,17 +79,23 @@ namespace Drivers
             return ccp.CONNECT(station, Timeout) ? 0 : Error;
         }
 
-        /// <summary>With the unlock feature on, answers the ECU's seed with the unlock key.</summary>
+        /// <summary>With the unlock feature on, answers the ECU's seed with the unlock key; with single page
+        /// mode on, the programming level's seed with its key. A reply that grants no privilege is an error.</summary>
         public static int Unlock()
         {
-            bool on;
-            if (!features.TryGetValue(PL.UNLOCK_KEY, out on) || !on)
-                return 0;
-            byte[] key;
-            keys.TryGetValue(PL.UNLOCK_KEY, out key);
-            byte[] six = new byte[6];
-            Array.Copy(key ?? new byte[0], six, Math.Min(6, key == null ? 0 : key.Length));
-            return ccp.GET_SEED(CCP.PrivilegeLevel.PL_CAL) && ccp.UNLOCK(six) ? 0 : Error;
+            foreach (PL level in new[] { PL.UNLOCK_KEY, PL.SINGLE_PAGEMODE })
+            {
+                bool on;
+                if (!features.TryGetValue(level, out on) || !on)
+                    continue;
+                byte[] key;
+                keys.TryGetValue(level, out key);
+                byte[] six = new byte[6];
+                Array.Copy(key ?? new byte[0], six, Math.Min(6, key == null ? 0 : key.Length));
+                if (!ccp.GET_SEED(level == PL.UNLOCK_KEY ? CCP.PrivilegeLevel.PL_CAL : CCP.PrivilegeLevel.PL_PGM) || !ccp.UNLOCK(six) || ccp.ReceivedMsg.Message.DATA[3] == 0)
+                    return Error;
+            }
+            return 0;
         }
 
         public static string GetStationID()
@@ -125,20 +131,32 @@ namespace Drivers
             return 0;
         }
 
-        /// <summary>Reads count bytes from the transfer address, which moves on by count.</summary>
+        /// <summary>Reads count bytes from the transfer address, which moves on by count, as UPLOADs of at
+        /// most USB_UPLOAD_BUFFER_SIZE bytes.</summary>
         public static int Upload(byte count, ref int moved, byte[] data)
         {
-            if (ccp == null || count > USB_UPLOAD_BUFFER_SIZE || !ccp.UPLOAD(count)) return Error;
-            Array.Copy(ccp.ReceivedMsg.Message.DATA, 3, data, 0, count);
+            if (ccp == null) return Error;
+            for (int at = 0; at < count; at += USB_UPLOAD_BUFFER_SIZE)
+            {
+                byte n = (byte)Math.Min(USB_UPLOAD_BUFFER_SIZE, count - at);
+                if (!ccp.UPLOAD(n)) return Error;
+                Array.Copy(ccp.ReceivedMsg.Message.DATA, 3, data, at, n);
+            }
             moved = count;
             return 0;
         }
 
-        /// <summary>Reads length bytes at address; moved tells how far the transfer address went.</summary>
+        /// <summary>Reads length bytes at address, as SHORT_UPs of at most USB_UPLOAD_BUFFER_SIZE bytes;
+        /// moved tells how far the transfer address went.</summary>
         public static int ShortUpload(byte length, byte extension, uint address, ref int moved, byte[] data)
         {
-            if (ccp == null || length > USB_UPLOAD_BUFFER_SIZE || !ccp.SHORT_UP(length, address, lsb)) return Error;
-            Array.Copy(ccp.ReceivedMsg.Message.DATA, 3, data, 0, length);
+            if (ccp == null) return Error;
+            for (int at = 0; at < length; at += USB_UPLOAD_BUFFER_SIZE)
+            {
+                byte n = (byte)Math.Min(USB_UPLOAD_BUFFER_SIZE, length - at);
+                if (!ccp.SHORT_UP(n, address + (uint)at, lsb)) return Error;
+                Array.Copy(ccp.ReceivedMsg.Message.DATA, 3, data, at, n);
+            }
             moved = 0; // SHORT_UP leaves the transfer address where it was
             return 0;
         }

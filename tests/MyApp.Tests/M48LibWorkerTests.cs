@@ -72,23 +72,33 @@ public class M48LibWorkerTests
         }
     }
 
-    [Fact]
-    public void CcpWorkerUploadsAndDownloadsAMemoryMap()
+    /// <summary>The LCAN worker meets an ECU with a seed and key: unlock and programming keys as the workspace holds them.</summary>
+    [Theory]
+    [InlineData("ccp_pcan", "")]
+    [InlineData("CCP via LIN-BUS (PEAK PCAN-LAN)", "A1B2C3D4E5F6")]
+    public void CcpWorkerUploadsAndDownloadsAMemoryMap(string type, string key)
     {
-        using (CcpEcu ecu = CcpEcu.Start(CcpSetting))
+        using (CcpEcu ecu = CcpEcu.Start(CcpSetting + (key == "" ? "" : ";seed=12345678;key=" + key)))
         {
             ecu.Load(Enumerable.Range(1, 16).Select(i => (byte)i).ToArray(), 0x1000);
-            MyApp.Workspace ws = CcpWorkspace("ccp_pcan");
-            BaseWorker worker = WorkerHelper.WorkerItems.CreateInstance("ccp_pcan", ws, Forms(ws));
+            MyApp.Workspace ws = CcpWorkspace(type);
+            ws.UnlockStringIsHexValues = true; ws.UnlockString = ws.PGM_UnlockString = key;
+            ws.MemoryMaps[0].NonVolatileMemory = key == ""; // LCAN to RAM: its flash path sends S19 text, placeholder-bound
+            BaseWorker worker = WorkerHelper.WorkerItems.CreateInstance(type, ws, Forms(ws));
             RunWorkerCompletedEventArgs done = null;
             worker.RunCompleted += (s, e) => done = e;
-            Assert.True(worker.RunUpload(new BaseWorker.UploadParams(ws.MemoryMaps[0])));
-            Pump(() => done != null);
-            BaseWorker.UploadResult up = (BaseWorker.UploadResult)done.Result;
-            Assert.False(up.CurrentWorkerResult.HasError, up.CurrentWorkerResult.ErrorString());
-            Assert.Equal(Enumerable.Range(1, 16).Select(i => (byte)i), up.Blocks.GetBytes(0x1000, 16));
+            Func<byte[]> upload = () =>
+            {
+                done = null;
+                Assert.True(worker.RunUpload(new BaseWorker.UploadParams(ws.MemoryMaps[0])));
+                Pump(() => done != null);
+                BaseWorker.UploadResult up = (BaseWorker.UploadResult)done.Result;
+                Assert.False(up.CurrentWorkerResult.HasError, up.CurrentWorkerResult.ErrorString());
+                return up.Blocks.GetBytes(0x1000, 16);
+            };
+            byte[] image = upload();
+            Assert.Equal(Enumerable.Range(1, 16).Select(i => (byte)i), image);
 
-            byte[] image = up.Blocks.GetBytes(0x1000, 16);
             image[4] = 0xAB;
             byte[] record = new byte[] { 16, 0x10, 0x00, 0 }.Concat(image).ToArray();
             string hex = Path.GetTempFileName() + ".hex"; // Intel HEX: one data record at 0x1000, then the end record
@@ -97,8 +107,15 @@ public class M48LibWorkerTests
             Assert.True(worker.RunDownload(new BaseWorker.DownloadParams(M48Lib.Utils.Common.GetFileFormat(hex), ws.MemoryMaps[0]) { Tag = File.ReadAllText(hex) }));
             Pump(() => done != null);
             Assert.False(((BaseWorker.WorkerResult)done.Result).HasError);
-            Assert.Equal(0xAB, ecu.Peek(0x1004));
-            Assert.Equal(0x04, ecu.Peek(0x1003));
+            Assert.Equal(image, upload());
+            if (key == "") return;
+
+            ws.UnlockString = "000000000000"; // a wrong key
+            done = null;
+            Assert.True(worker.RunMain());
+            Pump(() => done != null, 60000);
+            Assert.Equal("[ERROR]:Error establishing a CCP session", ((BaseWorker.WorkerResult)done.Result).ErrorString());
+            Assert.False(worker.Connected);
         }
     }
 
