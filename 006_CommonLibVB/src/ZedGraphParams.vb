@@ -400,7 +400,7 @@ Public Class ZedGraphParams
         With GraphControl.GraphPane
 
             ' Create graph
-            Dim line_list As New RollingPointPairList(3 Mod 180)
+            Dim line_list As New RollingPointPairList(DEFAULT_LIMIT)
             Dim line_symbol As SymbolType = SymbolType.None
 
             Dim line_item As LineItem = .AddCurve(p_name, line_list, p_color, line_symbol)

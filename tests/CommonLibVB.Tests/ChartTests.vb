@@ -12,7 +12,7 @@ Public Class ChartTests
             chart.AddObject(New ZedGraphVar(0, "Speed", "km/h", 0, 200, 0, 200))
             chart.RecorderStart()
             Dim t0 As Date = Date.Now
-            For i As Integer = 1 To 3
+            For i As Integer = 1 To 5
                 chart.UpdateObject(0, "Speed", CStr(i * 10), False, t0.AddSeconds(i))
             Next
             chart.UpdateObject(0, "Unknown", "5", False, t0)
@@ -25,8 +25,8 @@ Public Class ChartTests
             Dim ws As Worksheet = ExcelXmlWorkbook.Import(xls)("Sheet1")
             Assert.Equal("Speed [km/h]", ws(0, 0).Value)
             Assert.Equal("Y", ws(1, 1).Value)
-            Assert.Equal(New Double() {10, 20, 30}, Enumerable.Range(2, 3).Select(Function(r) CDbl(ws(1, r).Value)).ToArray())
-            Assert.True(ws(0, 5).IsEmpty)
+            Assert.Equal(New Double() {10, 20, 30, 40, 50}, Enumerable.Range(2, 5).Select(Function(r) CDbl(ws(1, r).Value)).ToArray())
+            Assert.True(ws(0, 7).IsEmpty)
 
             chart.SaveOptions(Path.Combine(tmp, "opt.bin"))
             Dim other As New ZedGraphParams()
