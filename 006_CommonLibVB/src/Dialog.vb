@@ -239,7 +239,7 @@ Public Module Dialog
                     For i As Integer = 0 To arr.Length() - 2
                         If (_tipo_file And arr(i)) Then
                             n += 1
-                            If (n = file_dialog.FilterIndex) Then
+                            If (n = file_dialog.FilterIndex - 1) Then
                                 Return arr(i)
                             End If
                         End If

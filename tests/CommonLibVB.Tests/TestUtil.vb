@@ -24,6 +24,16 @@ Module TestUtil
         Return o.GetType().GetMethod(name, Flags).Invoke(o, args)
     End Function
 
+    ''' <summary>Runs act while a timer hands each modal window that opens to answer, once.</summary>
+    Sub Answering(ByVal answer As Action(Of Form), ByVal act As Action)
+        Dim seen As New HashSet(Of Form)
+        Using t As New Timer With {.Interval = 50}
+            AddHandler t.Tick, Sub() Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso seen.Add(f)).ToList().ForEach(answer)
+            t.Start()
+            act()
+        End Using
+    End Sub
+
     ''' <summary>A DataGridView with one text column per name.</summary>
     Function Grid(ByVal names As String(), ByVal ParamArray rows As Object()()) As DataGridView
         Dim g As New DataGridView With {.AllowUserToAddRows = False}

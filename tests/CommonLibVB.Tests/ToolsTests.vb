@@ -70,5 +70,15 @@ Public Class ToolsTests
         End Using
         Assert.Equal({"HEX", "D2XX_BIN_DATA"}, Dialog.DialogExt.GetTipoFileSupported(Dialog.DialogExt.TipoFile.HEX Or Dialog.DialogExt.TipoFile.D2XX_BIN_DATA).ToArray())
         Assert.Equal(Dialog.DialogExt.TipoFile.ERRORE, d.GetTipoFile())
+        ' The user picks filter entry 3 (after "All files" and HEX) and opens a file.
+        Dim file As String = Path.Combine(NewDir(), "sw.ecu_update_archive")
+        IO.File.WriteAllText(file, "")
+        Dim fd = Function(f As Form, name As String) GetType(FileDialog).GetField(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Member(f, "owner"))
+        Answering(Sub(f)
+                      CType(fd(f, "fileTypeComboBox"), ComboBox).SelectedIndex = 2
+                      CType(fd(f, "fileNameComboBox"), ComboBox).Text = file
+                      CType(fd(f, "openSaveButton"), Button).PerformClick()
+                  End Sub, Sub() Assert.Equal(DialogResult.OK, d.OpenFile()))
+        Assert.Equal(Dialog.DialogExt.TipoFile.ECU_UPDATE_ARCHIVE, d.GetTipoFile())
     End Sub
 End Class
