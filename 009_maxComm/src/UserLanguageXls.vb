@@ -509,7 +509,7 @@ Public Class UserLanguageXls
 
         If Not m_enabled Then Exit Sub
 
-        ' Once the user answers OK, later duplicates are no longer asked about and are
+        ' Once the user answers Yes to all, later duplicates are no longer asked about and are
         ' overwritten. No keeps the existing texts of this one row. Cancel stops the whole import,
         ' but rows already written stay in the workbook.
         Dim skip_all As Boolean = False
@@ -538,14 +538,15 @@ Public Class UserLanguageXls
 
                         Dim a As New DialogBoxMemory(riga_db, LANGUAGE_XLS_ERR3_5)
 
-                        Select Case a.ShowDialog
-                            Case DialogResult.OK
+                        a.ShowDialog()
+                        Select Case a.DialogResult
+                            Case DialogBoxMemory.Result.YesToAll
                                 skip_all = True
 
-                            Case DialogResult.No
+                            Case DialogBoxMemory.Result.No
                                 ripeti = False
 
-                            Case DialogResult.Cancel
+                            Case DialogBoxMemory.Result.Cancel
                                 Exit Sub
                         End Select
 

@@ -21,7 +21,7 @@ Public Class LanguageTests
         Dim wb As New ExcelXmlWorkbook()
         Fill(wb("LANGUAGES"), {"TAG", "", "DESCRIPTION", "IMAGE"}, {"EN", "", "English", "en"}, {"IT", "", "Italiano", "it"})
         Dim head() As String = {"NAME", "TXT_EN", "TXT_IT", "CMT_EN", "CMT_IT"}
-        Fill(wb("TABLES"), head)
+        Fill(wb("TABLES"), head, {"T1", "old1"}, {"T2", "old2"})
         Fill(wb("TEXTS"), head, {"HELLO", "Hello", "Ciao", "greeting", ""}, {"BYE", "Bye", "", "", ""})
         Fill(wb("COMBO"), head)
         wb.Export(f & "plain.xls")
@@ -35,6 +35,30 @@ Public Class LanguageTests
         Assert.Equal("EN", lang.CurrentLanguageTag)
         Assert.Equal("Hello", lang.GetText_MainText("HELLO"))
         Assert.Equal("NOT_THERE", lang.GetText_MainText("NOT_THERE"))
+
+        ' import two controls whose keys are there: "Yes to all" on the first question replaces both
+        Dim list As New max_Controlli.tag_CONTROLLO_BLUE_List()
+        For Each k In {"T1", "T2"}
+            Dim c As New max_Controlli.tag_CONTROLLO_BLUE()
+            c.value(max_Controlli.tag_CONTROLLO_BLUE.ControlId.IDENTIFICATORE) = k
+            c.value(max_Controlli.tag_CONTROLLO_BLUE.ControlId.ETICHETTA_ENGLISH) = "new" & k
+            list.Items.Add(c)
+        Next
+        Dim asked As Integer = 0
+        Using t As New Timer With {.Interval = 50}
+            AddHandler t.Tick, Sub()
+                                   ' any other window (an error box) is closed, so nothing waits for an answer
+                                   For Each d In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
+                                       If TypeOf d IsNot DialogBoxMemory Then d.Close() : Continue For
+                                       asked += 1
+                                       CType(d.Controls.Find("YesToAll_Button", True)(0), Button).PerformClick()
+                                   Next
+                               End Sub
+            t.Start()
+            lang.PopulateDbTableFromBlueList(list)
+        End Using
+        Assert.Equal(1, asked)
+        Assert.Equal({"newT1", "newT2"}, {lang.GetText_TableLabel("T1"), lang.GetText_TableLabel("T2")})
         ' choose Italian from the menu; an empty cell falls back to English
         button.DropDownItems(1).PerformClick()
         Assert.Equal("Ciao", lang.GetText_MainText("HELLO"))
