@@ -3,12 +3,12 @@ Public Class LC02_message_received
 
     Public ReturnCode As Integer = 0
     Public AckValue As AckValues = 0
-    Public local_buffer(90) As Byte
+    Public local_buffer(C_LC02.LC02_MSG_SIZE - 1) As Byte
     Public local_buffer_len As UInt16 = 0
     Public start_offset As UInt16 = 0
     Public read_time(3) As Byte
 
-    Public rx_buffer(225) As Byte
+    Public rx_buffer(C_LC02.LC02_MSG_SIZE - 1) As Byte
     Public rx_index As UInt16 = 0
     Private crc16 As New max_crc.Crc16plus
     Private cs_o512 As New max_crc.Checksum_Max
@@ -200,7 +200,7 @@ Public Class LC02_message_received
                             Me.local_buffer_len += 1
                         Next
                     Case CMD_read_param
-                        For k As Integer = 0 To (l4 - 4 - 1)
+                        For k As Integer = 0 To (l4 - 5 - 1)
                             Me.local_buffer(Me.local_buffer_len) = Me.rx_buffer(3 + k)
                             Me.local_buffer_len += 1
                         Next

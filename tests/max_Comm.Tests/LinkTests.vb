@@ -87,6 +87,12 @@ Public Class LinkTests
             Assert.True(ex.App_4B_Address_Write(&H200, New Byte() {9, 8, 7}))
             Assert.True(ex.App_4B_Address_Read(&H200, 3))
             Assert.Equal(New Byte() {9, 8, 7}, ex.Get_Local_Buffer().Take(3).ToArray())
+            ' a chunk as large as ProcomWorker reads
+            For i As Integer = 0 To 249
+                peer.Memory(&H400 + i) = CByte(i)
+            Next
+            Assert.True(ex.App_4B_Address_Read(&H400, 250))
+            Assert.Equal(peer.Memory.Skip(&H400).Take(250), ex.Get_Local_Buffer().Take(ex.Get_Local_Buffer_Len()))
             ex.CloseComPort()
             peer.Close()
         Finally
