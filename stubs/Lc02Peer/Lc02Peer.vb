@@ -2,7 +2,8 @@
 ' memory image, for tests and tries without hardware. It reads standard LC02 frames
 ' [len_hi][len_lo][cmd][payload][crc_lo][crc_hi] (CRC max_Crc.Crc16plus over the earlier bytes) and
 ' answers connect, version, set bit rate, 4-byte address read and write and the multi-address read
-' in the same framing, with max_Comm's C_LC02 codes. On Linux it sits on one end of a pseudo-terminal
+' in the same framing, with max_Comm's C_LC02 codes; a request outside the memory image gets an ack
+' frame (CMD_ack) carrying Nack. On Linux it sits on one end of a pseudo-terminal
 ' pair (socat), the program's serial port on the other; the port name is a setting (LC02_PEER_PORT).
 Imports System.IO.Ports
 Imports System.Threading
@@ -89,9 +90,11 @@ Public Class Lc02Peer
             Case C_LC02.CMD_ADDRESS_READ_01
                 Dim a As Long = Address(p, 0)
                 Dim r(p(4) - 1) As Byte
+                If a + r.Length > Memory.Length Then Return Nack(cmd)
                 Array.Copy(Memory, a, r, 0, r.Length)
                 Return Frame(cmd, r)
             Case C_LC02.CMD_ADDRESS_WRITE_01
+                If Address(p, 0) + p.Length - 4 > Memory.Length Then Return Nack(cmd)
                 Array.Copy(p, 4, Memory, Address(p, 0), p.Length - 4)
                 Return Frame(cmd, {ACK})
             Case C_LC02.CMD_ADDRESS_READ_MULTI
@@ -102,6 +105,7 @@ Public Class Lc02Peer
                 Dim r As New List(Of Byte) From {p(0), p(1)}
                 For pos As Integer = bc.avx(4) To p.Length - bc.avx(4) Step bc.avx(4)
                     Dim offset As Integer = (CInt(p(pos + bc.avx(0))) << bc.avx(9)) Or p(pos + bc.avx(1))
+                    If base + offset + 4 > Memory.Length Then Return Nack(cmd)
                     For k As Integer = 0 To 3
                         r.Add(Memory(base + offset + k))
                     Next
@@ -109,6 +113,11 @@ Public Class Lc02Peer
                 Return Frame(cmd, r)
         End Select
         Return Nothing
+    End Function
+
+    ''' <summary>The refusal: an ack frame that echoes the command and carries Nack where the receiver reads it.</summary>
+    Private Function Nack(ByVal cmd As Byte) As Byte()
+        Return Frame(CMD_ack, New Byte() {cmd, 0, LC02_message_received.AckValues.Nack})
     End Function
 
     Private Shared Function Address(ByVal p() As Byte, ByVal i As Integer) As Long
