@@ -221,7 +221,7 @@ namespace ASAP2Lib
 
             public void UpdateMeasurementValue(T_MEASUREMENT m, byte[] b)
             {
-                Value = m.Bytes_to_PHYS(b, 0);
+                Value = m.Bytes_to_PHYS((byte[])b.Clone(), 0);
                 SetRaw(m.Bytes_to_INT_Value(b, 0), m.Get_DataType_Size());
                 displayMin = ParseOrNaN(m.DisplayMin());
                 displayMax = ParseOrNaN(m.DisplayMax());
@@ -235,7 +235,7 @@ namespace ASAP2Lib
             /// <summary>Shows the value with the suffix appended; returns the value alone.</summary>
             public string UpdateAdjustableValue(T_CHARACTERISTIC c, byte[] b, string suffix)
             {
-                string value = c.Bytes_to_PHYS(b, 0);
+                string value = c.Bytes_to_PHYS((byte[])b.Clone(), 0);
                 Value = value + suffix;
                 SetRaw(c.Bytes_to_INT_Value(b, 0), c.Get_RECORD_LAYOUT__DataType_Size());
                 return value;

@@ -51,6 +51,23 @@ public class SectionsFormTests
     }
 
     [Fact]
+    public void BigEndianFloatItemsReadTheCallersBytesUnchanged()
+    {
+        var a = new ASAP2(File.ReadAllText("test.a2l").Replace("UWORD", "FLOAT32_IEEE"), "Engine", false);
+        var form = new ASAP2_SectionsForm(a, true);
+        // 200.0f, most significant byte first; each read leaves the bytes for the next form.
+        var b = new byte[] { 0x43, 0x48, 0, 0 };
+        TreeNode m = form.Roots[0].Children[0], c = form.Roots[1].Children[1];
+        for (int i = 0; i < 2; i++)
+        {
+            m.UpdateMeasurementValue(a.Get_MeasurementObject("EngineTemp"), b);
+            Assert.Equal(new[] { "60.0", "0x43480000" }, new[] { m.Value, m.HexValue });
+            Assert.Equal("60.0", c.UpdateAdjustableValue(a.Get_AdjustableObject("TempLimit"), b, ""));
+            Assert.Equal("0x43480000", c.HexValue);
+        }
+    }
+
+    [Fact]
     public void NodesRoundTripThroughXmlAndAreFoundByLabel()
     {
         var nodes = new TreeNodes
