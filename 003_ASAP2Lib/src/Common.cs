@@ -317,7 +317,9 @@ namespace ASAP2Lib
             byte n = getDecimalPlacesFromProjectNoFormat(format_string);
             if(n >= MAX_DECIMAL_PLACES) format_string = DEFAULT_FORMAT;
 
-            string a = format_string.Trim().TrimStart('"', '%');
+            string a = format_string.Trim();
+            if(!a.StartsWith("\"")) return "";
+            a = a.Remove(0, 1);
 
             int opc = a.IndexOf('.');
             if(opc == -1) return "";

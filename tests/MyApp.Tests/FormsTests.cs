@@ -78,6 +78,7 @@ public class FormsTests : IDisposable
     static IEnumerable<Control> All(Control c) => c.Controls.Cast<Control>().SelectMany(x => new[] { x }.Concat(All(x)));
     static T Find<T>(Control c) => All(c).OfType<T>().First();
     static object Prop(object o, string name) => o.GetType().GetProperty(name).GetValue(o);
+    static object Field(object o, string name) => o.GetType().GetField(name, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).GetValue(o);
     static void Click(Control c) => c.GetType().GetMethod("OnClick", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(c, new object[] { EventArgs.Empty });
 
     // What the control paints.
@@ -127,11 +128,21 @@ public class FormsTests : IDisposable
         else if (kind == "Graphic")
             Assert.Equal(1, Find<ZedGraph.ZedGraphControl>(f).GraphPane.CurveList[0].Points.Count);
         else if (kind == "LinearGauge")
-            Assert.Equal("10.0", shown.GetType().GetField("strValue", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).GetValue(shown));
+        {
+            Assert.Equal("10.0", Field(shown, "strValue"));
+            // A scale number as the gauge paints it.
+            Assert.Equal("-40", (-40f).ToString((string)Field(shown, "strFormat")));
+        }
         else if (kind == "LedDisplay")
             Assert.NotEqual(before, Snap(shown));
         else
-            Assert.Equal(10f, Prop(All(f).First(c => c.GetType().Name == "MeterEx"), "Value"));
+        {
+            var meter = All(f).First(c => c.GetType().Name == "MeterEx");
+            Assert.Equal(10f, Prop(meter, "Value"));
+            // The value text as the dial gauge paints it.
+            if (kind == "AdvGauge")
+                Assert.Equal("10", 10f.ToString((string)Prop(meter, "FormatString")));
+        }
     }
 
     [Fact]
