@@ -249,12 +249,16 @@ public class FormsTests : IDisposable
         var f = forms.CreateBaseForm(CompHelper.CompItems.Find(".FormConfigCustomPanel"), 480);
         Point p = f.PointToScreen(new Point(10, 40));
         f.AddNode(Node("EngineTemp"), p);
-        f.AddNode(Node("TempLimit"), new Point(p.X, p.Y + 40));
+        f.AddNode(Node("RpmLimit"), new Point(p.X, p.Y + 40));
         ReadMeasurement("10");
         Assert.Equal("10.0", Find<MyApp.BaseForm.Controls.CustomPanelDataLabel>(f).Text.Trim());
+        var editor = Find<MyApp.BaseForm.Controls.CustomPanelDataNumericUpDown>(f);
+        // 6000 with no decimals: under Mono the editor's own text does not change before the read.
+        ReadAdjustable("RpmLimit", new byte[] { 0x70, 0x17 });
+        Assert.Equal(6000m, editor.Value);
 
-        Find<MyApp.BaseForm.Controls.CustomPanelDataNumericUpDown>(f).Value = 35;
-        Assert.Equal(new byte[] { 150, 0 }, A2.Get_AdjustableObject("TempLimit").PHYS_to_Bytes(forms.PullAdjustablesToWrite().Single().PhysValue));
+        editor.Value = 35;
+        Assert.Equal(new byte[] { 35, 0 }, A2.Get_AdjustableObject("RpmLimit").PHYS_to_Bytes(forms.PullAdjustablesToWrite().Single().PhysValue));
     }
 
     [Fact]

@@ -1559,7 +1559,7 @@ namespace MyApp.BaseForm
                     {
                         var value = item.UpdateAdjustableValue(adjust, calibration_item.PhysValues[0], add_mod_suffix ? " (Mod)" : "");
                         item.Value = value;
-                        if (adjust.Could_Be_CheckBox())
+                        if (adjust.Is_Combo() && adjust.Could_Be_CheckBox())
                         {
                             ((CustomPanelDataCheckBox)this._resizer.GetItemData(item.Label)).SetState(
                                 adjust.Combo_Value_Is_CheckBox_True(value));
@@ -1639,7 +1639,7 @@ namespace MyApp.BaseForm
 
                 t.Value = value;
 
-                if (item.Section.Could_Be_CheckBox())
+                if (item.Section.Is_Combo() && item.Section.Could_Be_CheckBox())
                 {
                     var ctrl = this._resizer.GetItemData(t.Label);
                     var asp2_item = this._current_asap2.Get_AdjustableObject(t.Label);

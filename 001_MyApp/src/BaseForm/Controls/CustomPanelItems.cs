@@ -153,6 +153,14 @@ namespace MyApp.BaseForm.Controls
             SkipMod = skip;
         }
 
+        // Mono's NumericUpDown can leave a Text it is given out of Value and later reset the text, so
+        // setting Text sets Value as SetText does.
+        public override string Text
+        {
+            get { return base.Text; }
+            set { base.Text = value; SetText(value); }
+        }
+
         protected override void OnValueChanged(EventArgs e)
         {
             base.OnValueChanged(e);
