@@ -199,7 +199,8 @@ namespace M48Lib.Forms
 
         void CloseWorkspace()
         {
-            worker?.Cancel();
+            if (worker != null && worker.IsBusy())
+                worker.Cancel();
             baseForms.RemoveAll();
             if (sectionsForm != null)
             {
