@@ -267,8 +267,10 @@ namespace M48Lib.Forms
 
             // The watcher only follows the one rules file. Its directory and filter are rebuilt on
             // every workspace load, so it always tracks the current workspace.
+            WorkspaceWatcher.EnableRaisingEvents = false;
             WorkspaceWatcher.Path = Path.GetDirectoryName(tempFile);
             WorkspaceWatcher.Filter = Path.GetFileName(tempFile);
+            WorkspaceWatcher.EnableRaisingEvents = true;
 
             ProgressValue = 0;
         }
