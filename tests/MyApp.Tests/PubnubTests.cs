@@ -7,12 +7,14 @@ using CAN_LIB.Peak.Can.Basic;
 using M48Lib.Communication.Data;
 using M48Lib.Communication.Workers;
 using M48Lib.Forms;
+using M48Lib.Forms.Connects;
 using MyApp.FormConfig;
 using Xunit;
 
 // Remote calibration: the admin side (WorkspaceSync, as the main window creates it) and the station
-// side (PubnubUserManager, as the connect window creates it, running CcpLcanDirectWorker against the
-// CCP ECU stand-in) meet through the PubnubApi stand-in, in one process.
+// side (the connect window, which announces the firmware its driver reads from the ECU, and its
+// PubnubUserManager, running CcpLcanDirectWorker against the CCP ECU stand-in) meet through the
+// PubnubApi stand-in, in one process.
 public class PubnubTests
 {
     /// <summary>Waits on this thread, which runs the station's invokes and the admin's timer meanwhile.</summary>
@@ -23,34 +25,49 @@ public class PubnubTests
         Assert.True(done());
     }
 
-    static WorkspaceSync StartAdmin(Action start, Action<string, int> publishConnectInfo, string fw)
+    /// <summary>A station's ECU, its driver connected to it as the station's connected workspace leaves it.</summary>
+    static CcpEcu StationEcu(string id)
+    {
+        CcpEcu ecu = CcpEcu.Start("cro=0x6A0;dto=0x6A1;station=0x21;id=" + id);
+        Drivers.LcanDriver.SetCRO(0x6A0);
+        Drivers.LcanDriver.SetDTO(0x6A1);
+        Drivers.LcanDriver.SetStationAddress(0x21);
+        Assert.Equal(0, Drivers.LcanDriver.Connect());
+        return ecu;
+    }
+
+    /// <summary>The connect window, as the launcher starts it for a connect product.</summary>
+    static ConnectForm NewStation()
+    {
+        M48LibTests.BehindLicence();
+        return new ConnectForm();
+    }
+
+    /// <summary>The connect window's load starts its station, and its alive timer announces it until the admin lists it.</summary>
+    static WorkspaceSync StartAdmin(ConnectForm form, string ecu_id)
     {
         WorkspaceSync admin = new WorkspaceSync("ADMIN");
         admin.StartSubscribe();
-        start();
-        Pump(() => { publishConnectInfo(fw, 7); Thread.Sleep(100); return admin.ConnectInfos.Count == 1; });
+        form.Show();
+        Pump(() => admin.ConnectInfos.Count == 1);
+        Assert.Equal(ecu_id, admin.ConnectInfos[0].FirmwareVersion);
+        M48LibTests.Field<System.Windows.Forms.Timer>(form, "aliveTimer").Stop();
         AppContext.GlobalState = new ASAP2(M48LibTests.A2L, "M", false, null, "");
         return admin;
-    }
-
-    static PubnubUserManager NewStation(M48Lib.Main.ChatForm chat)
-    {
-        M48LibTests.BehindLicence();
-        IntPtr handle = chat.Handle; // the connect window's thread, where the station builds its worker
-        return new PubnubUserManager((type, status) => { }, chat);
     }
 
     [Fact]
     public void AdminAndStationRunASessionAgainstTheEcu()
     {
-        using (CcpEcu ecu = CcpEcu.Start("cro=0x6A0;dto=0x6A1;station=0x21;id=FW1.02"))
+        using (CcpEcu ecu = StationEcu("FW1.02"))
         {
             ecu.Load(new byte[] { 0x00, 0xFA }, 0x1000); // EngineTemp 85
             ecu.Load(new byte[] { 0x00, 0xB4 }, 0x2000); // TempLimit 50
-            M48Lib.Main.ChatForm chat = new M48Lib.Main.ChatForm();
-            PubnubUserManager station = NewStation(chat);
-            WorkspaceSync admin = StartAdmin(station.Start, station.PublishConnectInfo, "FW1.02");
-            Assert.Equal("00000007, cS : " + AppContext.Environment2.gf() + ", Fw : FW1.02", admin.ConnectInfos[0].GetMenuText());
+            ConnectForm form = NewStation();
+            WorkspaceSync admin = StartAdmin(form, "FW1.02");
+            PubnubUserManager station = M48LibTests.Field<PubnubUserManager>(form, "pubnub");
+            M48Lib.Main.ChatForm chat = M48LibTests.Field<M48Lib.Main.ChatForm>(station, "chatForm");
+            Assert.Equal("00000000, cS : " + AppContext.Environment2.gf() + ", Fw : FW1.02", admin.ConnectInfos[0].GetMenuText());
 
             MyApp.Workspace ws = new MyApp.Workspace(true)
             {
@@ -98,28 +115,36 @@ public class PubnubTests
     [Fact]
     public void TheStationRefusesAWorkspaceWithoutWorkerAndTheAdminHearsIt()
     {
-        PubnubUserManager station = NewStation(new M48Lib.Main.ChatForm());
-        WorkspaceSync admin = StartAdmin(station.Start, station.PublishConnectInfo, "FW3");
-        WorkspaceSync.WorkerCompletedArgs done = null;
-        admin.WorkerCompleted += (s, e) => done = e;
-        Assert.True(admin.TryStartWorkspace(admin.ConnectInfos[0].GetMenuText(), new MyApp.Workspace(true) { ExpectedFirmwareVersion = "FW3" }));
-        Pump(() => done != null);
-        Assert.Equal("No Worker!", done.Result.Message);
-        Assert.False(station.IsStarted());
+        using (StationEcu("FW3"))
+        {
+            ConnectForm form = NewStation();
+            WorkspaceSync admin = StartAdmin(form, "FW3");
+            WorkspaceSync.WorkerCompletedArgs done = null;
+            admin.WorkerCompleted += (s, e) => done = e;
+            Assert.True(admin.TryStartWorkspace(admin.ConnectInfos[0].GetMenuText(), new MyApp.Workspace(true) { ExpectedFirmwareVersion = "FW3" }));
+            Pump(() => done != null);
+            Assert.Equal("No Worker!", done.Result.Message);
+            Assert.False(M48LibTests.Field<PubnubUserManager>(form, "pubnub").IsStarted());
+            Drivers.LcanDriver.CloseCommunication();
+        }
     }
 
     [Fact]
     public void AWorkspacePartNotAcknowledgedEndsTheSessionWithAnError()
     {
-        PubnubMessenger station = new PubnubMessenger("PRG", "SW_LOST");
-        WorkspaceSync admin = StartAdmin(station.Connect, station.PublishConnectInfo, "FW2");
-        station.Disconnect(new BaseWorker.WorkerResult());
-        WorkspaceSync.WorkerCompletedArgs done = null;
-        admin.WorkerCompleted += (s, e) => done = e;
-        Assert.True(admin.TryStartWorkspace(admin.ConnectInfos[0].GetMenuText(), new MyApp.Workspace(true) { ExpectedFirmwareVersion = "FW2" }));
-        Pump(() => done != null, 20);
-        Assert.True(done.Result.HasError);
-        Assert.Equal(Strings.PC_Workspace_SendFail, done.Result.Message);
-        Assert.False(admin.IsBusy);
+        using (StationEcu("FW2"))
+        {
+            ConnectForm form = NewStation();
+            WorkspaceSync admin = StartAdmin(form, "FW2");
+            M48LibTests.Field<PubnubMessenger>(M48LibTests.Field<PubnubUserManager>(form, "pubnub"), "messenger").Disconnect(new BaseWorker.WorkerResult());
+            WorkspaceSync.WorkerCompletedArgs done = null;
+            admin.WorkerCompleted += (s, e) => done = e;
+            Assert.True(admin.TryStartWorkspace(admin.ConnectInfos[0].GetMenuText(), new MyApp.Workspace(true) { ExpectedFirmwareVersion = "FW2" }));
+            Pump(() => done != null, 20);
+            Assert.True(done.Result.HasError);
+            Assert.Equal(Strings.PC_Workspace_SendFail, done.Result.Message);
+            Assert.False(admin.IsBusy);
+            Drivers.LcanDriver.CloseCommunication();
+        }
     }
 }

@@ -45,7 +45,7 @@ namespace M48Lib.Forms.Connects
 
         private void OnAliveTick(object sender, EventArgs e)
         {
-            pubnub.PublishConnectInfo(Text, 0);
+            pubnub.PublishConnectInfo(Drivers.LcanDriver.GetStationID(), 0);
         }
 
         private void SetStatus(ReportType type, object status)
