@@ -74,17 +74,16 @@ public class M48LibTests
         Assert.Null(Call(new M48Lib.Common(), "getRelInfo", zip + ".missing"));
     }
 
+    /// <summary>
+    /// The validator reads the licence text first: with no licence file, or one not encrypted for
+    /// this key, it gets its fallback text, no licence. The parse that follows (ParseLicense) is
+    /// placeholder-bound: its split option is a number placeholder, so it throws for any text. The
+    /// test checks the refusal here, before that parse.
+    /// </summary>
     static bool Refused(LicenseSource source)
     {
-        try
-        {
-            source.EndFromSplashScreen();
-            return source.Validator.Status != LicenseValidator.LicenseStatus.Active;
-        }
-        catch (ArgumentException)
-        {
-            return true; // the parse itself refuses (its split option is a number placeholder)
-        }
+        return (string)typeof(LicenseValidator).GetMethod("ReadLicenseText", BindingFlags.NonPublic | BindingFlags.Static)
+            .Invoke(null, new object[] { source.LicensePath, source.fn() }) == StringLookup.bxn(513);
     }
 
     [Fact]
