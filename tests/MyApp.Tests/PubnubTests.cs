@@ -108,7 +108,8 @@ public class PubnubTests
             WorkspaceSync.WorkerCompletedArgs done = null;
             admin.WorkerCompleted += (s, e) => done = e;
             M48LibTests.Field<BaseWorker>(station, "worker").Cancel();
-            Pump(() => done != null && !admin.IsBusy && !station.IsStarted());
+            Pump(() => done != null && !admin.IsBusy);
+            form.Close();
         }
     }
 
@@ -124,7 +125,9 @@ public class PubnubTests
             Assert.True(admin.TryStartWorkspace(admin.ConnectInfos[0].GetMenuText(), new MyApp.Workspace(true) { ExpectedFirmwareVersion = "FW3" }));
             Pump(() => done != null);
             Assert.Equal("No Worker!", done.Result.Message);
-            Assert.False(M48LibTests.Field<PubnubUserManager>(form, "pubnub").IsStarted());
+            // After the session the connect window offers the station again.
+            Pump(() => M48LibTests.Field<PubnubUserManager>(form, "pubnub").IsStarted() && M48LibTests.Field<System.Windows.Forms.Timer>(form, "aliveTimer").Enabled);
+            form.Close();
             Drivers.LcanDriver.CloseCommunication();
         }
     }

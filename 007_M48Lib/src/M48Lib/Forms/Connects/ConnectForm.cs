@@ -33,6 +33,9 @@ namespace M48Lib.Forms.Connects
             M48Lib.Main.ChatForm chat = new M48Lib.Main.ChatForm();
             IntPtr handle = chat.Handle;
             pubnub = new PubnubUserManager(SetStatus, chat) { ParentControl = this };
+            // No announcement (a driver read) while a session uses the driver; after it, the station is offered again.
+            pubnub.SessionStared += (s, a) => BeginInvoke(new Action(aliveTimer.Stop));
+            pubnub.SessionCompleted += (s, a) => BeginInvoke(new Action(() => { pubnub.Start(); aliveTimer.Start(); }));
             pubnub.Start();
             aliveTimer.Start();
         }
