@@ -78,7 +78,6 @@ public class FormsTests : IDisposable
     static IEnumerable<Control> All(Control c) => c.Controls.Cast<Control>().SelectMany(x => new[] { x }.Concat(All(x)));
     static T Find<T>(Control c) => All(c).OfType<T>().First();
     static object Prop(object o, string name) => o.GetType().GetProperty(name).GetValue(o);
-    static object Field(object o, string name) => o.GetType().GetField(name, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).GetValue(o);
     static void Click(Control c) => c.GetType().GetMethod("OnClick", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(c, new object[] { EventArgs.Empty });
 
     // What the control paints.
@@ -129,9 +128,9 @@ public class FormsTests : IDisposable
             Assert.Equal(1, Find<ZedGraph.ZedGraphControl>(f).GraphPane.CurveList[0].Points.Count);
         else if (kind == "LinearGauge")
         {
-            Assert.Equal("10.0", Field(shown, "strValue"));
+            Assert.Equal("10.0", M48LibTests.Field<string>(shown, "strValue"));
             // A scale number as the gauge paints it.
-            Assert.Equal("-40", (-40f).ToString((string)Field(shown, "strFormat")));
+            Assert.Equal("-40", (-40f).ToString(M48LibTests.Field<string>(shown, "strFormat")));
         }
         else if (kind == "LedDisplay")
             Assert.NotEqual(before, Snap(shown));
