@@ -630,10 +630,18 @@ namespace MyApp.BaseForm
                                     // removed before parsing in base 16. For example, "0x1F"
                                     // becomes "1F", which is 31, and is then turned into its
                                     // physical value.
-                                    value = value.Trim().Remove(0, 2);
-                                    // value in in hex
-                                    long l = System.Convert.ToInt64(value, 16);
-                                    value = measurement.INT_Value_to_PHYS(l);
+                                    try
+                                    {
+                                        value = value.Trim().Remove(0, 2);
+                                        // value in in hex
+                                        long l = System.Convert.ToInt64(value, 16);
+                                        value = measurement.INT_Value_to_PHYS(l);
+                                    }
+                                    catch (Exception hex_ex)
+                                    {
+                                        System.Diagnostics.Trace.TraceWarning("Invalid hexadecimal value for " + measurement.P_Name + ": " + hex_ex.Message);
+                                        continue;
+                                    }
                                 }
                                 items.Add(new MeasurementValueItem(measurement.P_Name, value, measurement.Get_Unit()));
                             }
@@ -770,10 +778,18 @@ namespace MyApp.BaseForm
                                 {
                                     // Same prefix removal and base-16 parse as for measurements,
                                     // so saved items always hold physical decimal values.
-                                    value = value.Trim().Remove(0, 2);
-                                    // value is in hex
-                                    long l = System.Convert.ToInt64(value, 16);
-                                    value = adjustable.INT_Value_to_PHYS(l);
+                                    try
+                                    {
+                                        value = value.Trim().Remove(0, 2);
+                                        // value is in hex
+                                        long l = System.Convert.ToInt64(value, 16);
+                                        value = adjustable.INT_Value_to_PHYS(l);
+                                    }
+                                    catch (Exception hex_ex)
+                                    {
+                                        System.Diagnostics.Trace.TraceWarning("Invalid hexadecimal value for " + adjustable.P_Name + ": " + hex_ex.Message);
+                                        continue;
+                                    }
                                 }
                             }
                             string name = adjustable.P_Name;
