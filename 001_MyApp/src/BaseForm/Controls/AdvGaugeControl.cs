@@ -46,13 +46,16 @@ namespace MyApp.BaseForm.Controls
         public AdvGaugeControl()
         {
             InitializeComponent();
+            this.Resize += (s, e) => AdjustSizeAndLocation();
+            uk.MarginChanged += (s, e) => AdjustSizeAndLocation();
+            AdjustSizeAndLocation();
         }
 
         /// <summary>
         /// Fits the gauge to the largest 490:640 box inside the client area minus the margins. For
         /// example, at 320x300 with margins of 2, the usable area is 316x296 (ratio about 1.07).
         /// That is wider than 0.766, so the height is 296, the width is (int)(0.766*296)=226, and
-        /// Left is 45.
+        /// Left is 47.
         /// </summary>
         private void AdjustSizeAndLocation()
         {
@@ -67,7 +70,7 @@ namespace MyApp.BaseForm.Controls
             {
                 uk.Height = usableHeight;
                 uk.Width = (int)(currentFactor * usableHeight);
-                uk.Left = (usableWidth - uk.Width) / 2;
+                uk.Left = uk.LeftMargin + (usableWidth - uk.Width) / 2;
                 uk.Top = uk.TopMargin;
             }
             else
@@ -75,7 +78,7 @@ namespace MyApp.BaseForm.Controls
                 uk.Width = usableWidth;
                 uk.Height = (int)(usableWidth / currentFactor);
                 uk.Left = uk.LeftMargin;
-                uk.Top = (usableHeight - uk.Height) / 2;
+                uk.Top = uk.TopMargin + (usableHeight - uk.Height) / 2;
             }
         }
         /// <summary>
