@@ -29,7 +29,7 @@ namespace MyApp.BaseForm.Controls
                 CreateParams cp = base.CreateParams;
                 // This flag is OR-ed into the extended window style, so it takes effect only when
                 // the handle is created.
-                cp.ExStyle |= 0x00080000;
+                cp.ExStyle |= 0x02000000;
                 return cp;
             }
         }
@@ -106,7 +106,10 @@ namespace MyApp.BaseForm.Controls
                             for (int j = 0; j < (int)Math.Ceiling((double)this.ClientRectangle.Height / timage.Height); j++)
                             {
                                 //For preventing the change of ImageSize, TopLeftImage is copied.
-                                e.Graphics.DrawImage(CurrentOptions.PanelBackgroundImage.Clone(trect, PixelFormat.Undefined), new RectangleF(x, y, timage.Width, timage.Height));
+                                using (Bitmap tile = CurrentOptions.PanelBackgroundImage.Clone(trect, PixelFormat.Undefined))
+                                {
+                                    e.Graphics.DrawImage(tile, new RectangleF(x, y, timage.Width, timage.Height));
+                                }
                                 y += timage.Height; 
                             }
                             x += timage.Width;
