@@ -13,7 +13,7 @@ namespace MyApp.BaseForm.Controls
     {
         /// <summary>
         /// The same timer drives both blinking and the fixed repaint cadence; it runs from
-        /// construction and is never stopped here.
+        /// construction until the control is disposed.
         /// </summary>
         private Timer _Timer;
         private bool _NowBlinkOn;
@@ -434,6 +434,11 @@ namespace MyApp.BaseForm.Controls
             {
                 components.Dispose();
             }
+            if (disposing && (_Timer != null))
+            {
+                _Timer.Stop();
+                _Timer.Dispose();
+            }
             base.Dispose(disposing);
         }
 
@@ -443,7 +448,7 @@ namespace MyApp.BaseForm.Controls
             //
             // LedDisplayControl
             //
-            this.AutoScaleDimensions = new System.Drawing.SizeF(96F, 192F);
+            this.AutoScaleDimensions = new System.Drawing.SizeF(6F, 13F);
             this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font;
             this.Name = "LedDisplayControl";
             this.Size = new System.Drawing.Size(70, 58);
