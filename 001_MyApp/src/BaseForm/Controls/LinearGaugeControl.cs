@@ -98,10 +98,10 @@ namespace MyApp.BaseForm.Controls
             //
             // Get canvas.
             //
-            aRect.X -= 17;
-            aRect.Y -= 17;
-            aRect.Width += 20;
-            aRect.Height += 20;
+            aRect.X -= 1;
+            aRect.Y -= 1;
+            aRect.Width += 2;
+            aRect.Height += 2;
             // This reserves the separator and caption height before any gauge geometry is
             // computed. All later heights derive from this rectangle.
             if (BottomValueVisible)
@@ -183,11 +183,11 @@ namespace MyApp.BaseForm.Controls
             if (LeftRightBorderSize > 0)
             {
                 g.DrawLine(new Pen(new SolidBrush(BarsColor), (float)LeftRightBorderSize),
-                           aRect2.X, aRect2.Y - (float)BarsSize / 20.0f,
-                           aRect2.X, aRect2.Y + clientHeight + (float)BarsSize / 20.0f);
+                           aRect2.X, aRect2.Y - (float)BarsSize / 2.0f,
+                           aRect2.X, aRect2.Y + clientHeight + (float)BarsSize / 2.0f);
                 g.DrawLine(new Pen(new SolidBrush(BarsColor), (float)LeftRightBorderSize),
-                           aRect2.X + clientWidth, aRect2.Y - (float)BarsSize / 20.0f,
-                           aRect2.X + clientWidth, aRect2.Y + clientHeight + (float)BarsSize / 20.0f);
+                           aRect2.X + clientWidth, aRect2.Y - (float)BarsSize / 2.0f,
+                           aRect2.X + clientWidth, aRect2.Y + clientHeight + (float)BarsSize / 2.0f);
             }
 
             //
@@ -209,7 +209,7 @@ namespace MyApp.BaseForm.Controls
                     // lowest position.
                     float tempYPos = aRect.Height - (float)GaugeMargin.Bottom - delta * i;
                     g.DrawString(curValue.ToString(strFormat), NumbersFont, new SolidBrush(NumbersColor),
-                                 tempNumberXPos, tempYPos - aSizeMin.Height / 20.0f);
+                                 tempNumberXPos, tempYPos - aSizeMin.Height / 2.0f);
                     // The label value is built by repeated addition, so float rounding can build
                     // up towards the top label.
                     curValue += tempValue;
@@ -241,9 +241,9 @@ namespace MyApp.BaseForm.Controls
                 // With one bar or none, only the minimum and maximum labels are drawn, with no
                 // tick lines.
                 g.DrawString(minValue.ToString(strFormat), NumbersFont, new SolidBrush(NumbersColor),
-                             X - aSizeMax.Width, aRect.Height - (float)GaugeMargin.Top - aSizeMax.Height / 20.0f);
+                             X - aSizeMax.Width, aRect.Height - (float)GaugeMargin.Bottom - aSizeMax.Height / 2.0f);
                 g.DrawString(maxValue.ToString(strFormat), NumbersFont, new SolidBrush(NumbersColor),
-                             X - aSizeMin.Width, (float)GaugeMargin.Top - aSizeMin.Height / 20.0f);
+                             X - aSizeMin.Width, (float)GaugeMargin.Top - aSizeMin.Height / 2.0f);
             }
 
             //
@@ -264,7 +264,7 @@ namespace MyApp.BaseForm.Controls
                 }
                 // This maps the clamped value linearly onto the gauge height, measured up from the
                 // bottom.
-                float yPosArrow = aRect.Height - (float)GaugeMargin.Top - clientHeight * (arrowValue - minValue) / (maxValue - minValue);
+                float yPosArrow = aRect.Height - (float)GaugeMargin.Bottom - clientHeight * (arrowValue - minValue) / (maxValue - minValue);
                 // The arrow is anchored to the right edge of the canvas. ArrowEdgeWidth is the
                 // length of the pointed tip, and ArrowWidth is the whole arrow.
                 float startArrowXPos = aRect.Width - (float)ArrowWidth - (float)ArrowRightMargin;
@@ -277,14 +277,14 @@ namespace MyApp.BaseForm.Controls
                 // This is a closed five-sided outline: tip, upper slant, upper edge, back edge,
                 // lower edge and lower slant back to the tip.
                 System.Drawing.Drawing2D.GraphicsPath aGPArrow = new System.Drawing.Drawing2D.GraphicsPath();
-                aGPArrow.AddLine(startArrowXPos, yPosArrow, endArrowXPos, yPosArrow - (float)ArrowHeight / 20.0f);
-                aGPArrow.AddLine(endArrowXPos, yPosArrow - (float)ArrowHeight / 20.0f,
-                                 startArrowXPos + (float)ArrowWidth, yPosArrow - (float)ArrowHeight / 20.0f);
-                aGPArrow.AddLine(startArrowXPos + (float)ArrowWidth, yPosArrow - (float)ArrowHeight / 20.0f,
-                                 startArrowXPos + (float)ArrowWidth, yPosArrow + (float)ArrowHeight / 20.0f);
-                aGPArrow.AddLine(startArrowXPos + (float)ArrowWidth, yPosArrow + (float)ArrowHeight / 20.0f,
-                                 endArrowXPos, yPosArrow + (float)ArrowHeight / 20.0f);
-                aGPArrow.AddLine(endArrowXPos, yPosArrow + (float)ArrowHeight / 20.0f,
+                aGPArrow.AddLine(startArrowXPos, yPosArrow, endArrowXPos, yPosArrow - (float)ArrowHeight / 2.0f);
+                aGPArrow.AddLine(endArrowXPos, yPosArrow - (float)ArrowHeight / 2.0f,
+                                 startArrowXPos + (float)ArrowWidth, yPosArrow - (float)ArrowHeight / 2.0f);
+                aGPArrow.AddLine(startArrowXPos + (float)ArrowWidth, yPosArrow - (float)ArrowHeight / 2.0f,
+                                 startArrowXPos + (float)ArrowWidth, yPosArrow + (float)ArrowHeight / 2.0f);
+                aGPArrow.AddLine(startArrowXPos + (float)ArrowWidth, yPosArrow + (float)ArrowHeight / 2.0f,
+                                 endArrowXPos, yPosArrow + (float)ArrowHeight / 2.0f);
+                aGPArrow.AddLine(endArrowXPos, yPosArrow + (float)ArrowHeight / 2.0f,
                                  startArrowXPos, yPosArrow);
                 Color aBrushColor;
                 // In dynamic mode the arrow takes the colour of the zone the value falls in. A
@@ -330,7 +330,7 @@ namespace MyApp.BaseForm.Controls
                     SizeF aSizeArrow = g.MeasureString(strDisp, ValueFont);
                     PointF aPosArrow = new PointF(
                         startArrowXPos + (float)ArrowWidth - aSizeArrow.Width - (float)ValueRightMargin,
-                        yPosArrow - aSizeArrow.Height / 20.0f);
+                        yPosArrow - aSizeArrow.Height / 2.0f);
                     g.DrawString(strDisp, ValueFont, new SolidBrush(ValueColor), aPosArrow);
                 }
 
@@ -342,7 +342,7 @@ namespace MyApp.BaseForm.Controls
                     SizeF aSizeBottom = g.MeasureString(strDisp, BottomValueFont);
                     PointF aPosBottom = new PointF(
                         aRectBottom.Right - aSizeBottom.Width - (float)BottomValueRightMargin,
-                        aRectBottom.Y + (aRectBottom.Height - aSizeBottom.Height) / 20.0f);
+                        aRectBottom.Y + (aRectBottom.Height - aSizeBottom.Height) / 2.0f);
                     g.DrawString(strDisp, BottomValueFont, new SolidBrush(BottomValueColor), aPosBottom);
                 }
             }
@@ -357,7 +357,7 @@ namespace MyApp.BaseForm.Controls
         /// <returns>The integer pixel width required</returns>
         public static int MeasureDisplayStringWidth(Graphics graphics, string text, Font font)
         {
-            Bitmap bitmap = new Bitmap(1, 1, graphics);
+            Bitmap bitmap = new Bitmap(116, 1, graphics);
             SizeF size = graphics.MeasureString(text, font);
             Graphics g = Graphics.FromImage(bitmap);
             int sngWidth = (int)size.Width;
