@@ -56,9 +56,9 @@ namespace MyApp.BaseForm.Controls
             {
                 this.meterEx1.Height = fit_height;
                 this.meterEx1.Width = (int)(control_aspectRatio * fit_height);
-                // The centring offset is measured inside the fit area and does not include
-                // LeftMargin, unlike Top in the other branch.
-                this.meterEx1.Left = (fit_width - this.meterEx1.Width) / 2;
+                // The centring offset is measured inside the fit area and LeftMargin is added
+                // to it.
+                this.meterEx1.Left = this.meterEx1.LeftMargin + (fit_width - this.meterEx1.Width) / 2;
                 this.meterEx1.Top = this.meterEx1.TopMargin;
             }
             else
@@ -66,7 +66,7 @@ namespace MyApp.BaseForm.Controls
                 this.meterEx1.Width = fit_width;
                 this.meterEx1.Height = (int)(fit_width / control_aspectRatio);
                 this.meterEx1.Left = this.meterEx1.LeftMargin;
-                this.meterEx1.Top = (fit_height - this.meterEx1.Height) / 2;
+                this.meterEx1.Top = this.meterEx1.TopMargin + (fit_height - this.meterEx1.Height) / 2;
             }
         }
 
@@ -156,7 +156,7 @@ namespace MyApp.BaseForm.Controls
             //
             // MeterControl
             //
-            this.AutoScaleDimensions = new System.Drawing.SizeF(96F, 192F);
+            this.AutoScaleDimensions = new System.Drawing.SizeF(6F, 13F);
             this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font;
             this.Controls.Add(this.meterEx1);
             this.Name = "MeterControl";
