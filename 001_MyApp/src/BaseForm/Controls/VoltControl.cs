@@ -71,7 +71,7 @@ namespace MyApp.BaseForm.Controls
             {
                 ur.Height = usableHeight;
                 ur.Width = (int)(currentFactor * usableHeight);
-                ur.Left = (usableWidth - ur.Width) / 2;
+                ur.Left = ur.LeftMargin + (usableWidth - ur.Width) / 2;
                 ur.Top = ur.TopMargin;
             }
             else
@@ -79,7 +79,7 @@ namespace MyApp.BaseForm.Controls
                 ur.Width = usableWidth;
                 ur.Height = (int)(usableWidth / currentFactor);
                 ur.Left = ur.LeftMargin;
-                ur.Top = (usableHeight - ur.Height) / 2;
+                ur.Top = ur.TopMargin + (usableHeight - ur.Height) / 2;
             }
         }
         /// <summary>
