@@ -295,7 +295,7 @@ namespace MyApp.BaseForm
                 Config.Items.RemoveRangeByLabel(drag_nodes);
                 pos_to_insert -= ajust;
 
-                if (pos_to_insert > Config.Items.Count - drag_nodes.Count)
+                if (pos_to_insert < 0 || pos_to_insert > Config.Items.Count)
                 {
                     Config.Items.AddRange(drag_nodes);
                 }
