@@ -540,7 +540,7 @@ namespace MyApp.BaseForm
       MapVectorToReadCollection result = new MapVectorToReadCollection();
 
       // only adjustable maps or arguments
-      if (!_selected_node.IsMeasurement)
+      if (_selected_node != null && !_selected_node.IsMeasurement)
       {
         try
         {
@@ -569,7 +569,7 @@ namespace MyApp.BaseForm
       MapVectorToReadCollection result = new MapVectorToReadCollection();
 
       // only measurements maps or arguments
-      if (_selected_node.IsMeasurement)
+      if (_current_object != null && _selected_node.IsMeasurement)
       {
         if (((IFormConfigPageKey)this.Config).PageKeyIsIn(selected_page_key))
         {
@@ -593,9 +593,10 @@ namespace MyApp.BaseForm
         {
           if (_selected_node.IsMeasurement)
           {
-            result.Add(new MeasurementValueItem(_current_object.C.Name,
-                                                _custom_grid.CellsInLine(),
-                                                _current_object.C.Unit));
+            if (_current_object != null && _custom_grid != null)
+              result.Add(new MeasurementValueItem(_current_object.C.Name,
+                                                  _custom_grid.CellsInLine(),
+                                                  _current_object.C.Unit));
           }
           else
           {
@@ -817,7 +818,8 @@ namespace MyApp.BaseForm
 
     public override void RefreshData()
     {
-      _custom_grid.UpdateDotPos();
+      if (_custom_grid != null)
+        _custom_grid.UpdateDotPos();
     }
 
     /// <summary>
