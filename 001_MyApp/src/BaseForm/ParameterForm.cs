@@ -272,7 +272,7 @@ namespace MyApp.BaseForm
             if (source_add_locally)
             {
                 int idx = e.DropTargetIndex;
-                if (e.DropTargetLocation == DropTargetLocation.AboveItem)
+                if (e.DropTargetLocation == DropTargetLocation.BelowItem)
                 {
                     idx++;
                 }
@@ -296,7 +296,7 @@ namespace MyApp.BaseForm
                 idx = idx - i;
                 // The comparison uses the count after the dragged nodes are removed, so a point at
                 // or past the end appends and any other point inserts.
-                if (idx > Config.Items.Count - source_nodes.Count)
+                if (idx < 0 || idx >= Config.Items.Count)
                 {
                     Config.Items.AddRange(source_nodes);
                 }
