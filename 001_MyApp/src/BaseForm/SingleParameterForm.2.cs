@@ -168,9 +168,13 @@ namespace MyApp.BaseForm
                 {
                     continue;
                 }
-                // Only the " *" marker is removed; a value stored as "12.5 0" is saved with its "
-                // 0" suffix kept.
-                col.Add(new CalibrationItem(node.Label, node.Value.Replace(" *", "").Trim(), node.Unit));
+                // The " *" marker and the " 0" suffix are both removed before the value is saved.
+                string s_val = node.Value.Replace(" *", "").Trim();
+                if (s_val.EndsWith(" 0"))
+                {
+                    s_val = s_val.Substring(0, s_val.Length - 2).Trim();
+                }
+                col.Add(new CalibrationItem(node.Label, s_val, node.Unit));
             }
             return col;
         }
@@ -208,15 +212,18 @@ namespace MyApp.BaseForm
         public override AdjustableToWriteCollection ConvertValuesToAdjustablesToWrite()
         {
             AdjustableToWriteCollection col = new AdjustableToWriteCollection();
-            // Throws when no parameter has been dropped, as Items[0] is read without a count
-            // check.
+            // Returns an empty collection when no parameter has been dropped.
+            if (this.Config.Items.Count() == 0) return col;
             TreeNode node = this.Config.Items[0];
             string s_val = node.Value;
-            // A " 0" suffix is not removed here, so a value in step with the device is passed on
-            // with it.
+            // Both the " *" and the " 0" suffixes are removed before the value is passed on.
             if (s_val.EndsWith(" *"))
             {
                 s_val=s_val.Replace(" *", "");
+            }
+            else if (s_val.EndsWith(" 0"))
+            {
+                s_val = s_val.Substring(0, s_val.Length - 2);
             }
             col.Add(new AdjustableToWrite(node.Label, s_val));
             return col;
