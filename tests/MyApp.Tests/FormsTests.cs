@@ -188,11 +188,20 @@ public class FormsTests : IDisposable
         Assert.Equal("20.0", All(f).OfType<TextBox>().First(t => t.Name.EndsWith("prg_Value")).Text);
         // A value in step with the ECU carries the " 0" mark, not the "modified" one.
         Assert.Equal("20.0 0", f.Config.Items[0].Value);
+        // The mark stays out of the saved calibration and of the value to write.
+        Assert.Equal("20.0", forms.CollectCalibration2Items("").Single().PhysValues[0]);
+        Assert.Equal("20.0", forms.ConvertValuesToAdjustablesToWrite().Single().PhysValue);
 
         All(f).OfType<NumericUpDown>().First(n => n.Name.EndsWith("ValueAdd")).Value = 1;
         Click(All(f).First(b => b.Name.EndsWith("btn_ValueAdd")));
         Assert.Equal(new byte[] { 122, 0 }, c.PHYS_to_Bytes(forms.PullAdjustablesToWrite().Single().PhysValue));
         Assert.Equal("21", forms.CollectCalibration2Items("").Single().PhysValues[0]);
+
+        // A window with no parameter dropped on it yet has nothing to write.
+        var empty = Config("SingleParameter");
+        empty.Items.Clear();
+        Restore(empty);
+        Assert.Empty(forms.ConvertValuesToAdjustablesToWrite());
     }
 
     [Fact]

@@ -165,9 +165,8 @@ namespace MyApp.BaseForm
             foreach (TreeNode node in this.Config.Items)
             {
                 if (node.IsMeasurement) { continue; }
-                // Only the " *" marker is removed; a value stored as "12.5 0" is saved with its "
-                // 0" suffix kept.
-                col.Add(new CalibrationItem(node.Label, node.Value.Replace(" *", "").Trim(), node.Unit));
+                // Both the " *" and the " 0" state suffixes are removed before the value is saved.
+                col.Add(new CalibrationItem(node.Label, (node.Value.EndsWith(" 0") ? node.Value.Substring(0, node.Value.Length - 2) : node.Value.Replace(" *", "")).Trim(), node.Unit));
             }
             return col;
         }
@@ -202,15 +201,18 @@ namespace MyApp.BaseForm
         public override AdjustableToWriteCollection ConvertValuesToAdjustablesToWrite()
         {
             AdjustableToWriteCollection col = new AdjustableToWriteCollection();
-            // Throws when no parameter has been dropped, as Items[0] is read without a count
-            // check.
+            // Returns an empty collection when no parameter has been dropped.
+            if (this.Config.Items.Count() == 0) { return col; }
             TreeNode node = this.Config.Items[0];
             string s_val = node.Value;
-            // A " 0" suffix is not removed here, so a value in step with the device is passed on
-            // with it.
+            // Both the " *" and the " 0" state suffixes are removed before the value is passed on.
             if (s_val.EndsWith(" *"))
             {
                 s_val=s_val.Replace(" *", "");
+            }
+            else if (s_val.EndsWith(" 0"))
+            {
+                s_val = s_val.Substring(0, s_val.Length - 2);
             }
             col.Add(new AdjustableToWrite(node.Label, s_val));
             return col;
