@@ -175,12 +175,10 @@ namespace MyApp.FormConfig
                         BgImage = null;
                         return;
                     }
-                    // The stream is disposed right after the Bitmap is built, while GDI+ may still
+                    // The stream is left open after the Bitmap is built, since GDI+ may still
                     // need it for the image.
-                    using (System.IO.MemoryStream ms = new System.IO.MemoryStream(Convert.FromBase64String(value)))
-                    {
-                        BgImage = new System.Drawing.Bitmap(ms);
-                    }
+                    System.IO.MemoryStream ms = new System.IO.MemoryStream(Convert.FromBase64String(value));
+                    BgImage = new System.Drawing.Bitmap(ms);
                 }
             }
 
@@ -211,10 +209,8 @@ namespace MyApp.FormConfig
                         BgImageOnMouseDown = null;
                         return;
                     }
-                    using (System.IO.MemoryStream ms = new System.IO.MemoryStream(Convert.FromBase64String(value)))
-                    {
-                        BgImageOnMouseDown = new System.Drawing.Bitmap(ms);
-                    }
+                    System.IO.MemoryStream ms = new System.IO.MemoryStream(Convert.FromBase64String(value));
+                    BgImageOnMouseDown = new System.Drawing.Bitmap(ms);
                 }
             }
             #endregion
