@@ -172,7 +172,8 @@ namespace MyApp.FormConfig
                     // The stream is disposed once the Bitmap has been built from it.
                     using (System.IO.MemoryStream ms = new System.IO.MemoryStream(Convert.FromBase64String(value)))
                     {
-                        BgImage = new System.Drawing.Bitmap(ms);
+                        using (System.Drawing.Bitmap loaded = new System.Drawing.Bitmap(ms))
+                            BgImage = new System.Drawing.Bitmap(loaded);
                     }
                 }
             }
@@ -206,7 +207,8 @@ namespace MyApp.FormConfig
                     }
                     using (System.IO.MemoryStream ms = new System.IO.MemoryStream(Convert.FromBase64String(value)))
                     {
-                        BgImageOnMouseDown = new System.Drawing.Bitmap(ms);
+                        using (System.Drawing.Bitmap loaded = new System.Drawing.Bitmap(ms))
+                            BgImageOnMouseDown = new System.Drawing.Bitmap(loaded);
                     }
                 }
             }
