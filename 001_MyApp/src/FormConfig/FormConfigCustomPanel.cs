@@ -107,8 +107,9 @@ namespace MyApp.FormConfig
                         PanelBackgroundImage = null;
                     else
                         using (MemoryStream stream = new MemoryStream(Convert.FromBase64String(value)))
+                        using (Bitmap loaded = new Bitmap(stream))
                         {
-                            PanelBackgroundImage = new Bitmap(stream);
+                            PanelBackgroundImage = new Bitmap(loaded);
                         }
                 }
             }
@@ -680,7 +681,7 @@ namespace MyApp.FormConfig
 
                         // The panel at child position 22 of the outer table is looked up
                         // separately, and Add_Click is hooked to its first button.
-                        tableLayoutPanel2 = tableLayoutPanel1.Controls[22] as TableLayoutPanel;
+                        tableLayoutPanel2 = tableLayoutPanel1.Controls.Count > 22 ? tableLayoutPanel1.Controls[22] as TableLayoutPanel : null;
                         if (tableLayoutPanel2 != null)
                         {
                             if (tableLayoutPanel2.Controls.Count > 1)
@@ -812,13 +813,12 @@ namespace MyApp.FormConfig
                 }
 
                 /// <summary>
-                /// When the caller passes an attribute filter, this returns the type's own
-                /// properties rather than the per-item entries built by the overload without
-                /// parameters.
+                /// When the caller passes an attribute filter, this returns the same per-item
+                /// entries built by the overload without parameters.
                 /// </summary>
                 public PropertyDescriptorCollection GetProperties(Attribute[] attributes)
                 {
-                    return TypeDescriptor.GetProperties(typeof(PanelItemCollection));
+                    return GetProperties();
                 }
 
                 /// <summary>

@@ -751,13 +751,12 @@ namespace MyApp.FormConfig
                 }
 
                 /// <summary>
-                /// Unlike the parameterless overload, this one returns the type's own properties
-                /// and not one entry per column. Which of the two the grid shows depends on which
-                /// overload it calls.
+                /// When the caller passes an attribute filter, this returns the same per-column
+                /// entries built by the overload without parameters.
                 /// </summary>
                 public PropertyDescriptorCollection GetProperties(Attribute[] attributes)
                 {
-                    return TypeDescriptor.GetProperties(typeof(GridColumnCollection));
+                    return GetProperties();
                 }
 
                 /// <summary>
@@ -1111,12 +1110,12 @@ namespace MyApp.FormConfig
                 }
 
                 /// <summary>
-                /// Returns the type's properties, as the column collection does, and not one entry
-                /// per row.
+                /// When the caller passes an attribute filter, this returns the same per-row entries
+                /// built by the overload without parameters.
                 /// </summary>
                 public PropertyDescriptorCollection GetProperties(Attribute[] attributes)
                 {
-                    return TypeDescriptor.GetProperties(typeof(GridRowCollection));
+                    return GetProperties();
                 }
 
                 public PropertyDescriptorCollection GetProperties()
