@@ -323,10 +323,11 @@ namespace MyApp
                             {
                                 // The stream is disposed right after the Bitmap is built. GDI+ may
                                 // need the source stream to stay open for the image's lifetime, so
-                                // later use of BgImage could fail.
+                                // the decoded image is copied into a Bitmap that does not use it.
                                 using (var ms = new System.IO.MemoryStream(Convert.FromBase64String(value)))
+                                using (var decoded = new Bitmap(ms))
                                 {
-                                    BgImage = new Bitmap(ms);
+                                    BgImage = new Bitmap(decoded);
                                 }
                             }
                         }
