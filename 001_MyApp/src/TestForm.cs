@@ -84,7 +84,7 @@ namespace MyApp
             // TestForm
             // 
             this.AutoScaleDimensions = new System.Drawing.SizeF(96F, 96F);
-            this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font;
+            this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi;
             this.ClientSize = new System.Drawing.Size(1436, 900);
             this.Controls.Add(this.panel3);
             this.Controls.Add(this.pictureBox3);
