@@ -98,7 +98,7 @@ namespace ASAP2Lib
                 if (opc_comment_end == -1) return false;
                 if (opc_comment_begin > opc_comment_end - 2) return false;
 
-                t = t.Remove(opc_comment_begin, opc_comment_end - opc_comment_begin + 1 + "*/".Length);
+                t = t.Remove(opc_comment_begin, opc_comment_end - opc_comment_begin + "*/".Length);
                 opc_comment_begin = t.IndexOf("/*");
             }
 
@@ -299,9 +299,9 @@ namespace ASAP2Lib
             else s_width = a.Substring(0, opc);
 
             string s_decimal_places;
-            // Characters '0'..'9' give 1..10 here. So a trailing digit keeps the whole tail as the
-            // decimal count; otherwise the last character is dropped.
-            if(Convert.ToInt32(a[a.Length - 1]) - Convert.ToInt32('/') <= 10)
+            // A trailing digit keeps the whole tail as the decimal count; otherwise the last
+            // character is dropped.
+            if(a[a.Length - 1] >= '0' && a[a.Length - 1] <= '9')
                 s_decimal_places = a.Substring(opc + 1, a.Length - opc - 1);
             else s_decimal_places = a.Substring(opc + 1, a.Length - opc - 2);
 
@@ -329,7 +329,7 @@ namespace ASAP2Lib
             else s_width = a.Substring(0, opc);
 
             string s_decimal_places;
-            if(Convert.ToInt32(a[a.Length - 1]) - Convert.ToInt32('/') <= 10)
+            if(a[a.Length - 1] >= '0' && a[a.Length - 1] <= '9')
                 s_decimal_places = a.Substring(opc + 1, a.Length - opc - 1);
             else s_decimal_places = a.Substring(opc + 1, a.Length - opc - 2);
 
@@ -360,7 +360,7 @@ namespace ASAP2Lib
 
             int displ_characters_count = Convert.ToInt32(a[a.Length - 1]) - Convert.ToInt32('/');
             string s_decimal_places;
-            if(displ_characters_count <= 10)
+            if(displ_characters_count >= 1 && displ_characters_count <= 10)
                 s_decimal_places = a.Substring(opc + 1, a.Length - opc - 1);
             else s_decimal_places = a.Substring(opc + 1, a.Length - opc - 2);
 
