@@ -105,7 +105,8 @@ namespace ASAP2Lib.Sections
             {
                 //LowerLimit is a floating value
                 double ll = double.Parse(Params[ (int)Fields.F_LowerLimit ] , NumberFormatInfo.InvariantInfo ) ;
-                ll = ll < double.MinValue ? double.MinValue : ll;
+                // Clamped just inside the decimal range that Get_LowerLimit casts to.
+                ll = ll < -7.9E28 ? -7.9E28 : ll;
                 return ll;
             } 
         }
@@ -117,7 +118,7 @@ namespace ASAP2Lib.Sections
 
                 //UpperLimit is a floating value
                 double ul = double.Parse(Params[ (int)Fields.F_UpperLimit ] , NumberFormatInfo.InvariantInfo );
-                ul = ul > double.MaxValue ? double.MaxValue : ul;
+                ul = ul > 7.9E28 ? 7.9E28 : ul;
                 return ul; 
             } 
         }
@@ -761,7 +762,7 @@ namespace ASAP2Lib.Sections
             {
                 byte ret = 0;
                 byte xl = this.X.MaxLength();
-                byte yl = this.Y.MaxLength();
+                byte yl = this.Y == null ? (byte)0 : this.Y.MaxLength();
                 byte cl = this.C.MaxLength();
                 if (ret < xl) ret = xl;
                 if (ret < yl) ret = yl;
@@ -773,11 +774,11 @@ namespace ASAP2Lib.Sections
             public override string ToString()
             {
                 this.X.RefreshPhysValues();
-                this.Y.RefreshPhysValues();
+                if (this.Y != null) this.Y.RefreshPhysValues();
                 this.C.RefreshPhysValues();
 
                 byte leng = this.MaxLength();
-                string format = "<td> " + leng.ToString() + " </td>";
+                string format = "<td> {0," + leng.ToString() + "} </td>";
 
                 UInt16 ic = 0;
                 string ret = "";
@@ -804,7 +805,7 @@ namespace ASAP2Lib.Sections
 
                         if (j == 0)
                         {
-                            ret += String.Format(format, this.Y.PhysValues[i - 1]);
+                            ret += String.Format(format, this.Y != null ? this.Y.PhysValues[i - 1] : "");
                             continue;
                         }
 
@@ -908,8 +909,8 @@ namespace ASAP2Lib.Sections
             public byte MaxLength()
             {
                 byte ret = 0;
-                byte xl = this.X.MaxLength();
-                byte yl = this.Y.MaxLength();
+                byte xl = this.X == null ? (byte)0 : this.X.MaxLength();
+                byte yl = this.Y == null ? (byte)0 : this.Y.MaxLength();
                 byte cl = this.C.MaxLength();
                 if (ret < xl) ret = xl;
                 if (ret < yl) ret = yl;
@@ -920,12 +921,12 @@ namespace ASAP2Lib.Sections
 
             public override string ToString()
             {
-                this.X.RefreshPhysValues();
-                this.Y.RefreshPhysValues();
+                if (this.X != null) this.X.RefreshPhysValues();
+                if (this.Y != null) this.Y.RefreshPhysValues();
                 this.C.RefreshPhysValues();
 
                 byte leng = this.MaxLength();
-                string format = "<td> " + leng.ToString() + " </td>";
+                string format = "<td> {0," + leng.ToString() + "} </td>";
 
                 UInt16 ic = 0;
                 string ret = "";
@@ -941,7 +942,7 @@ namespace ASAP2Lib.Sections
                             }
                             else
                             {
-                                string p = this.X.PhysValues[j - 1];
+                                string p = this.X != null ? this.X.PhysValues[j - 1] : "";
                                 ret += String.Format(format, p);
                             }
                             continue;
@@ -949,7 +950,7 @@ namespace ASAP2Lib.Sections
 
                         if (j == 0)
                         {
-                            ret += String.Format(format, this.Y.PhysValues[i - 1]);
+                            ret += String.Format(format, this.Y != null ? this.Y.PhysValues[i - 1] : "");
                             continue;
                         }
 
@@ -1015,7 +1016,7 @@ namespace ASAP2Lib.Sections
             {
                 this.C.RefreshPhysValues();
                 byte leng = this.MaxLength();
-                string format = "<td> " + leng.ToString() + " </td>";
+                string format = "<td> {0," + leng.ToString() + "} </td>";
 
                 UInt16 ic = 0;
                 string ret = "";
@@ -1083,7 +1084,7 @@ namespace ASAP2Lib.Sections
             {
                 this.C.RefreshPhysValues();
                 byte leng = this.MaxLength();
-                string format = "<td> " + leng.ToString() + " </td>";
+                string format = "<td> {0," + leng.ToString() + "} </td>";
 
                 UInt16 ic = 0;
                 string ret = "";
