@@ -26,9 +26,12 @@ namespace ASAP2Lib.Sections
         {
             get
             {
-                // The first two characters are always dropped and the rest is read as hex, so a
-                // two-character prefix is required. Example: "0x10" gives 16.
-                return Convert.ToInt16(Params[(int)Fields.F_Extension].Remove(0, 2), 16);
+                // A value with a "0x" prefix has the prefix dropped and the rest read as hex;
+                // any other value is read as decimal. Example: "0x10" gives 16.
+                string s = Params[(int)Fields.F_Extension];
+                if (s.StartsWith("0x", StringComparison.OrdinalIgnoreCase))
+                    return Convert.ToInt16(s.Remove(0, 2), 16);
+                return Convert.ToInt16(s, 10);
             }
         }
     }
