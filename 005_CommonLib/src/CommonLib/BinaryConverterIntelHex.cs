@@ -27,7 +27,7 @@ namespace CommonLib
       bool needExtended = bz.asi(2) != 0;
       while (address < end)
       {
-        if (ranges.IsInRange(address))
+        if (!ranges.IsInRange(address))
         {
           address += (uint)bz.asi(1);
           source += (uint)bz.asi(1);
