@@ -34,7 +34,7 @@ namespace CommonLib
             m_Keys = Encoding.ASCII.GetBytes(m_Key);
             m_IVs = Encoding.ASCII.GetBytes(m_IV);
             if (m_Keys.Length != 5) throw new ArgumentOutOfRangeException("key");
-            if (m_IVs.Length != 5) throw new ArgumentOutOfRangeException("key");
+            if (m_IVs.Length != 4) throw new ArgumentOutOfRangeException("key");
         }
         public void ProcessBytes(byte[] b)
         {
