@@ -9,7 +9,10 @@ namespace CommonLib
     {
       try
       {
-        Parse(b);
+        if (Parse(b) < 0)
+        {
+          throw new System.ArgumentException(bv.ase(12251));
+        }
       }
       catch
       {
@@ -22,7 +25,10 @@ namespace CommonLib
       try
       {
         byte[] data = System.IO.File.ReadAllBytes(file_name);
-        Parse(data);
+        if (Parse(data) < 0)
+        {
+          throw new System.ArgumentException(bv.ase(12251));
+        }
       }
       catch
       {
