@@ -169,7 +169,10 @@ Public Class CheckBoxPlus
             Exit Sub
         End If
         ' Create Image
-        Dim sz = GetStringSize(Me.CreateGraphics(), Me.Text, Me.Font, 100)
+        Dim sz As SizeF
+        Using g = Me.CreateGraphics()
+            sz = GetStringSize(g, Me.Text, Me.Font, 100)
+        End Using
         ' The icon is a square as tall as one line of text plus 3. A measured height of 12.6 gives
         ' 15.6, which becomes 16 by 16.
         HintImage.BackgroundImage = GetScaleBitmap(My.Resources.AppIcon.ToBitmap, CInt(sz.Height), CInt(sz.Height))

@@ -352,8 +352,9 @@ namespace CommonLib
                                 // the icon is a square of that side.
                                 msza = (int)NewSize.Width;
 
-                                ImmagineHelp = Properties.Resources.awu.ToBitmap();
-                                ImmagineHelp = SistemaBitmap(ImmagineHelp, msza, msza);
+                                using (Icon ico = Properties.Resources.awu)
+                                using (Bitmap src = ico.ToBitmap())
+                                    ImmagineHelp = SistemaBitmap(src, msza, msza);
                                 ImmagineHelp.RotateFlip(RotateFlipType.Rotate270FlipNone);
 
                                 // The text height grows by a 4 px gap plus the icon. BottomUp
@@ -363,6 +364,7 @@ namespace CommonLib
                                 h = yy + msza;
 
                                 gfx.DrawImage(ImmagineHelp, new Point(1, 1));
+                                ImmagineHelp.Dispose();
 
                                 this.p1.Reset();
                                 this.p1.AddRectangle(new Rectangle(1, 1, msza, msza));
@@ -374,14 +376,16 @@ namespace CommonLib
                             {
                                 msza = (int)NewSize.Width;
 
-                                ImmagineHelp = Properties.Resources.awu.ToBitmap();
-                                ImmagineHelp = SistemaBitmap(ImmagineHelp, msza, msza);
+                                using (Icon ico = Properties.Resources.awu)
+                                using (Bitmap src = ico.ToBitmap())
+                                    ImmagineHelp = SistemaBitmap(src, msza, msza);
                                 ImmagineHelp.RotateFlip(RotateFlipType.Rotate90FlipNone);
 
                                 int yy = h + 4;
                                 h = yy + msza;
 
                                 gfx.DrawImage(ImmagineHelp, new Point(1, yy));
+                                ImmagineHelp.Dispose();
 
                                 this.p1.Reset();
                                 this.p1.AddRectangle(new Rectangle(1, yy, msza, msza));
@@ -393,14 +397,16 @@ namespace CommonLib
                             {
                                 msza = (int)NewSize.Height;
 
-                                ImmagineHelp = Properties.Resources.awu.ToBitmap();
-                                ImmagineHelp = SistemaBitmap(ImmagineHelp, msza, msza);
+                                using (Icon ico = Properties.Resources.awu)
+                                using (Bitmap src = ico.ToBitmap())
+                                    ImmagineHelp = SistemaBitmap(src, msza, msza);
                                 // The icon sits 4 px right of the text. For example, w 50 and msza
                                 // 17 give nx 54 and w 71.
                                 nx = w + 4;
                                 w = nx + msza;
 
                                 gfx.DrawImage(ImmagineHelp, new Point(nx, 1));
+                                ImmagineHelp.Dispose();
 
                                 this.p1.Reset();
                                 this.p1.AddRectangle(new Rectangle(nx, 1, msza, msza));
@@ -412,8 +418,9 @@ namespace CommonLib
                             {
                                 msza = (int)NewSize.Height;
 
-                                ImmagineHelp = Properties.Resources.awu.ToBitmap();
-                                ImmagineHelp = SistemaBitmap(ImmagineHelp, msza, msza);
+                                using (Icon ico = Properties.Resources.awu)
+                                using (Bitmap src = ico.ToBitmap())
+                                    ImmagineHelp = SistemaBitmap(src, msza, msza);
                                 ImmagineHelp.RotateFlip(RotateFlipType.Rotate180FlipNone);
 
                                 nx = 1;
@@ -422,6 +429,7 @@ namespace CommonLib
                                 w = w + 1 + nx + msza;
 
                                 gfx.DrawImage(ImmagineHelp, new Point(nx, 1));
+                                ImmagineHelp.Dispose();
 
                                 this.p1.Reset();
                                 this.p1.AddRectangle(new Rectangle(nx, 1, msza, msza));
@@ -543,7 +551,8 @@ namespace CommonLib
                 string tavl = this.LabelTxt;
                 this.ultimoTesto = tavl;
                 this.LabelTxt = value;
-                this.DrawLabel(this.CreateGraphics());
+                using (Graphics g = this.CreateGraphics())
+                    this.DrawLabel(g);
                 this.Invalidate();
                 this.Refresh();
             }
@@ -606,7 +615,8 @@ namespace CommonLib
 
                 this.iHelpMessage = value;
 
-                this.DrawLabel(this.CreateGraphics());
+                using (Graphics g = this.CreateGraphics())
+                    this.DrawLabel(g);
                 this.Invalidate();
                 this.Refresh();
             }

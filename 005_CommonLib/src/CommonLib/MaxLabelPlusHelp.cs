@@ -112,6 +112,7 @@ namespace CommonLib {
             // Each line gets 2.5 times the font's line height, truncated to an int. For example, a
             // 12.07 px line gives 30 px, so 4 lines make the box 120 px tall.
             float xchar = this.textBoxHelp.Font.GetHeight(g) * fsize;
+            g.Dispose();
             // EM_GETLINECOUNT counts lines as wrapped at the box's current width, so Width has to
             // be set before this call.
             int lc = this.GetLineCount(this.textBoxHelp);
