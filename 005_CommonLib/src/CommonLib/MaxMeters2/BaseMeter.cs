@@ -811,12 +811,23 @@ namespace CommonLib.MaxMeters2
             UpdateTimer.Start();
         }
 
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing)
+            {
+                UpdateTimer.Stop();
+                UpdateTimer.Elapsed -= new ElapsedEventHandler(UpdateTimer_Elapsed);
+                UpdateTimer.Dispose();
+            }
+            base.Dispose(disposing);
+        }
+
         /// <summary>
         /// Runs every 10 ms on a timer thread and drives the peak marker. While adelay is above 2
         /// it only counts down, so the peak is held for about (delay - 2) ticks. With the default
-        /// delay of 100 that is 98 ticks, roughly 0.98 s. After that the peak falls by Max / 11 per
-        /// tick until it meets the current value. With Max = 11 it falls 1 unit per tick; with Max
-        /// = 100 it falls about 9.09 per tick.
+        /// delay of 100 that is 98 ticks, roughly 0.98 s. After that the peak falls by (Max - Min) /
+        /// 11 per tick until it meets the current value. With Min = 0 and Max = 11 it falls 1 unit per
+        /// tick; with Max = 100 it falls about 9.09 per tick.
         /// </summary>
         private void UpdateTimer_Elapsed(object sender, EventArgs e)
         {
@@ -832,7 +843,7 @@ namespace CommonLib.MaxMeters2
                     {
                         // The step size uses the constant 11, not NumBars, so changing NumBars
                         // does not change how fast the peak falls.
-                        this._max_value -= this._max / _default_num_bars;
+                        this._max_value -= (this._max - this._min) / _default_num_bars;
                         // Stops the decay at the current value so the peak marker never ends up
                         // below the needle.
                         if (this._max_value < this._value)
