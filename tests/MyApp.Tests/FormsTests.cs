@@ -140,7 +140,12 @@ public class FormsTests : IDisposable
             Assert.Equal(10f, Prop(meter, "Value"));
             // The value text as the dial gauge paints it.
             if (kind == "AdvGauge")
+            {
                 Assert.Equal("10", 10f.ToString((string)Prop(meter, "FormatString")));
+                // A range wholly above the current one.
+                ((AdvGaugeControl)shown).Init(200, 300, "F2", "");
+                Assert.Equal(new object[] { 200f, 300f }, new[] { Prop(meter, "Min"), Prop(meter, "Max") });
+            }
         }
     }
 

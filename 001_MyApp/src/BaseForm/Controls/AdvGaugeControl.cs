@@ -86,8 +86,11 @@ namespace MyApp.BaseForm.Controls
         /// </summary>
         public void Init(float min, float max, string format_string, string unit)
         {
-            uk.Min = min;
+            // The setters keep Min at or below Max, so Min is first set no higher than the current
+            // Max, and again once Max is in place.
+            uk.Min = Math.Min(min, uk.Max);
             uk.Max = max;
+            uk.Min = min;
             uk.FormatString = format_string;
             uk.Unit = unit;
             uk.Value = min;

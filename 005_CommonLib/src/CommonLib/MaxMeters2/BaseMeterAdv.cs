@@ -603,7 +603,7 @@ namespace CommonLib.MaxMeters2
 			}
 			set
 			{
-				_max = _max < _min ? _min : value;
+				_max = value < _min ? _min : value;
 				Invalidate();
 			}
 		}
@@ -627,7 +627,7 @@ namespace CommonLib.MaxMeters2
 			}
 			set
 			{
-				_min = _min > _max ? _max : value;
+				_min = value > _max ? _max : value;
 				Invalidate();
 			}
 		}
@@ -1248,6 +1248,21 @@ namespace CommonLib.MaxMeters2
 		}
 
 		/// <summary>
+		/// Stops and releases the delay return timer.
+		/// </summary>
+		/// <param name="disposing"></param>
+		protected override void Dispose(bool disposing)
+		{
+			if (disposing)
+			{
+				m_tmr.Stop();
+				m_tmr.Elapsed -= new ElapsedEventHandler(m_ReturnTimerUpdate);
+				m_tmr.Dispose();
+			}
+			base.Dispose(disposing);
+		}
+
+		/// <summary>
 		/// DelayReturn event
 		/// </summary>
 		/// <param name="sender"></param>
@@ -1271,12 +1286,11 @@ namespace CommonLib.MaxMeters2
 					// same fields from the UI thread.
 					if (_max_value > Value)
 					{
-						// The peak falls by a fixed step of Max/81 per tick, not by a fraction of
-						// the gap. With Max 11 the step is about 0.136, so falling across the
-						// whole scale takes 81 ticks, about 2 s. If Max is 0 or negative, the step
-						// is 0 or negative, and the marker just snaps to Value through the clamp
-						// below.
-						_max_value -= _max / 81;
+						// The peak falls by a fixed step of (Max - Min)/81 per tick, not by a
+						// fraction of the gap. With Max 11 and Min 0 the step is about 0.136, so
+						// falling across the whole scale takes 81 ticks, about 2 s. The step stays
+						// positive whenever Max is above Min, whatever the sign of Max.
+						_max_value -= (_max - _min) / 81;
 						// This clamp stops the decay step from carrying the peak below the current
 						// value.
 						if (_max_value < Value)
