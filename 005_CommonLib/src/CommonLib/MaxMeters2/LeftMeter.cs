@@ -474,7 +474,7 @@ namespace CommonLib.MaxMeters2
 
                 SizeF size = MeasureMultilineString(g, txtDisplay, f, (int)_digits.Width);
 
-                PointF pnt = new PointF(g.ClipBounds.Width - (size.Width * 0.79f) - 26, p.Y - (size.Height / 4.0f));
+                PointF pnt = new PointF(ClientRectangle.Width - (size.Width * 0.79f) - 26, p.Y - (size.Height / 4.0f));
                 g.DrawString(txtDisplay, f, new SolidBrush(color), pnt);
             }
 
