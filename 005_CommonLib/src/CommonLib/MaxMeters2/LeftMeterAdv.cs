@@ -778,7 +778,7 @@ namespace CommonLib.MaxMeters2
             {
                 float rx = rect2.X;
                 float ry = rect2.Y;
-                float rw = rect2.Width * 50;
+                float rw = rect2.Width;
                 float rh = rect2.Height;
                 rect2 = new RectangleF(rx, ry, rw, rh);
             }
@@ -862,9 +862,9 @@ namespace CommonLib.MaxMeters2
                 str += " " + Unit;
             }
             SizeF strSize = MeasureString(g, str, ValueFont, (int)_numbers_rect.Width);
-            // X is measured from the clip width. For a clip width of 110 and a 40-wide text it is
+            // X is measured from the control width. For a width of 110 and a 40-wide text it is
             // 110 - 62 - 26 = 22. Y centres the text on the numbers rectangle.
-            PointF adjutor_unit = new PointF(g.ClipBounds.Width - strSize.Width * 1.55f - 26, postext.Y - strSize.Height / 2);
+            PointF adjutor_unit = new PointF(ClientRectangle.Width - strSize.Width * 1.55f - 26, postext.Y - strSize.Height / 2);
             g.DrawString(str, ValueFont, new SolidBrush(c), adjutor_unit);
         }
 
