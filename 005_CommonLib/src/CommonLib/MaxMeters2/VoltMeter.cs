@@ -242,7 +242,7 @@ namespace CommonLib.MaxMeters2
                     // gives 6°.
                     double betweenAngle = angleSpace / (NumSubBars + 1);
                     double innerAngle = curAngle;
-                    for (int j = 0; j < NumSubBars + 9; j++)
+                    for (int j = 0; j < NumSubBars + 1; j++)
                     {
                         DrawLine(g, _inner_numbers_area, _outer_numbers_area, innerAngle, 7, _bar_color);
                         innerAngle += betweenAngle;
