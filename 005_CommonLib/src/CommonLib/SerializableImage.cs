@@ -64,8 +64,9 @@ namespace CommonLib
             try
             {
                 using (MemoryStream ms = new MemoryStream(b))
+                using (Bitmap tmp = new Bitmap(ms))
                 {
-                    return new Bitmap(ms);
+                    return new Bitmap(tmp);
                 }
 
             }
