@@ -11,6 +11,18 @@ namespace M48Lib.Communication.Workers
 {
     public static class WorkerHelper
     {
+        private static Type[] GetLoadableTypes(Assembly assembly)
+        {
+            try
+            {
+                return assembly.GetTypes();
+            }
+            catch (ReflectionTypeLoadException ex)
+            {
+                return ex.Types.Where(t => t != null).ToArray();
+            }
+        }
+
         public static WorkerItemCollection Load()
         {
             WorkerItemCollection Workers = new WorkerItemCollection();
@@ -18,8 +30,8 @@ namespace M48Lib.Communication.Workers
             for(int i = 0; i < AssemblyInstance.Length; i++)
             {
                 // GetTypes throws ReflectionTypeLoadException for assemblies with unloadable
-                // types, and that happens outside the try below, so it aborts the whole scan.
-                var _listOfClasses = AssemblyInstance[i].GetTypes().Where(
+                // types; only the types that did load are scanned for those assemblies.
+                var _listOfClasses = GetLoadableTypes(AssemblyInstance[i]).Where(
                     p => p.IsSubclassOf(typeof(BaseWorker)) && p.IsClass && !p.IsAbstract).ToList();
                 foreach (var _class in _listOfClasses)
                 {
