@@ -711,6 +711,8 @@ namespace M48Lib.Controls
 
             // A "|" in the page text marks a line break in the title.
             g.DrawString(panel.Text.Replace("|", Environment.NewLine), ButtonsTitleFont, titleBrush, new PointF(panel.Location.X + PADDING, panel.Location.Y + PADDING / 1.4f + stringSizeKey.Height));
+            keyBrush.Dispose();
+            titleBrush.Dispose();
         }
 
         /// <summary>
@@ -832,8 +834,8 @@ namespace M48Lib.Controls
 
                         if (panel.Hitted)
                         {
-                            Pen pen = new Pen(ButtonsBorderColor, (float)ButtonsBorderSize);
-                            e.Graphics.DrawRectangle(pen, rect);
+                            using (Pen pen = new Pen(ButtonsBorderColor, (float)ButtonsBorderSize))
+                                e.Graphics.DrawRectangle(pen, rect);
                         }
                     }
                     else
@@ -847,8 +849,8 @@ namespace M48Lib.Controls
                             if (panel.Preview != null)
                                 e.Graphics.DrawImage(panel.Preview, new Point(xx, yy));
 
-                            Pen pen = new Pen(ButtonsBorderColor, (float)ButtonsBorderSize);
-                            e.Graphics.DrawRectangle(pen, rect);
+                            using (Pen pen = new Pen(ButtonsBorderColor, (float)ButtonsBorderSize))
+                                e.Graphics.DrawRectangle(pen, rect);
                         }
                         else
                         {
@@ -873,6 +875,8 @@ namespace M48Lib.Controls
                     k++; 
                 } 
             }
+
+            on_img.Dispose();
         }
     }
 }
