@@ -63,7 +63,7 @@ namespace M48Lib.Dump
 
 				// Renames old firmware identifiers before deserializing, so older dumps map onto
 				// the current names.
-				text = Replace(text, "X_BootLoader_V28_Or_Older", "BS12.X_BootLoader_V29_Or_Newer");
+				text = Replace(text, "X_BootLoader_V28_Or_Older", "BS12.X_BootLoader_V28_Or_Older");
 				text = Replace(text, "X_Application_V29_Or_Newer", "BS12.X_Application_V29_Or_Newer");
 
 				XmlSerializer xmlSerializer = new XmlSerializer(typeof(DumpFile));
