@@ -46,5 +46,9 @@ public class DumpTests : IDisposable
         string merged = Path.Combine(Dir, "merged.hex");
         Answering(() => DumpHelper.MergeDump(page.Forms, Pwd), Dump, merged);
         Assert.True(File.Exists(merged));
+
+        // A value that the dump has no block for is named, not left out unseen.
+        var shown = Answering(() => DumpHelper.MergeDump(page.Forms, Pwd), Hex(":0820100064006E0078008200FC"), Path.Combine(Dir, "merged2.hex"));
+        Assert.Contains(shown, m => m.StartsWith("Cannot merge TempLimit"));
     }
 }

@@ -171,7 +171,11 @@ namespace M48Lib.Dump
 						dump_file.Blocks.SetBytes(cs.P_Address, (UInt32)length, cs.PHYS_to_Bytes(a.PhysValue));
 					}
 				}
-				catch (Exception) { }
+				catch (Exception ex)
+				{
+					if (AppContext.ConfirmAction("Cannot merge " + a.Name + ": " + ex.Message + "\r\n" +
+												"Continue the merge without it ?") == false) { return; }
+				}
 			}
 
 			foreach (MapVectorToWrite mv in map_vectors)
