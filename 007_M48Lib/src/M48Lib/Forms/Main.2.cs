@@ -32,10 +32,9 @@ namespace M48Lib.Forms
         {
             var result = false;
 
-            workspace = ws;
-
-            if (workspace != null)
+            if (ws != null)
             {
+                workspace = ws;
                 SetBusyState(true);
 
                 if (sectionsForm != null)
@@ -647,7 +646,7 @@ namespace M48Lib.Forms
             {
                 // A workspace passed to the constructor is opened directly. Otherwise it is opened
                 // by file name, where IsDirty carries the constructor's is_file flag.
-                if (workspace != null)
+                if (workspaceSupplied)
                 {
                     OpenSuppliedWorkspace();
                 }
@@ -675,6 +674,8 @@ namespace M48Lib.Forms
         #endregion ============ Procedures ==================
             #region ================ Constructors ================
 
+        private readonly bool workspaceSupplied;
+
         /// <summary>
         /// This is the embedded form: the caller supplies the forms collection, workspace, rules
         /// text and calibration. The rules are parsed here, but ValidateActions is not called.
@@ -691,6 +692,7 @@ namespace M48Lib.Forms
             Icon = Icon.ExtractAssociatedIcon(AppContext.Environment2.EntryAssemblyLocation);
 
             this.workspace = workspace;
+            workspaceSupplied = workspace != null;
             WorkspaceFileName = workspace_name;
             IsDirty = false;
             autoConnect = auto_connect;
