@@ -149,8 +149,8 @@ namespace M48Lib.Forms
 
         private void PaintBackgroundImage(Graphics theGraphics, Rectangle theRctangle, MyApp.Workspace.PanelOptions panelOptions)
         {
-            SolidBrush backBrush = new SolidBrush(panelOptions.BackColor);
-            theGraphics.FillRectangle(backBrush, theRctangle);
+            using (SolidBrush backBrush = new SolidBrush(panelOptions.BackColor))
+                theGraphics.FillRectangle(backBrush, theRctangle);
             if (null != panelOptions.BackgroundImage)
             {
                 Bitmap background = panelOptions.BackgroundImage;
@@ -165,7 +165,7 @@ namespace M48Lib.Forms
                             RectangleF r = new RectangleF();
                             r.Width = (float)theRctangle.Width;
                             r.Height = r.Width / _ratio;
-                            if (0 > r.Height - theRctangle.Height)
+                            if (0 < r.Height - theRctangle.Height)
                             {
                                 r.Height = theRctangle.Height;
                                 r.Width = r.Height * _ratio;
@@ -194,19 +194,14 @@ namespace M48Lib.Forms
                     case ImageLayout.Tile:
                         {
                             Bitmap bmp = panelOptions.BackgroundImage;
-                            RectangleF from = new RectangleF();
                             float pos_x = 0f;
                             float pos_y = 0f;
-                            from.X = 0f;
-                            from.Y = 0f;
-                            from.Width = bmp.Width;
-                            from.Height = bmp.Height;
                             for (int by_x = 0; by_x < Math.Ceiling((float)ClientRectangle.Width / bmp.Width); by_x++)
                             {
                                 pos_y = 0f;
                                 for (int by_y = 0; by_y < Math.Ceiling((float)this.ClientRectangle.Height / bmp.Height); by_y++)
                                 {
-                                    theGraphics.DrawImage(panelOptions.BackgroundImage.Clone(from, PixelFormat.DontCare), new RectangleF(pos_x, pos_y, bmp.Width, bmp.Height));
+                                    theGraphics.DrawImage(panelOptions.BackgroundImage, new RectangleF(pos_x, pos_y, bmp.Width, bmp.Height));
                                     pos_y += bmp.Height;
                                 }
                                 pos_x += bmp.Width;
