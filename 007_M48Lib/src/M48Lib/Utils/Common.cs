@@ -113,18 +113,20 @@ namespace M48Lib.Utils
 
                 // An empty password is passed through as is, which suits archives without
                 // encryption.
-                rd = ZipArchive.Open(zip_file, new ReaderOptions { Password = pwd }).ExtractAllEntries();
-
-                while (rd.MoveToNextEntry())
+                using (ZipArchive archive = ZipArchive.Open(zip_file, new ReaderOptions { Password = pwd }))
+                using (rd = archive.ExtractAllEntries())
                 {
-                    if (!rd.Entry.IsDirectory)
+                    while (rd.MoveToNextEntry())
                     {
-                        MemoryStream ms = new MemoryStream();
-                        rd.WriteEntryTo(ms);
+                        if (!rd.Entry.IsDirectory)
+                        {
+                            MemoryStream ms = new MemoryStream();
+                            rd.WriteEntryTo(ms);
 
-                        // Entry keys are the paths as stored in the archive, including any folder
-                        // prefix.
-                        dic.Add(rd.Entry.Key, ms.ToArray());
+                            // Entry keys are the paths as stored in the archive, including any folder
+                            // prefix.
+                            dic.Add(rd.Entry.Key, ms.ToArray());
+                        }
                     }
                 }
             }
@@ -528,7 +530,7 @@ namespace M48Lib.Utils
 
             float k = (float)p.Width / (float)p.Height;
 
-            return ImageUtilities.ResizeImage(img, w, (int)(w * k));
+            return ImageUtilities.ResizeImage(img, w, (int)(w / k));
         }
 
         /// <summary>
