@@ -11,10 +11,10 @@ namespace M48Lib.Utils
 		{
 			var propertyInfo = ((property.Body as MemberExpression).Member as PropertyInfo);
 
-			// The control's runtime type must derive from the property's reflected type and expose
+			// The control's runtime type must be or derive from the property's reflected type and expose
 			// a property with the same name and type.
 			if (propertyInfo == null ||
-				!@this.GetType().IsSubclassOf(propertyInfo.ReflectedType) ||
+				!propertyInfo.ReflectedType.IsAssignableFrom(@this.GetType()) ||
 				@this.GetType().GetProperty(propertyInfo.Name, propertyInfo.PropertyType) == null)
 			{
 				throw new ArgumentException("The lambda expression 'property' must reference a valid property on this Control.");
