@@ -3,6 +3,7 @@ using MyApp.FormConfig;
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Runtime.Serialization;
 using System.Runtime.Serialization.Formatters.Binary;
 
 namespace M48Lib.WorkspaceSettings
@@ -116,6 +117,7 @@ namespace M48Lib.WorkspaceSettings
                 STR = File.Open(filename, FileMode.Open);
 
                 BinaryFormatter SERIALIZER = new BinaryFormatter();
+                SERIALIZER.Binder = new IniBinder();
                 var o = (Ini)SERIALIZER.Deserialize(STR);
                 o.InitMembers(workspace_filename, pwd);
                 CheckMembers(o);
@@ -134,6 +136,7 @@ namespace M48Lib.WorkspaceSettings
             {
                 STR = ZipHelper.UnzipBinary(filename, pwd);
                 BinaryFormatter SERIALIZER = new BinaryFormatter();
+                SERIALIZER.Binder = new IniBinder();
                 var o = (Ini)SERIALIZER.Deserialize(STR);
                 o.InitMembers(workspace_filename, pwd);
                 CheckMembers(o);
@@ -180,6 +183,18 @@ namespace M48Lib.WorkspaceSettings
             finally
             {
                 if (MEMORY!=null) MEMORY.Close();
+            }
+        }
+
+        private sealed class IniBinder : SerializationBinder
+        {
+            public override Type BindToType(string assemblyName, string typeName)
+            {
+                foreach (Type t in new[] { typeof(Ini), typeof(ExpandedNodeCollection), typeof(System.Drawing.Point), typeof(System.Drawing.Size) })
+                {
+                    if (t.FullName == typeName) return t;
+                }
+                throw new SerializationException(typeName);
             }
         }
 
