@@ -41,8 +41,8 @@ internal class UpdateCheckForm : System.Windows.Forms.Form
         if (new System.Version(report.prod_version) > current)
         {
             // The link target is stored as LinkData and read back when the link is clicked.
-            llblUpdate.Links.Add(new System.Windows.Forms.LinkLabel.Link { LinkData = _source.fk() });
             llblUpdate.Text = StringLookup.bxn(28624);
+            llblUpdate.Links.Add(new System.Windows.Forms.LinkLabel.Link { LinkData = _source.fk(), Length = llblUpdate.Text.Length });
             llblUpdate.Enabled = true;
         }
         else
@@ -53,8 +53,8 @@ internal class UpdateCheckForm : System.Windows.Forms.Form
 
         if (!report.reg)
         {
-            lblSiteLink.Links.Add(new System.Windows.Forms.LinkLabel.Link { LinkData = _source.fl() });
             lblSiteLink.Text = StringLookup.bxn(28559);
+            lblSiteLink.Links.Add(new System.Windows.Forms.LinkLabel.Link { LinkData = _source.fl(), Length = lblSiteLink.Text.Length });
             lblSiteLink.Enabled = true;
         }
         else
