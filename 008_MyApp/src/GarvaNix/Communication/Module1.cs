@@ -318,9 +318,9 @@ namespace M48Lib.Communication
             /// <returns></returns>
             public int Count()
             {
-                int a = Enumerable.Count(AdjustablesToWrite);
-                int m = Enumerable.Count(MapVectorsToWrite);
-                int me = Enumerable.Count(MeasurementsToWrite);
+                int a = AdjustablesToWrite == null ? 0 : Enumerable.Count(AdjustablesToWrite);
+                int m = MapVectorsToWrite == null ? 0 : Enumerable.Count(MapVectorsToWrite);
+                int me = MeasurementsToWrite == null ? 0 : Enumerable.Count(MeasurementsToWrite);
                 return a + m + me;
             }
             /// <summary>
