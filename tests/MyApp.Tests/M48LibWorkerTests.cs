@@ -37,6 +37,17 @@ public class M48LibWorkerTests
         return ws;
     }
 
+    [Fact]
+    public void MeasurementThatFitsNoTelegramIsLeftOut()
+    {
+        var a2 = new ASAP2(File.ReadAllText("forms.a2l"), "Engine", true);
+        var measurements = new M48Lib.Communication.Data.MeasurementToReadCollection { new M48Lib.Communication.Data.MeasurementToRead(a2.Get_MeasurementObject("EngineTemp")) };
+        // A buffer below 8 bytes holds no 4-byte block after the 4-byte header.
+        var telegrams = System.Threading.Tasks.Task.Run(() => measurements.ToMultiAddrs(7));
+        Assert.True(telegrams.Wait(5000));
+        Assert.Empty(telegrams.Result);
+    }
+
     static void Pump(Func<bool> done, int ms = 20000)
     {
         DateTime end = DateTime.Now.AddMilliseconds(ms);
@@ -189,7 +200,7 @@ public class M48LibWorkerTests
 
     /// <summary>
     /// Only the parameter form: with a measurement to read, max_Comm's MultiAddr (base address
-    /// masked through its number placeholder) makes ToMultiAddrs loop without end.
+    /// masked through its number placeholder) fits it into no telegram, so ToMultiAddrs skips it.
     /// </summary>
     [Fact]
     public void ProcomWorkerReadsAndWritesParametersOfTheLc02Peer()

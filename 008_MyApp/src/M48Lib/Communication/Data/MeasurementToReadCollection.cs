@@ -300,8 +300,13 @@ namespace M48Lib.Communication.Data
                             full = true;
                         }
                     }
-                    // A measurement that fits no empty telegram would add empty telegrams without
-                    // end. Any exception ends the loop and returns the telegrams built so far.
+                    // A measurement that fits no empty telegram is skipped, so no empty telegram
+                    // is added. Any exception ends the loop and returns the telegrams built so far.
+                    if (j == 0)
+                    {
+                        i += 1;
+                        continue;
+                    }
                     r.Add(m);
                 } // while (i < Count)
             }
