@@ -134,7 +134,7 @@ namespace MyApp.Actions
             if (ret == null)
             {
                 // No luck, is there a default trigger provided using the asterisk?
-                if (ContainsAsterisk())
+                if (defaults != null)
                 {
                     // We are good, just return the default trigger value
                     ret = defaults;
@@ -254,7 +254,7 @@ namespace MyApp.Actions
             if (ret.Count <= 0)
             {
                 // No luck, is there a default trigger provided using the asterisk?
-                if (ContainsAsterisk())
+                if (defaults != null)
                 {
                     // We are good, just return the default trigger value
                     ret.Add(defaults);
