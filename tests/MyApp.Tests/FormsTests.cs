@@ -164,9 +164,9 @@ public class FormsTests : IDisposable
         var w = forms.PullAdjustablesToWrite().Single();
         Assert.Equal(new byte[] { 140, 0 }, c.PHYS_to_Bytes(w.PhysValue));
         Assert.Equal("30.0" + BaseForm.MOD_SUFFIX, f.Config.Items[0].Value);
-        // The ECU confirms the write: the mark goes (the value gets the separator instead).
+        // The ECU confirms the write: the mark goes.
         forms.ClearModSuffix(new ItemsToWrite(new AdjustableToWriteCollection(w), new MapVectorToWriteCollection(), new MeasurementToWriteCollection()));
-        Assert.Equal("30.0" + FormConfigBase.SEPARATOR, f.Config.Items[0].Value);
+        Assert.Equal("30.0", f.Config.Items[0].Value);
     }
 
     [Fact]

@@ -52,6 +52,7 @@ namespace MyApp.BaseForm
     private Label label2;
     private Label labelClose;
     private bool _loading = false;
+    private bool _context_menu_disabled = false;
     private ContextMenuStrip contextMenuStrip1;
     private List<ToolStripMenuItem> _pageKeyMenuToolStripItems;
     private ToolStripMenuItem _menuMain_CopyEntireForm;
@@ -463,6 +464,7 @@ namespace MyApp.BaseForm
     public void DisableContextMenu()
     {
       this.labelTitleMain.ContextMenu = null;
+      _context_menu_disabled = true;
     }
     #endregion
     #region modify aspect
@@ -954,7 +956,7 @@ namespace MyApp.BaseForm
           // node edited again since then keeps its suffix.
           if (_value == item.PhysValue.Trim())
           {
-            node.Value = _value + FormConfigBase.SEPARATOR;
+            node.Value = _value;
           }
         }
       }
@@ -1092,11 +1094,11 @@ namespace MyApp.BaseForm
       {
         Size s = this.Size;
         IntPtr lparam = m.LParam;
-        Point point2 = new Point(lparam.ToInt32());
+        Point point2 = new Point((int)lparam.ToInt64());
         this.PointToClient(point2);
         RECT rect = (RECT)Marshal.PtrToStructure(m.LParam, typeof(RECT));
         lparam = m.WParam;
-        int checkValue = lparam.ToInt32();
+        int checkValue = (int)lparam.ToInt64();
         return;
       }
       try
@@ -1193,7 +1195,7 @@ namespace MyApp.BaseForm
     {
       bool rbutton_mouse_up = (e.Button == MouseButtons.Right);
       _mouse_down = false;
-      if (rbutton_mouse_up)
+      if (rbutton_mouse_up && !_context_menu_disabled)
       {
         // The checks are refreshed from Config every time the menu opens. This keeps the menu
         // consistent when page membership changes elsewhere. Item i corresponds to page number i +
