@@ -53,7 +53,8 @@ namespace MyApp.Comp
         {
             List<Assembly> live_assys = new List<Assembly>();
             
-            // Any failure here stops reading the remaining files but keeps those already loaded;
+            // A file that is not a managed assembly is skipped; any other failure here stops reading
+            // the remaining files but keeps those already loaded;
             // the message is shown and the scan goes on with what was gathered.
             try
             {
@@ -62,7 +63,14 @@ namespace MyApp.Comp
                 {
                     // LoadFile can load the same file a second time in a separate context, so the
                     // same type may appear from two assemblies.
-                    live_assys.Add(Assembly.LoadFile(path));
+                    try
+                    {
+                        live_assys.Add(Assembly.LoadFile(path));
+                    }
+                    catch (BadImageFormatException)
+                    {
+                        // Not a managed assembly; go on with the next file.
+                    }
                 }
             }
             catch(Exception ex)
