@@ -166,7 +166,7 @@ namespace MyApp.Utils
             }
             txtdata.Enabled = enabled;
             Control c = get_control_("Itm_" + item_name);
-            c.Enabled = enabled;
+            if (c != null) c.Enabled = enabled;
         }
 
         public void SetVisible(string item_name, bool visible)
@@ -179,7 +179,7 @@ namespace MyApp.Utils
             }
             txtdata.Visible = visible;
             Control c = get_control_("Itm_" + item_name);
-            c.Visible = visible;
+            if (c != null) c.Visible = visible;
         }
 
         public enum BoxMode
@@ -557,23 +557,21 @@ namespace MyApp.Utils
             resize_box_target_.Top += _dy;
             resize_box_target_.Height += _dh;
             // Only a data field ("Dat_") drags its caption. For a multi-selection, every selected
-            // item's caption and data field is moved by the same delta. That lookup assumes both
-            // controls exist for each name.
+            // item's caption and data field is moved by the same delta. A missing caption is
+            // skipped; the data field is assumed to exist for each name.
             if (resize_box_target_.Name.StartsWith("Dat_"))
             {
                 var txtname = resize_box_target_.Name.Replace("Dat_", "");
                 var txtbox_ = get_control_("Itm_" + txtname);
                 if (move)
                 {
-                    txtbox_.Left += _dx;
-                    txtbox_.Top += _dy;
+                    if (txtbox_ != null) { txtbox_.Left += _dx; txtbox_.Top += _dy; }
                     foreach (var x in SelectedItems)
                     {
                         if (x != txtname)
                         {
                             txtbox_ = get_control_("Itm_" + x);
-                            txtbox_.Left += _dx;
-                            txtbox_.Top += _dy;
+                            if (txtbox_ != null) { txtbox_.Left += _dx; txtbox_.Top += _dy; }
                             txtbox_ = get_control_("Dat_" + x);
                             txtbox_.Left += _dx;
                             txtbox_.Top += _dy;
@@ -584,7 +582,7 @@ namespace MyApp.Utils
                 {
                     // On a resize, the caption follows only when it sits to the right of the
                     // field, so its position stays locked to the field's right edge.
-                    if (txtbox_.Left > resize_box_target_.Left)
+                    if (txtbox_ != null && txtbox_.Left > resize_box_target_.Left)
                     {
                         txtbox_.Left += _dx + _dw;
                         txtbox_.Top += _dy;
