@@ -1,5 +1,5 @@
 // Placeholders for the hidden lookup classes the code reads its constants and strings through
-// (see PARTS.md "Hidden strings and numbers"): each returns its key, converted to the type its
+// (see README, "Hidden lookups"): each returns its key, converted to the type its
 // callers need. They decode nothing; jobs that need the real values do not give their right
 // result with them.
 internal static class bz

@@ -1,4 +1,4 @@
-' Placeholders for the hidden lookup classes (see PARTS.md "Hidden strings and numbers"):
+' Placeholders for the hidden lookup classes (see README, "Hidden lookups"):
 ' a string lookup returns its key as decimal text, a number lookup returns its key.
 ' The files call each lookup by several names; the other names are Import aliases in CommonLibVB.vbproj.
 

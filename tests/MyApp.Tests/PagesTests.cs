@@ -13,7 +13,7 @@ using MyApp.FormConfig;
 using MyApp.Utils;
 using Xunit;
 
-// The page jobs of issue 13, through the classes the main window calls for them (Main itself
+// The page jobs, through the classes the main window calls for them (Main itself
 // cannot be built while the number placeholders return their keys): the workspace's forms
 // restored into the page canvas, the insert menu's form kinds, dropped A2L items, and each form's
 // window menu (copy to a page, copy entire form and the main window's three pastes, delete,

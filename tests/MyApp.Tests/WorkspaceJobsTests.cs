@@ -9,7 +9,7 @@ using MyApp.Calibration2;
 using Xunit;
 using static M48LibTests;
 
-// Rules, language, plots and the A2L compare (issue 13, items 4, 5, 6, 9), through the classes
+// Rules, language, plots and the A2L compare, through the classes
 // the main window calls for them: the window itself cannot be built while the number lookup is a
 // placeholder.
 static class Ui
