@@ -101,7 +101,7 @@ Public Class MaxTabbedPanelHoriz
 
     Private Sub MaxTabbedPanelHoriz_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         ' If a resize makes every button fit, any earlier scroll offset is dropped.
-        If Me.ptbLeft() Then BPanel.Left = 0
+        If Me.IsSizeFixed() Then BPanel.Left = 0
     End Sub
     Public Sub MaxBar_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         MyBase.MaxBar_Load(sender, e)
@@ -109,13 +109,13 @@ Public Class MaxTabbedPanelHoriz
         Me.IsHorizontal = True
         MyBase.ExtPanel.Dock = DockStyle.Fill
     End Sub
-    Private Function ptbLeft() As Boolean
+    Private Function IsSizeFixed() As Boolean
         Dim ptbL As Integer = Me.BPanel.Width
         Dim pnL As Integer = Me.SubPanel.Width
         If ptbL < pnL Then
-            ptbLeft = True
+            IsSizeFixed = True
         Else
-            ptbLeft = False
+            IsSizeFixed = False
         End If
     End Function
     Public Overrides Sub ButtonEnsureVisible(ByVal index As Integer)
@@ -152,7 +152,7 @@ Public Class MaxTabbedPanelHoriz
         End If
     End Function
     Private Sub ButtonLeft_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonLeft.Click
-        Dim pl As Boolean = Me.ptbLeft()
+        Dim pl As Boolean = Me.IsSizeFixed()
         If pl = True Then Me.BPanel.Left = 0 : Exit Sub
         Dim p As Integer = Me.SubPanel.Width
         Dim Wpn As Integer = Me.BPanel.Width
@@ -172,7 +172,7 @@ Public Class MaxTabbedPanelHoriz
     End Sub
 
     Private Sub ButtonRight_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonRight.Click
-        Dim pl As Boolean = Me.ptbLeft()
+        Dim pl As Boolean = Me.IsSizeFixed()
         If pl = True Then Me.BPanel.Left = 0 : Exit Sub
         Dim p As Integer = Me.SubPanel.Width
         Dim Wpn As Integer = Me.BPanel.Width
@@ -192,11 +192,11 @@ Public Class MaxTabbedPanelHoriz
         Me.BPanel.Left = xpn
     End Sub
     Private Sub ButtonLeft_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ButtonLeft.MouseDown
-        If Me.ptbLeft() = True Then Exit Sub
+        If Me.IsSizeFixed() = True Then Exit Sub
         sender.ImageKey = "ArrowRight.bmp"
     End Sub
     Private Sub ButtonRight_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ButtonRight.MouseDown
-        If Me.ptbLeft() = True Then Exit Sub
+        If Me.IsSizeFixed() = True Then Exit Sub
         sender.ImageKey = "ArrowUp.bmp"
     End Sub
     Private Sub ButtonLeft_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ButtonLeft.MouseUp
@@ -204,11 +204,11 @@ Public Class MaxTabbedPanelHoriz
     Private Sub ButtonRight_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ButtonRight.MouseUp
     End Sub
     Private Sub ButtonLeft_MouseHover(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonLeft.MouseHover
-        If Me.ptbLeft() = True Then Exit Sub
+        If Me.IsSizeFixed() = True Then Exit Sub
         sender.ImageKey = "ArrowRight.bmp"
     End Sub
     Private Sub ButtonRight_MouseHover(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonRight.MouseHover
-        If Me.ptbLeft() = True Then Exit Sub
+        If Me.IsSizeFixed() = True Then Exit Sub
         sender.ImageKey = "ArrowUp.bmp"
     End Sub
     ''' <summary>
@@ -231,7 +231,7 @@ Public Class MaxTabbedPanelHoriz
     ''' -250, a delta of -100 gives -350, which is clamped to -300.
     ''' </summary>
     Public Overrides Sub MovePanel(ByVal delta As Integer)
-        Dim pl As Boolean = Me.ptbLeft()
+        Dim pl As Boolean = Me.IsSizeFixed()
         ' When every button fits, the strip stays pinned at 0 and no scroll applies.
         If pl = True Then Me.BPanel.Left = 0 : Exit Sub
         Dim Left As Integer = Me.BPanel.Left
