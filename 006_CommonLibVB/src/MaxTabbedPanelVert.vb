@@ -218,7 +218,7 @@ Partial Public Class MaxTabbedPanelVert
     ''' first. With pitch 35 and Top -50, 50 Mod 35 = 15, so Top becomes -35. With Top -70 the
     ''' remainder is 0 and a full 35 is used. The result is clamped at 0.
     ''' </summary>
-    Private Sub timscrollup_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonUp.Click
+    Private Sub ButtonUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonUp.Click
 
         Dim IsSizeFixd As Boolean = Me.IsSizeFixed()
 
@@ -247,7 +247,7 @@ Partial Public Class MaxTabbedPanelVert
     ''' is 35 - (25 - 5) = 15 and Top becomes -15. After that, 215 Mod 35 = 5 and later steps are a
     ''' full 35. The panel bottom never rises above subPanel's bottom.
     ''' </summary>
-    Private Sub timscrolldown_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonDown.Click
+    Private Sub ButtonDown_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonDown.Click
 
         Dim IsSizeFixd As Boolean = Me.IsSizeFixed()
 
