@@ -56,8 +56,8 @@ namespace ASAP2Lib.Sections
 		///  that contains 'LITTLE_ENDIAN' or 'BIG_ENDIAN' which are rendered in code to
 		///  'LETTLE_ENDIAN=true' and 'BIG_ENDIAN=false'
 		/// </summary>
-		public bool LeastSignificantByteFirst { get { return fp; } }
-		private bool fp;
+		public bool LeastSignificantByteFirst { get { return fLeastSignificantByteFirst; } }
+		private bool fLeastSignificantByteFirst;
 
 		public T_MEASUREMENT(KeyWords.Value v, List<string> items) //'ANCHOR_MEAS
 			: base(v, items)
@@ -184,7 +184,7 @@ namespace ASAP2Lib.Sections
 		{
 			// Stored before anything else so that every later byte conversion uses the module's
 			// byte order.
-			this.fp = least_significant_byte_first;
+			this.fLeastSignificantByteFirst = least_significant_byte_first;
 			// Throws KeyNotFoundException when the named conversion is absent from the module;
 			// call only after T_MODULE.InitComponents has filled DictCompuMethod.
 			if (this.P_Conversion != T_COMPU_METHOD.NO_COMPU_METHOD_STR)
@@ -314,7 +314,7 @@ namespace ASAP2Lib.Sections
 
 		public long Bytes_to_INT_Value(byte[] b, ushort offset)
 		{
-			E_DataType dt = new E_DataType(this.P_DataType, this.fp);
+			E_DataType dt = new E_DataType(this.P_DataType, this.fLeastSignificantByteFirst);
 			// Get_BitMask returns uint.MaxValue when there is no BIT_MASK, so the mask has no
 			// effect then.
 			return dt.Convert_Bytes_To_INT_Value(ref b, offset, this.Get_BitMask());
@@ -322,14 +322,14 @@ namespace ASAP2Lib.Sections
 
 		public float Bytes_to_FLOAT_Value(byte[] b, ushort offset)
 		{
-			E_DataType dt = new E_DataType(this.P_DataType, this.fp);
+			E_DataType dt = new E_DataType(this.P_DataType, this.fLeastSignificantByteFirst);
 			return dt.Convert_Bytes_To_FLOAT_Value(ref b, offset);
 		}
 
 		public byte[] INT_Value_to_Bytes(long v_int)
 		{
 			// BIT_MASK containing MASK will be skipped
-			E_DataType dt = new E_DataType(this.P_DataType, this.fp);
+			E_DataType dt = new E_DataType(this.P_DataType, this.fLeastSignificantByteFirst);
 			// No mask is passed here, so bits outside a BIT_MASK are not preserved on the way
 			// back.
 			return dt.Convert_INT_Value_To_Bytes(ref v_int);
@@ -337,7 +337,7 @@ namespace ASAP2Lib.Sections
 
 		public byte[] FLOAT_Value_to_Bytes(double v_float)
 		{
-			E_DataType dt = new E_DataType(this.P_DataType, this.fp);
+			E_DataType dt = new E_DataType(this.P_DataType, this.fLeastSignificantByteFirst);
 			return dt.Convert_FLOAT_Value_To_Bytes(ref v_float);
 		}
 
