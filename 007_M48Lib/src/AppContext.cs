@@ -48,13 +48,13 @@ internal static class AppContext
     private static extern bool FreeConsole();
 
     /// <summary>Attaches to the console of the given process (-1: the parent); false where there is none.</summary>
-    internal static bool hs(int processId)
+    internal static bool TryAttachConsole(int processId)
     {
         try { return AttachConsole(processId); }
         catch (Exception) { return false; }
     }
 
-    internal static void ht()
+    internal static void DetachConsole()
     {
         try { FreeConsole(); }
         catch (Exception) { }

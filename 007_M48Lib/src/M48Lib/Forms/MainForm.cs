@@ -636,12 +636,12 @@ namespace M48Lib.Forms
         {
             if (IsAdvancedMode)
             {
-                if (AppContext.hs(-1))
+                if (AppContext.TryAttachConsole(-1))
                 {
                     System.Console.WriteLine(StringLookup.bxn(30091) + StartupStateValue.ToString());
                     SendKeys.SendWait(StringLookup.bxn(30087));
                 }
-                AppContext.ht();
+                AppContext.DetachConsole();
                 Environment.Exit(StartupStateValue);
             }
         }
