@@ -73,7 +73,7 @@ namespace MyApp.BaseForm
             // Copies the raw option values onto the meter first; the sizes and fonts are then
             // overwritten by the scaling calls below, while colours and other unscaled properties
             // keep the copied values.
-            Reflection.CopyProperties(options, advGaugeControl1.uk, null);
+            Reflection.CopyProperties(options, advGaugeControl1.meterEx1, null);
             // UpgradeValue 0 marks options that predate width-relative styling: the copied values
             // are taken as absolute, and the control is read back to store them relative to the
             // container width. Any other value means the options are already relative and are
@@ -82,12 +82,12 @@ namespace MyApp.BaseForm
             {
                 // Margin is applied as uniform padding before the read-back, so GaugeMargin gets
                 // converted along with the other sizes.
-                advGaugeControl1.uk.GaugeMargin = new PaddingF(options.Margin);
-                AdjustFromControlToConfig(advGaugeControl1.uk, options);
+                advGaugeControl1.meterEx1.GaugeMargin = new PaddingF(options.Margin);
+                AdjustFromControlToConfig(advGaugeControl1.meterEx1, options);
             }
             else
             {
-                AdjustFromConfigToControl(options, advGaugeControl1.uk, Config.ContainerWidth);
+                AdjustFromConfigToControl(options, advGaugeControl1.meterEx1, Config.ContainerWidth);
             }
             // Set after either branch so the absolute-to-relative conversion runs at most once per
             // stored config.
@@ -104,7 +104,7 @@ namespace MyApp.BaseForm
         public override void ScaleContent(int panel_width)
         {
             var options = ((FormConfigAdvGauge)Config).CurrentAdvGaugeOptions;
-            AdjustFromConfigToControl(options, advGaugeControl1.uk, panel_width);
+            AdjustFromConfigToControl(options, advGaugeControl1.meterEx1, panel_width);
         }
 
         /// <summary>
@@ -209,11 +209,11 @@ namespace MyApp.BaseForm
         {
             var options_list = new List<ToolStripMenuItem>
             {
-                new ToolStripMenuItem(FormConfigAdvGauge.form_text_style_menu_item, null, ((sender, e) => { HandleWindowOptions<FormConfigAdvGauge.AdvGaugeOptions>(advGaugeControl1.uk); })),
+                new ToolStripMenuItem(FormConfigAdvGauge.form_text_style_menu_item, null, ((sender, e) => { HandleWindowOptions<FormConfigAdvGauge.AdvGaugeOptions>(advGaugeControl1.meterEx1); })),
                 new ToolStripMenuItem(FormConfigAdvGauge.form_text_copy_all_style, null, ((sender, e) =>
                 {
                     var copied_styles = new FormConfigAdvGauge.AdvGaugeOptions();
-                    Reflection.CopyProperties(advGaugeControl1.uk, copied_styles, null);
+                    Reflection.CopyProperties(advGaugeControl1.meterEx1, copied_styles, null);
                     SetObjectPropertiesCopied(copied_styles);
                 })),
                 new ToolStripMenuItem(FormConfigAdvGauge.form_text_paste_all_style, null, ((sender, e) =>{ RequestObjectPropertiesCopied(this); }))
@@ -225,7 +225,7 @@ namespace MyApp.BaseForm
         {
             // Style edits are made directly on the meter, so they are written back to the config
             // here as relative values.
-            AdjustFromControlToConfig(advGaugeControl1.uk, ((FormConfigAdvGauge)Config).CurrentAdvGaugeOptions);
+            AdjustFromControlToConfig(advGaugeControl1.meterEx1, ((FormConfigAdvGauge)Config).CurrentAdvGaugeOptions);
         }
 
         public override void EvalObjectPropertiesCopiedRequest(object obj)
@@ -235,7 +235,7 @@ namespace MyApp.BaseForm
             {
                 // The cast throws if the pasted object is not gauge options; the message is shown
                 // and ModifyAspect still runs.
-                Reflection.CopyProperties((FormConfigAdvGauge.AdvGaugeOptions)obj, advGaugeControl1.uk, null);
+                Reflection.CopyProperties((FormConfigAdvGauge.AdvGaugeOptions)obj, advGaugeControl1.meterEx1, null);
             }
             catch (Exception)
             {
@@ -248,8 +248,8 @@ namespace MyApp.BaseForm
         {
             // Raw copy first, then the scaled properties are overwritten with their relative form.
             // Reversing the order would save absolute pixel sizes.
-            Reflection.CopyProperties(advGaugeControl1.uk, ((FormConfigAdvGauge)Config).CurrentAdvGaugeOptions, null);
-            AdjustFromControlToConfig(advGaugeControl1.uk, ((FormConfigAdvGauge)Config).CurrentAdvGaugeOptions);
+            Reflection.CopyProperties(advGaugeControl1.meterEx1, ((FormConfigAdvGauge)Config).CurrentAdvGaugeOptions, null);
+            AdjustFromControlToConfig(advGaugeControl1.meterEx1, ((FormConfigAdvGauge)Config).CurrentAdvGaugeOptions);
         }
 
         public override void AddNode(TreeNode node)

@@ -47,7 +47,7 @@ namespace MyApp.BaseForm.Controls
         {
             InitializeComponent();
             this.Resize += (s, e) => AdjustSizeAndLocation();
-            uk.MarginChanged += (s, e) => AdjustSizeAndLocation();
+            meterEx1.MarginChanged += (s, e) => AdjustSizeAndLocation();
             AdjustSizeAndLocation();
         }
 
@@ -61,24 +61,24 @@ namespace MyApp.BaseForm.Controls
         {
             double currentFactor = (double)490 / (double)640;
 
-            int usableWidth = this.Width - uk.LeftMargin * 2;
-            int usableHeight = this.Height - uk.TopMargin * 2;
+            int usableWidth = this.Width - meterEx1.LeftMargin * 2;
+            int usableHeight = this.Height - meterEx1.TopMargin * 2;
             // A usable height of zero makes this ratio infinite rather than throwing, so the
             // height-bound branch is taken.
             double gaugeFactor = (double)usableWidth / (double)usableHeight;
             if (currentFactor < gaugeFactor)
             {
-                uk.Height = usableHeight;
-                uk.Width = (int)(currentFactor * usableHeight);
-                uk.Left = uk.LeftMargin + (usableWidth - uk.Width) / 2;
-                uk.Top = uk.TopMargin;
+                meterEx1.Height = usableHeight;
+                meterEx1.Width = (int)(currentFactor * usableHeight);
+                meterEx1.Left = meterEx1.LeftMargin + (usableWidth - meterEx1.Width) / 2;
+                meterEx1.Top = meterEx1.TopMargin;
             }
             else
             {
-                uk.Width = usableWidth;
-                uk.Height = (int)(usableWidth / currentFactor);
-                uk.Left = uk.LeftMargin;
-                uk.Top = uk.TopMargin + (usableHeight - uk.Height) / 2;
+                meterEx1.Width = usableWidth;
+                meterEx1.Height = (int)(usableWidth / currentFactor);
+                meterEx1.Left = meterEx1.LeftMargin;
+                meterEx1.Top = meterEx1.TopMargin + (usableHeight - meterEx1.Height) / 2;
             }
         }
         /// <summary>
@@ -88,20 +88,20 @@ namespace MyApp.BaseForm.Controls
         {
             // The setters keep Min at or below Max, so Min is first set no higher than the current
             // Max, and again once Max is in place.
-            uk.Min = Math.Min(min, uk.Max);
-            uk.Max = max;
-            uk.Min = min;
-            uk.FormatString = format_string;
-            uk.Unit = unit;
-            uk.Value = min;
+            meterEx1.Min = Math.Min(min, meterEx1.Max);
+            meterEx1.Max = max;
+            meterEx1.Min = min;
+            meterEx1.FormatString = format_string;
+            meterEx1.Unit = unit;
+            meterEx1.Value = min;
         }
         public void Init()
         {
-            uk.Min = 0;
-            uk.Max = 100;
-            uk.FormatString = "{0:###.0}";
-            uk.Unit = "";
-            uk.Value = 0;
+            meterEx1.Min = 0;
+            meterEx1.Max = 100;
+            meterEx1.FormatString = "{0:###.0}";
+            meterEx1.Unit = "";
+            meterEx1.Value = 0;
         }
         /// <summary>
         /// Parsing uses the current culture. Text that does not parse shows Min instead of keeping
@@ -112,14 +112,14 @@ namespace MyApp.BaseForm.Controls
             float data;
             if (!float.TryParse(v, out data))
             {
-                data = uk.Min;
+                data = meterEx1.Min;
             }
-            uk.Value = data;
+            meterEx1.Value = data;
         }
 
         public void SetMinValue()
         {
-            uk.Value = uk.Min;
+            meterEx1.Value = meterEx1.Min;
         }
 
         protected override void Dispose(bool disposing)
@@ -139,43 +139,43 @@ namespace MyApp.BaseForm.Controls
         /// </summary>
         private void InitializeComponent()
         {
-            this.uk = new AdvGaugeControl.MeterEx();
+            this.meterEx1 = new AdvGaugeControl.MeterEx();
             this.SuspendLayout();
             // 
-            // uk
+            // meterEx1
             // 
-            this.uk.BackColor = System.Drawing.Color.HotPink;
-            this.uk.EnableBackColorChanges = false;
-            this.uk.EnableMaxValueArrow = false;
-            this.uk.Font = new System.Drawing.Font("Tahoma", 20F);
-            this.uk.HiThValue = 15F;
-            this.uk.LeftMargin = 2;
-            this.uk.Location = new System.Drawing.Point(2, 2);
-            this.uk.LoThValue = 5F;
-            this.uk.GaugeMargin = new CommonLib.PaddingF(7F);
-            this.uk.Max = 100F;
-            this.uk.MaxValue = 0F;
-            this.uk.MaxValueArrowColor = System.Drawing.Color.Red;
-            this.uk.MaxValueReturnDelay = 30;
-            this.uk.Min = 0F;
-            this.uk.Name = "uk";
-            this.uk.OverThBackColor = System.Drawing.Color.Red;
-            this.uk.Size = new System.Drawing.Size(300, 300);
-            this.uk.StartAngle = 225;
-            this.uk.StopAngle = 315;
-            this.uk.TabIndex = 0;
-            this.uk.TopMargin = 2;
-            this.uk.UnderThBackColor = System.Drawing.Color.Red;
-            this.uk.Unit = "°F";
-            this.uk.Value = 0F;
-            this.uk.ValueColor = System.Drawing.Color.Black;
-            this.uk.ValueFormat = null;
+            this.meterEx1.BackColor = System.Drawing.Color.HotPink;
+            this.meterEx1.EnableBackColorChanges = false;
+            this.meterEx1.EnableMaxValueArrow = false;
+            this.meterEx1.Font = new System.Drawing.Font("Tahoma", 20F);
+            this.meterEx1.HiThValue = 15F;
+            this.meterEx1.LeftMargin = 2;
+            this.meterEx1.Location = new System.Drawing.Point(2, 2);
+            this.meterEx1.LoThValue = 5F;
+            this.meterEx1.GaugeMargin = new CommonLib.PaddingF(7F);
+            this.meterEx1.Max = 100F;
+            this.meterEx1.MaxValue = 0F;
+            this.meterEx1.MaxValueArrowColor = System.Drawing.Color.Red;
+            this.meterEx1.MaxValueReturnDelay = 30;
+            this.meterEx1.Min = 0F;
+            this.meterEx1.Name = "meterEx1";
+            this.meterEx1.OverThBackColor = System.Drawing.Color.Red;
+            this.meterEx1.Size = new System.Drawing.Size(300, 300);
+            this.meterEx1.StartAngle = 225;
+            this.meterEx1.StopAngle = 315;
+            this.meterEx1.TabIndex = 0;
+            this.meterEx1.TopMargin = 2;
+            this.meterEx1.UnderThBackColor = System.Drawing.Color.Red;
+            this.meterEx1.Unit = "°F";
+            this.meterEx1.Value = 0F;
+            this.meterEx1.ValueColor = System.Drawing.Color.Black;
+            this.meterEx1.ValueFormat = null;
             // 
             // AdvGaugeControl
             // 
             this.AutoScaleDimensions = new System.Drawing.SizeF(6F, 13F);
             this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font;
-            this.Controls.Add(this.uk);
+            this.Controls.Add(this.meterEx1);
             this.Name = "FourCylDashBord";
             this.Size = new System.Drawing.Size(320, 300);
             this.ResumeLayout(false);
@@ -184,6 +184,6 @@ namespace MyApp.BaseForm.Controls
 
         #endregion
 
-        internal AdvGaugeControl.MeterEx uk;
+        internal AdvGaugeControl.MeterEx meterEx1;
     }
 }
