@@ -59,7 +59,7 @@ namespace MyApp
                 _VoltControl.Dock = DockStyle.Fill;
                 // Saved gauge options are copied onto the control before Init runs, so the first
                 // Init already sees the stored settings.
-                Reflection.CopyProperties( ((FormConfig.FormConfigVolt)Config).CurrentVoltOptions, _VoltControl.ur);
+                Reflection.CopyProperties( ((FormConfig.FormConfigVolt)Config).CurrentVoltOptions, _VoltControl.meterEx1);
 
 
                 // Three fallbacks: no item assigned, no ASAP2 data loaded, or the stored label is
@@ -161,15 +161,15 @@ namespace MyApp
             public override List<ToolStripMenuItem> GetWindowOptions()
             {     
 
-                // The menu edits the meter (ur) directly on the control; CollectConfig later copies
+                // The menu edits the meter (meterEx1) directly on the control; CollectConfig later copies
                 // them into the config.
                 return new List<ToolStripMenuItem>() {
                     new ToolStripMenuItem( Properties.Txt.voltpanel_options, null ,
-                    (sender, e) => HandleWindowOptions<FormConfig.FormConfigVolt.VoltOptions>(_VoltControl.ur))  };
+                    (sender, e) => HandleWindowOptions<FormConfig.FormConfigVolt.VoltOptions>(_VoltControl.meterEx1))  };
             }
             public override void CollectConfig()
             {
-                Reflection.CopyProperties(_VoltControl.ur,  ((FormConfig.FormConfigVolt)Config).CurrentVoltOptions);
+                Reflection.CopyProperties(_VoltControl.meterEx1,  ((FormConfig.FormConfigVolt)Config).CurrentVoltOptions);
             }
 #endregion
 

@@ -44,9 +44,9 @@ namespace MyApp.BaseForm.Controls
         {
             InitializeComponent();
             // A margin change re-fits the meter just as a resize does.
-            this.ur.MarginChanged += uk_MarginChanged;
+            this.meterEx1.MarginChanged += meterEx1_MarginChanged;
         }
-        void uk_MarginChanged(object sender, EventArgs e)
+        void meterEx1_MarginChanged(object sender, EventArgs e)
         {
             AdjustSizeAndLocation();
         }
@@ -62,24 +62,24 @@ namespace MyApp.BaseForm.Controls
         {
             double currentFactor = (double)640 / (double)490;
 
-            int usableWidth = this.Width - ur.LeftMargin * 2;
-            int usableHeight = this.Height - ur.TopMargin * 2;
+            int usableWidth = this.Width - meterEx1.LeftMargin * 2;
+            int usableHeight = this.Height - meterEx1.TopMargin * 2;
             // A usable height of zero makes this ratio infinite rather than throwing, so the
             // height-bound branch is taken.
             double gaugeFactor = (double)usableWidth / (double)usableHeight;
             if (currentFactor < gaugeFactor)
             {
-                ur.Height = usableHeight;
-                ur.Width = (int)(currentFactor * usableHeight);
-                ur.Left = ur.LeftMargin + (usableWidth - ur.Width) / 2;
-                ur.Top = ur.TopMargin;
+                meterEx1.Height = usableHeight;
+                meterEx1.Width = (int)(currentFactor * usableHeight);
+                meterEx1.Left = meterEx1.LeftMargin + (usableWidth - meterEx1.Width) / 2;
+                meterEx1.Top = meterEx1.TopMargin;
             }
             else
             {
-                ur.Width = usableWidth;
-                ur.Height = (int)(usableWidth / currentFactor);
-                ur.Left = ur.LeftMargin;
-                ur.Top = ur.TopMargin + (usableHeight - ur.Height) / 2;
+                meterEx1.Width = usableWidth;
+                meterEx1.Height = (int)(usableWidth / currentFactor);
+                meterEx1.Left = meterEx1.LeftMargin;
+                meterEx1.Top = meterEx1.TopMargin + (usableHeight - meterEx1.Height) / 2;
             }
         }
         /// <summary>
@@ -87,17 +87,17 @@ namespace MyApp.BaseForm.Controls
         /// </summary>
         public void Init(float min, float max, string unit)
         {
-            ur.Min = min;
-            ur.Max = max;
-            ur.Unit = unit;
-            ur.Value = min;
+            meterEx1.Min = min;
+            meterEx1.Max = max;
+            meterEx1.Unit = unit;
+            meterEx1.Value = min;
         }
         public void Init()
         {
-            ur.Min = 0;
-            ur.Max = 100;
-            ur.Unit = "";
-            ur.Value = 0;
+            meterEx1.Min = 0;
+            meterEx1.Max = 100;
+            meterEx1.Unit = "";
+            meterEx1.Value = 0;
         }
         /// <summary>
         /// Parsing uses the current culture. Text that does not parse shows Min instead of keeping
@@ -108,14 +108,14 @@ namespace MyApp.BaseForm.Controls
             float data;
             if (!float.TryParse(v, out data))
             {
-                data = ur.Min;
+                data = meterEx1.Min;
             }
-            ur.Value = data;
+            meterEx1.Value = data;
         }
 
         public void SetMinValue()
         {
-            ur.Value = ur.Min;
+            meterEx1.Value = meterEx1.Min;
         }
         /// <summary>
         /// The meter is re-fitted before the base raises SizeChanged, so handlers already see the
@@ -143,40 +143,40 @@ namespace MyApp.BaseForm.Controls
         /// </summary>
         private void InitializeComponent()
         {
-            this.ur = new VoltControl.MeterEx();
+            this.meterEx1 = new VoltControl.MeterEx();
             this.SuspendLayout();
             // 
-            // ur
+            // meterEx1
             // 
-            this.ur.ArrowAngleSpan = 5;
-            this.ur.BackColor = System.Drawing.Color.Transparent;
-            this.ur.OverThBackColor = System.Drawing.Color.Red;
-            this.ur.BorderWidth = 2;
-            this.ur.EnableBackColorChanges = false;
-            this.ur.Font = new System.Drawing.Font("Tahoma", 20F);
-            this.ur.ForeColor = System.Drawing.Color.Crimson;
-            this.ur.ValueFormat = null;
-            this.ur.Location = new System.Drawing.Point(263, 57);
-            this.ur.Max = 16F;
-            this.ur.Min = 8F;
-            this.ur.Name = "ur";
-            this.ur.Size = new System.Drawing.Size(400, 300);
-            this.ur.StartAngle = 45;
-            this.ur.StopAngle = 314;
-            this.ur.MaxValue = 0F;
-            this.ur.EnableMaxValueArrow = false;
-            this.ur.MaxValueArrowColor = System.Drawing.Color.Red;
-            this.ur.TabIndex = 0;
-            this.ur.ValueColor = System.Drawing.Color.Black;
-            this.ur.Unit = "V";
-            this.ur.HiThValue = 0F;
-            this.ur.Value = 0F;
+            this.meterEx1.ArrowAngleSpan = 5;
+            this.meterEx1.BackColor = System.Drawing.Color.Transparent;
+            this.meterEx1.OverThBackColor = System.Drawing.Color.Red;
+            this.meterEx1.BorderWidth = 2;
+            this.meterEx1.EnableBackColorChanges = false;
+            this.meterEx1.Font = new System.Drawing.Font("Tahoma", 20F);
+            this.meterEx1.ForeColor = System.Drawing.Color.Crimson;
+            this.meterEx1.ValueFormat = null;
+            this.meterEx1.Location = new System.Drawing.Point(263, 57);
+            this.meterEx1.Max = 16F;
+            this.meterEx1.Min = 8F;
+            this.meterEx1.Name = "meterEx1";
+            this.meterEx1.Size = new System.Drawing.Size(400, 300);
+            this.meterEx1.StartAngle = 45;
+            this.meterEx1.StopAngle = 314;
+            this.meterEx1.MaxValue = 0F;
+            this.meterEx1.EnableMaxValueArrow = false;
+            this.meterEx1.MaxValueArrowColor = System.Drawing.Color.Red;
+            this.meterEx1.TabIndex = 0;
+            this.meterEx1.ValueColor = System.Drawing.Color.Black;
+            this.meterEx1.Unit = "V";
+            this.meterEx1.HiThValue = 0F;
+            this.meterEx1.Value = 0F;
             // 
             // VoltControl
             // 
             this.AutoScaleDimensions = new System.Drawing.SizeF(6F, 13F);
             this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font;
-            this.Controls.Add(this.ur);
+            this.Controls.Add(this.meterEx1);
             this.Name = "Volt";
             this.Size = new System.Drawing.Size(423, 318);
             this.Load += new System.EventHandler(this.VoltControl_Load);
@@ -186,7 +186,7 @@ namespace MyApp.BaseForm.Controls
 
         #endregion
 
-        internal VoltControl.MeterEx ur;
+        internal VoltControl.MeterEx meterEx1;
 
     }
 }
