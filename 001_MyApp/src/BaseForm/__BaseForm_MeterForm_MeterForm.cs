@@ -14,7 +14,7 @@ namespace MyApp.BaseForm
 {
     public class MeterForm : BaseForm
     {
-        MyApp.BaseForm.Controls.MeterControl lm;
+        MyApp.BaseForm.Controls.MeterControl meterControl1;
 
         public override Size GetDefaultSize()
         {
@@ -33,14 +33,14 @@ namespace MyApp.BaseForm
             // instance; the cast fails if the clone is not a FormConfigMeter.
             this.Config = (MyApp.FormConfig.FormConfigMeter)((ICloneable)config).Clone();
 
-            this.lm = new MyApp.BaseForm.Controls.MeterControl();
-            this.lm.Dock = DockStyle.Fill;
+            this.meterControl1 = new MyApp.BaseForm.Controls.MeterControl();
+            this.meterControl1.Dock = DockStyle.Fill;
 
             if (this.Config.Items.Count() == 0)
             {
                 this.Config.Title = "Constant.NoMeasurementSelected";
                 this.TitleUnitText = "";
-                this.lm.Init();
+                this.meterControl1.Init();
             }
             else
             {
@@ -48,7 +48,7 @@ namespace MyApp.BaseForm
                 {
                     this.Config.Title = "Error.NotConnected";
                     this.TitleUnitText = "";
-                    this.lm.Init();
+                    this.meterControl1.Init();
                 }
                 else
                 {
@@ -57,22 +57,22 @@ namespace MyApp.BaseForm
                     {
                         this.Config.Title = "Error.NotConnected";
                         this.TitleUnitText = "";
-                        this.lm.Init();
+                        this.meterControl1.Init();
                     }
                     else
                     {
                         this.Config.Title = meas_obj.P_Name;
                         this.TitleUnitText = meas_obj.Get_Unit();
-                        this.lm.Init((float)meas_obj.Get_LowerLimit(), (float)meas_obj.Get_UpperLimit(), meas_obj.Get_Unit());
+                        this.meterControl1.Init((float)meas_obj.Get_LowerLimit(), (float)meas_obj.Get_UpperLimit(), meas_obj.Get_Unit());
                     }
                 }
             }
 
-            // Runs after lm.Init so the saved display options are applied over whatever Init set;
+            // Runs after meterControl1.Init so the saved display options are applied over whatever Init set;
             // CollectConfig copies them back the other way.
-            Reflection.CopyProperties(((FormConfigMeter)this.Config).CurrentMeterOptions, this.lm.meterEx1, null);
+            Reflection.CopyProperties(((FormConfigMeter)this.Config).CurrentMeterOptions, this.meterControl1.meterEx1, null);
 
-            this.panelBase.Controls.Add(this.lm);
+            this.panelBase.Controls.Add(this.meterControl1);
 
             this.UpdateFormTitleAndCommonProperties();
             this._menu_main__rename_Disable();
@@ -92,7 +92,7 @@ namespace MyApp.BaseForm
             {
                 this.Config.Title = "Error.NotConnected";
                 this.TitleUnitText = "";
-                this.lm.Init();
+                this.meterControl1.Init();
                 return;
             }
             T_MEASUREMENT meas_obj = _current_asap2.Get_MeasurementObject(this.Config.Items[0].Label);
@@ -100,12 +100,12 @@ namespace MyApp.BaseForm
             {
                 this.Config.Title = "Error.NotConnected";
                 this.TitleUnitText = "";
-                this.lm.Init();
+                this.meterControl1.Init();
                 return;
             }
             this.Config.Title = meas_obj.P_Name;
             this.TitleUnitText = meas_obj.Get_Unit();
-            this.lm.Init((float)meas_obj.Get_LowerLimit(), (float)meas_obj.Get_UpperLimit(), meas_obj.Get_Unit());
+            this.meterControl1.Init((float)meas_obj.Get_LowerLimit(), (float)meas_obj.Get_UpperLimit(), meas_obj.Get_Unit());
         }
 
         public override List<ToolStripMenuItem> GetWindowOptions()
@@ -118,7 +118,7 @@ namespace MyApp.BaseForm
 
         public override void CollectConfig()
         {
-            Reflection.CopyProperties(this.lm.meterEx1, ((FormConfigMeter)this.Config).CurrentMeterOptions, null);
+            Reflection.CopyProperties(this.meterControl1.meterEx1, ((FormConfigMeter)this.Config).CurrentMeterOptions, null);
         }
 
         public override void AddNode(ASAP2Lib.ASAP2_SectionsForm.TreeNode node)
@@ -150,7 +150,7 @@ namespace MyApp.BaseForm
                         // path.
                         this.Config.Items[0] = node;
                     }
-                    this.lm.Init((float)meas_obj.Get_LowerLimit(), (float)meas_obj.Get_UpperLimit(), meas_obj.Get_Unit());
+                    this.meterControl1.Init((float)meas_obj.Get_LowerLimit(), (float)meas_obj.Get_UpperLimit(), meas_obj.Get_Unit());
                     base.AddNode(node);
                 }
             }
@@ -180,11 +180,11 @@ namespace MyApp.BaseForm
                 // physical value.
                 if (meas_obj.Is_Combo())
                 {
-                    this.lm.SetValue(config_item.IntValue);
+                    this.meterControl1.SetValue(config_item.IntValue);
                 }
                 else
                 {
-                    this.lm.SetValue(config_item.Value);
+                    this.meterControl1.SetValue(config_item.Value);
                 }
             }
         }
@@ -200,11 +200,11 @@ namespace MyApp.BaseForm
                 measurement_value_item.PhysValues[0]);
             if (meas_obj.Is_Combo())
             {
-                this.lm.SetValue(config_item.IntValue);
+                this.meterControl1.SetValue(config_item.IntValue);
             }
             else
             {
-                this.lm.SetValue(config_item.Value);
+                this.meterControl1.SetValue(config_item.Value);
             }
         }
 
@@ -214,13 +214,13 @@ namespace MyApp.BaseForm
             {
                 // On disconnect the meter is dropped to its minimum instead of holding the last
                 // value; reconnecting changes nothing until new data arrives.
-                this.lm.SetMinValue();
+                this.meterControl1.SetMinValue();
             }
         }
 
         private void options_Click(object sender, System.EventArgs e)
         {
-            base.HandleWindowOptions<FormConfigMeter.MeterOptions>(this.lm.meterEx1);
+            base.HandleWindowOptions<FormConfigMeter.MeterOptions>(this.meterControl1.meterEx1);
         }
     }
 }
