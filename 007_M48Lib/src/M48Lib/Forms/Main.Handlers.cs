@@ -336,10 +336,10 @@ namespace M48Lib.Forms
 
         void OnHelpButtonClick(object sender, EventArgs e) { OnGoToMenuItemClick(sender, e); }
 
-        void OnConnectMenuItemClick(object sender, EventArgs e) { ban(sender, e); }
-        void OnCopyMenuItemClick(object sender, EventArgs e) { ban(sender, e); }
-        void OnReconnectMenuItemClick(object sender, EventArgs e) { bal(sender, e); }
-        void OnDeleteMenuItemClick(object sender, EventArgs e) { bal(sender, e); }
+        void OnConnectMenuItemClick(object sender, EventArgs e) { CopyMarkedForms(sender, e); }
+        void OnCopyMenuItemClick(object sender, EventArgs e) { CopyMarkedForms(sender, e); }
+        void OnReconnectMenuItemClick(object sender, EventArgs e) { DeleteMarkedForms(sender, e); }
+        void OnDeleteMenuItemClick(object sender, EventArgs e) { DeleteMarkedForms(sender, e); }
 
         IEnumerable<BaseForm> MarkedForms()
         {
@@ -347,7 +347,7 @@ namespace M48Lib.Forms
         }
 
         /// <summary>Copies the marked forms of the open page to the clipboard, for the paste items.</summary>
-        void ban(object sender, EventArgs e)
+        void CopyMarkedForms(object sender, EventArgs e)
         {
             MyApp.FormConfig.FormConfigCollection configs = new MyApp.FormConfig.FormConfigCollection();
             foreach (BaseForm f in MarkedForms())
@@ -357,7 +357,7 @@ namespace M48Lib.Forms
         }
 
         /// <summary>Deletes the marked forms of the open page.</summary>
-        void bal(object sender, EventArgs e)
+        void DeleteMarkedForms(object sender, EventArgs e)
         {
             List<BaseForm> marked = MarkedForms().ToList();
             if (marked.Count == 0 || !AppContext.ConfirmAction(StringLookup.Get(27032))) return;
@@ -367,7 +367,7 @@ namespace M48Lib.Forms
         }
 
         /// <summary>Options of the page panels.</summary>
-        void bbx(object sender, EventArgs e)
+        void OnWorkspacePanelOptionsClick(object sender, EventArgs e)
         {
             HandleWorkspacePanelOptions(workspace.WorkspacePanelOptions);
             ApplyEditMode();
@@ -675,19 +675,19 @@ namespace M48Lib.Forms
         #region ================ Remote session =================
 
         /// <summary>A remote station's workspace is open: no other station can be picked.</summary>
-        void axu()
+        void DisableSessionPicking()
         {
             LanguageButton.Enabled = false;
             ManualMenuItem.Enabled = false;
         }
 
-        void axv()
+        void EnableSessionPicking()
         {
             ManualMenuItem.Enabled = true;
             LanguageButton.Enabled = workspaceSync.ConnectInfos.Count > 0;
         }
 
-        void axx(Connects.ReportType type, object status)
+        void ShowSyncStatus(Connects.ReportType type, object status)
         {
             string text = status == null ? "" : status.ToString();
             if (type == Connects.ReportType.AdminLog)
@@ -695,13 +695,13 @@ namespace M48Lib.Forms
             StatusLabel.Text = text;
         }
 
-        void bby(object sender, M48Lib.Main.ChatForm.MessageEnteredEventArgs e)
+        void OnChatMessageEntered(object sender, M48Lib.Main.ChatForm.MessageEnteredEventArgs e)
         {
             workspaceSync.SendAdminChat(e.Text);
             ChatWindow.AddMessage(e.Text + Environment.NewLine);
         }
 
-        void bbz(object sender, WorkspaceSync.LogEventArgs e)
+        void OnSyncLogMessage(object sender, WorkspaceSync.LogEventArgs e)
         {
             ChatWindow.AddMessage(e.Text + Environment.NewLine);
         }

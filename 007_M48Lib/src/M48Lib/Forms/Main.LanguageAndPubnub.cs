@@ -98,7 +98,7 @@ public partial class Main : Form
         {
             ChatWindow = new M48Lib.Main.ChatForm();
             ChatWindow.SetTitle(StringLookup.bxn(30357));
-            ChatWindow.MessageEntered += bby;
+            ChatWindow.MessageEntered += OnChatMessageEntered;
             workspaceSync = new WorkspaceSync(AppContext.Environment2.fo() + StringLookup.bxn(18027) + AppContext.Environment2.gf());
             workspaceSync.ConnectionChanged += OnConnectionStateChanged;
             workspaceSync.StatusChanged += OnChannelUpdated;
@@ -106,7 +106,7 @@ public partial class Main : Form
             workspaceSync.MeasurementReceived += OnMeasurementUpdated;
             workspaceSync.ItemsToWriteReceived += OnModSuffixUpdated;
             workspaceSync.WorkerCompleted += OnErrorReceived;
-            workspaceSync.LogMessage += bbz;
+            workspaceSync.LogMessage += OnSyncLogMessage;
             workspaceSync.WorkspaceReady += OnWorkspaceReady;
         }
         private void OnConnectToggled(object sender, EventArgs e)
@@ -175,7 +175,7 @@ public partial class Main : Form
             // could be joined.
             if (workspaceSync.TryStartWorkspace(text, workspace))
             {
-                axu();
+                DisableSessionPicking();
                 ChatWindow.Show();
                 AutoSaveTimer.Start();
             }
@@ -187,7 +187,7 @@ public partial class Main : Form
                 Invoke(new Action(() => OnChannelUpdated(sender, e)));
                 return;
             }
-            axx(Connects.ReportType.AdminLog, e.StatusText);
+            ShowSyncStatus(Connects.ReportType.AdminLog, e.StatusText);
         }
         /// <summary>
         /// Applies a full calibration document from the remote side, which replaces local state;
@@ -253,7 +253,7 @@ public partial class Main : Form
                 memeDialogForm.ShowDialog();
             }
             baseForms.UpdateConnectedStatus(false);
-            axv();
+            EnableSessionPicking();
             ChatWindow.DisableSend();
             ChatWindow.AddMessage(StringLookup.bxn(30382) + Environment.NewLine);
         }

@@ -406,17 +406,17 @@ namespace M48Lib.Forms
             }
             items.Add(insertFiledIntoOpenPage);
             items.Add(StringLookup.bxn(19724));
-            items.Add(StringLookup.bxn(27371), null, ban);
+            items.Add(StringLookup.bxn(27371), null, CopyMarkedForms);
             items.Add(StringLookup.bxn(27272), null, OnPasteClick);
             items.Add(StringLookup.bxn(27282), null, OnPasteAtOriginClick);
             items.Add(StringLookup.bxn(27312), null, OnPasteWithOptionsClick);
             items.Add(StringLookup.bxn(19724));
-            items.Add(StringLookup.bxn(27082), null, bal);
+            items.Add(StringLookup.bxn(27082), null, DeleteMarkedForms);
             items.Add(StringLookup.bxn(19724));
             items.Add(StringLookup.bxn(27241), null, OnCollectLabelsClick);
             items.Add(StringLookup.bxn(27263), null, OnGenDepItemsClick);
             items.Add(StringLookup.bxn(19724));
-            items.Add(StringLookup.bxn(27140), null, bbx);
+            items.Add(StringLookup.bxn(27140), null, OnWorkspacePanelOptionsClick);
         }
 
         public void HandleWorkspacePanelOptions(MyApp.Workspace.PanelOptions o_src)
