@@ -10,18 +10,18 @@ internal class BufferRecord : RecordBase
     internal BufferRecord(byte[] data) : this(data, (uint) BitLayout.asi(2)) { }
 
     // ***** IMPLEMENTATION: PROPERTIES ***
-    public ushort Version { get { return afb(BitLayout.asi(2)); } }
-    public ushort Channel { get { return afb(BitLayout.asi(9)); } }
-    public ushort Priority { get { return afb(BitLayout.asi(13)); } }
-    public ushort Length { get { return afb(BitLayout.asi(21)); } }
+    public ushort Version { get { return GetUWord(BitLayout.asi(2)); } }
+    public ushort Channel { get { return GetUWord(BitLayout.asi(9)); } }
+    public ushort Priority { get { return GetUWord(BitLayout.asi(13)); } }
+    public ushort Length { get { return GetUWord(BitLayout.asi(21)); } }
     /// <summary>
     /// The raw field is cast unchecked, so combined or unnamed bits pass through as they are.
     /// </summary>
-    public BufferRecord.RecordKind Kind { get { return (BufferRecord.RecordKind) afb(BitLayout.asi(8)); } }
-    public ushort Checksum { get { return afb(BitLayout.asi(16)); } }
-    public ushort Offset { get { return afb(BitLayout.asi(26)); } }
-    public ushort Mode { get { return afb(BitLayout.asi(3)); } }
-    public ushort Count { get { return afb(BitLayout.asi(19)); } }
+    public BufferRecord.RecordKind Kind { get { return (BufferRecord.RecordKind) GetUWord(BitLayout.asi(8)); } }
+    public ushort Checksum { get { return GetUWord(BitLayout.asi(16)); } }
+    public ushort Offset { get { return GetUWord(BitLayout.asi(26)); } }
+    public ushort Mode { get { return GetUWord(BitLayout.asi(3)); } }
+    public ushort Count { get { return GetUWord(BitLayout.asi(19)); } }
 
     [Flags]
     public enum RecordKind : ushort

@@ -12,7 +12,7 @@ internal abstract class RecordBase
         _offset = offset;
     }
 
-    protected ushort afb(int field_offset)
+    protected ushort GetUWord(int field_offset)
     {
         return CommonLib.MyBuffer.GetUWord(ref _data, (ushort)(_offset + field_offset));
     }
