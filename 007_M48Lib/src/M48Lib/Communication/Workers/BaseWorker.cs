@@ -575,8 +575,8 @@ namespace M48Lib.Communication.Workers
 
         private long _uptime_ms;
 
-        private ulong _c;   // Suppressed reports counter
-        private ulong _hc;  // Sent reports counter
+        private ulong _suppressed_report_count;   // Suppressed reports counter
+        private ulong _sent_report_count;  // Sent reports counter
 
         protected void _w_Upload_DoWork(object sender, DoWorkEventArgs e)
         {
@@ -968,23 +968,23 @@ namespace M48Lib.Communication.Workers
         protected void _report_progress(Report r)
         {
             // While reports are suspended, nothing reaches the UI thread. The report is dropped
-            // and only counted in _c, so nothing queued during suspension is replayed later.
+            // and only counted in _suppressed_report_count, so nothing queued during suspension is replayed later.
             if (this.SuspendReport)
             {
-                _c = _c + 1;
+                _suppressed_report_count = _suppressed_report_count + 1;
 
-                if (_c >= UInt64.MaxValue)
+                if (_suppressed_report_count >= UInt64.MaxValue)
                 {
-                    _c = 0;
+                    _suppressed_report_count = 0;
                 }
             }
             else
             {
-                _hc = _hc + 1;
+                _sent_report_count = _sent_report_count + 1;
 
-                if (_hc >= UInt64.MaxValue)
+                if (_sent_report_count >= UInt64.MaxValue)
                 {
-                    _hc = 0;
+                    _sent_report_count = 0;
                 }
 
                 // ReportProgress hands the report to _w_ProgressChanged, which runs on the thread
