@@ -12,7 +12,7 @@ namespace CommonLib
         private void paintTheArrow(Graphics g, float value, Color color)
         {
             double angle = (double)(StopAngle - StartAngle) * (value - Min) / (Max - Min);
-            angle = sweeefyy ? StartAngle + angle : StartAngle - angle;
+            angle = barsClockwise ? StartAngle + angle : StartAngle - angle;
             RectangleF r = bar_nextbox;
             PointF center = new PointF(r.X + r.Width / 4, r.Y + r.Height / 4);
             PointF tip = PointAtAngle(angle, r);

@@ -25,7 +25,7 @@ namespace CommonLib
         private int bar_height;
         private Drawing.Color bar_bordercolor;
         private Drawing.Color bar_argbcolor;
-        private bool sweeefyy;
+        private bool barsClockwise;
         private int bar_innermargin;
         private Drawing.Brush passive_Bar_brush;
         private int bar_outermargin;
@@ -36,19 +36,19 @@ namespace CommonLib
         private int arrow_angleSpan;
         #endregion
 
-        #region mosk
-        private int mosk;
+        #region ring_depth
+        private int ring_depth;
         #endregion
 
         #region DividerWidth
         private float dividerwidth;
-        private const float kpartentka = 0.46f;
+        private const float default_dividerwidth = 0.46f;
 
         #endregion
 
         #region DividerArrowBase
         private float divider_arrow_y;
-        private const float egiz = 1.4f;
+        private const float default_divider_arrow_base = 1.4f;
         #endregion
 
         #region Decimals
@@ -217,7 +217,7 @@ namespace CommonLib
         public int BarOuterMargin
         {
             get { return bar_outermargin; }
-            // Out-of-range input falls back to a fixed value. This margin feeds mosk and
+            // Out-of-range input falls back to a fixed value. This margin feeds ring_depth and
             // thick_rect in updateRect.
             set { bar_outermargin = value >= bz.asi(2) ? value <= bz.asi(30) ? value : bz.asi(10) : bz.asi(10); Invalidate(); }
         }
@@ -288,7 +288,7 @@ namespace CommonLib
         {
             backgound_color = Drawing.Color.Gainsboro;
             bar_bordercolor = Drawing.Color.Black;
-            sweeefyy = bz.asi(1) != 0;
+            barsClockwise = bz.asi(1) != 0;
             // UserPaint, AllPaintingInWmPaint and OptimizedDoubleBuffer together keep all drawing
             // in OnPaint on a back buffer, which avoids flicker. ResizeRedraw repaints on every
             // size change.
@@ -447,9 +447,9 @@ namespace CommonLib
                 Drawing.PointF textDrawPoint = PointAtAngle(curr_grad, MeasureTheString(g, s, Font, (int)drawIt.Width)); 
                 curr_value = curr_value + Temperature;
 
-                // sweeefyy sets the direction of travel: it steps up in angle when true and down
+                // barsClockwise sets the direction of travel: it steps up in angle when true and down
                 // when false. The same rule is used in PaintBars so labels line up with the ticks.
-                if (sweeefyy)
+                if (barsClockwise)
                 {
                     curr_grad = curr_grad + barDegree;
                 }
@@ -490,7 +490,7 @@ namespace CommonLib
             // Rebuilds the tick rectangles from taskBar_rect. PaintNumbers and PaintText then read
             // outerbox as set here.
             Drawing.RectangleF inner = rect;
-            inner.Inflate(-(mosk + Font.Size), -(mosk + Font.Size));
+            inner.Inflate(-(ring_depth + Font.Size), -(ring_depth + Font.Size));
             thick_rect = rect;          // для тонкого края циферблата
             thick_rect.Inflate(-(BorderWidth + BarOuterMargin), -(BorderWidth + BarOuterMargin));
             bar_rect = inner;
@@ -509,9 +509,9 @@ namespace CommonLib
                 // Major tick: a radial segment from the inner edge bar_nextbox to bar_rect.
                 drawBar(g, bar_rect, bar_nextbox, theta, bz.ask(10), bar_bordercolor);
                     
-                // Minor ticks are drawn only when sweeefyy is set, so stepping downward gives
+                // Minor ticks are drawn only when barsClockwise is set, so stepping downward gives
                 // major ticks only.
-                if (sweeefyy && i < NumBars - bz.asi(1)) 
+                if (barsClockwise && i < NumBars - bz.asi(1)) 
                 {
                     // Example: barDegree 30 with NumSubBars 2 gives minor ticks 10 degrees apart.
                     double subAngel = barDegree / (NumSubBars + bz.asi(1));
@@ -525,7 +525,7 @@ namespace CommonLib
                         tmptheta += subAngel;
                     }
                 }
-                if (sweeefyy)
+                if (barsClockwise)
                 {
                     theta = theta + period;
                 }
@@ -631,9 +631,9 @@ namespace CommonLib
             // Example: Width 110 with dividerwidth 0.46 gives 239.13, truncated to 239.
             int heighto = (int)((double)Width / dividerwidth);
             Height = heighto;
-            // mosk is the ring depth used for inward insets: the outer margin, inner margin and
+            // ring_depth is the ring depth used for inward insets: the outer margin, inner margin and
             // bar height together.
-            mosk = BarOuterMargin + BarInnerMargin + bz.asi(0) + BarHeight;
+            ring_depth = BarOuterMargin + BarInnerMargin + bz.asi(0) + BarHeight;
             text_rect = ClientRectangle;
             text_rect.Width /= dividerwidth;
             text_rect.Inflate(bz.ask(67), bz.ask(67));
@@ -645,7 +645,7 @@ namespace CommonLib
             outerbox = taskBar_rect;
             // The extra Font.Size inset leaves room for the numeric labels between outerbox and
             // the ticks.
-            outerbox.Inflate(-(mosk + Font.Size), -(mosk + Font.Size));
+            outerbox.Inflate(-(ring_depth + Font.Size), -(ring_depth + Font.Size));
             thick_rect = taskBar_rect;
             thick_rect.Inflate(-(bar_borderwidth + bar_outermargin), -(bar_borderwidth + bar_outermargin));
             bar_rect = outerbox;
