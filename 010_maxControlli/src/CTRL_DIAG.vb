@@ -5,10 +5,10 @@ Public Class tag_CONTROLLO_DIAG
 
     Private ReadOnly PUSH_INDEX(-1) As Integer   'vettore che contiene la sequenza dell'indice (da mettere in PUSH prima di Leggi o Scrivi)
     Public Converter As tag_Converter
-    Private dv As Boolean
+    Private m_use_internal_converter As Boolean
     Public ReadOnly Property UseInternalConverter() As Boolean
         Get
-            Return dv
+            Return m_use_internal_converter
         End Get
     End Property
     ''' <summary>
@@ -20,16 +20,16 @@ Public Class tag_CONTROLLO_DIAG
 
         Select Case indx
             Case -1
-                dv = False
+                m_use_internal_converter = False
                 Exit Sub
             Case Else
                 Converter = cvList.Items(indx)
         End Select
 
-        dv = True
+        m_use_internal_converter = True
     End Sub
 
-    Dim du() As String
+    Dim ctrl_names() As String
 #Region ".: PROPRIETA' :."
     Public Enum ControlField
         ID = 0
@@ -68,10 +68,10 @@ Public Class tag_CONTROLLO_DIAG
         temp(ControlField.VECTOR_MAP) = "VECTOR_MAP"
         temp(ControlField.CURRENT_STATUS_OFFSET) = "CURRENT_STATUS_OFFSET"
         temp(ControlField.LOG_BOOK_OFFSET) = "LOG_BOOK_OFFSET"
-        du = temp
+        ctrl_names = temp
 
-        value = New String(du.Length - 1) {}
-        MyBase.CTRL_NAME = du
+        value = New String(ctrl_names.Length - 1) {}
+        MyBase.CTRL_NAME = ctrl_names
         MyBase.PUSH_INDEX = PUSH_INDEX
         MyBase.clear_all()
     End Sub
