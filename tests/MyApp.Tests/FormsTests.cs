@@ -185,6 +185,20 @@ public class FormsTests : IDisposable
     }
 
     [Fact]
+    public void MapWindowWithNoItemIsRestoredAndLeftOutOfReadsAndSaves()
+    {
+        var empty = Config("MapNumeric");
+        empty.Items.Clear();
+        empty.SetConfigSize(new Size(300, 200));
+        Restore(empty).CollectConfig();
+        forms.RefreshData();
+        Assert.Empty(forms.CollectAdjustableMapVectorsToRead());
+        Assert.Empty(forms.CollectMeasurementMapVectorsToRead("KEY1"));
+        Assert.Empty(forms.CollectMeasurementValueItems("KEY1"));
+        Assert.Empty(forms.CollectCalibration2Items(""));
+    }
+
+    [Fact]
     public void SingleParameterAddButtonQueuesValue()
     {
         var f = Restore(Config("SingleParameter"));

@@ -196,7 +196,8 @@ namespace MyApp.BaseForm
     /// </summary>
     public override void ScaleContent(int panel_width)
     {
-      AdjustFromConfigToControl(((FormConfigMapNumeric)this.Config).CurrentMapNumericOptions, _custom_grid, panel_width);
+      if (_custom_grid != null)
+        AdjustFromConfigToControl(((FormConfigMapNumeric)this.Config).CurrentMapNumericOptions, _custom_grid, panel_width);
     }
 
     /// <summary>
@@ -348,6 +349,7 @@ namespace MyApp.BaseForm
     /// </summary>
     public override void CollectConfig()
     {
+      if (_custom_grid == null) return;
       Reflection.CopyProperties(_custom_grid, ((FormConfigMapNumeric)this.Config).CurrentMapNumericOptions);
       AdjustFromControlToConfig(_custom_grid, ((FormConfigMapNumeric)this.Config).CurrentMapNumericOptions);
     }
@@ -589,7 +591,7 @@ namespace MyApp.BaseForm
       MeasurementValueItemCollection result = new MeasurementValueItemCollection();
       if (_current_asap2 != null)
       {
-        if (((IFormConfigPageKey)this.Config).PageKeyIsIn(selected_page_key))
+        if (_selected_node != null && ((IFormConfigPageKey)this.Config).PageKeyIsIn(selected_page_key))
         {
           if (_selected_node.IsMeasurement)
           {
@@ -654,14 +656,10 @@ namespace MyApp.BaseForm
       }
     }
 
-    /// <summary>
-    /// Assumes _current_object is set for characteristics; a form with an unresolved object throws
-    /// here.
-    /// </summary>
     public override CalibrationItemCollection CollectCalibration2Items()
     {
       CalibrationItemCollection result = new CalibrationItemCollection();
-      if (!_selected_node.IsMeasurement)
+      if (_current_object != null && !_selected_node.IsMeasurement)
       {
         result.Add(new CalibrationItem(_current_object.C.Name,
                                        _custom_grid.CellsInLine(),
