@@ -4,21 +4,23 @@ using System.Collections.Generic;
 namespace ASAP2Lib
 {
     /// <summary>
-    /// Limits that axis values are clamped to (the float range, as T_EXTENDED_LIMITS clamps).
+    /// Limits that axis values are clamped to: just inside the decimal range that the axis limits
+    /// are cast to.
     /// </summary>
     public static class Calibration
     {
-        public static double v_min_axis = -3.4E+38;
-        public static double v_max_axis = 3.4E+38;
+        public static double v_min_axis = -7.9E+28;
+        public static double v_max_axis = 7.9E+28;
     }
 
     /// <summary>
-    /// Limits that measurement values are clamped to (the float range, as T_EXTENDED_LIMITS clamps).
+    /// Limits that measurement and characteristic values are clamped to: just inside the decimal
+    /// range that the limits are cast to.
     /// </summary>
     public static class ASAP2Data
     {
-        public static double P_LowerLimit_MIN = -3.4E+38;
-        public static double P_UpperLimit_MAX = 3.4E+38;
+        public static double P_LowerLimit_MIN = -7.9E+28;
+        public static double P_UpperLimit_MAX = 7.9E+28;
     }
 
     /// <summary>

@@ -28,11 +28,12 @@ public class ParseTests
     [Fact]
     public void FloatRangeLimitsAreClampedIntoTheDecimalRange()
     {
-        // The editors take a characteristic's limits as decimals.
-        var a = new ASAP2(File.ReadAllText("test.a2l").Replace("VALUE 0x2000 RL_UWORD 0 CM_TEMP -40 150", "VALUE 0x2000 RL_UWORD 0 CM_TEMP -3.4E38 3.4E38"), "Engine", true);
+        // The editors and the plots take the limits as decimals.
+        var a = new ASAP2(File.ReadAllText("test.a2l").Replace("VALUE 0x2000 RL_UWORD 0 CM_TEMP -40 150", "VALUE 0x2000 RL_UWORD 0 CM_TEMP -3.4E38 3.4E38").Replace("UWORD CM_TEMP 0 0 -40 150", "UWORD CM_TEMP 0 0 -3.4E38 3.4E38"), "Engine", true);
         T_CHARACTERISTIC c = a.Get_AdjustableObject("TempLimit");
         Assert.Equal(-7.9E28m, c.Get_LowerLimit());
         Assert.Equal(7.9E28m, c.Get_UpperLimit());
+        Assert.Equal(7.9E28m, a.Get_MeasurementObject("EngineTemp").Get_UpperLimit());
     }
 
     [Fact]

@@ -105,8 +105,7 @@ namespace ASAP2Lib.Sections
             {
                 //LowerLimit is a floating value
                 double ll = double.Parse(Params[ (int)Fields.F_LowerLimit ] , NumberFormatInfo.InvariantInfo ) ;
-                // Clamped just inside the decimal range that Get_LowerLimit casts to.
-                ll = ll < -7.9E28 ? -7.9E28 : ll;
+                ll = ll < ASAP2Data.P_LowerLimit_MIN ? ASAP2Data.P_LowerLimit_MIN : ll;
                 return ll;
             } 
         }
@@ -118,7 +117,7 @@ namespace ASAP2Lib.Sections
 
                 //UpperLimit is a floating value
                 double ul = double.Parse(Params[ (int)Fields.F_UpperLimit ] , NumberFormatInfo.InvariantInfo );
-                ul = ul > 7.9E28 ? 7.9E28 : ul;
+                ul = ul > ASAP2Data.P_UpperLimit_MAX ? ASAP2Data.P_UpperLimit_MAX : ul;
                 return ul; 
             } 
         }
