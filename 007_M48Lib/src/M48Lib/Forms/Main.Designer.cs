@@ -39,10 +39,10 @@ namespace M48Lib.Forms
 			this.ExitMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.ToolsSeparator = new System.Windows.Forms.ToolStripSeparator();
 			this.HelpMenuItem = new System.Windows.Forms.ToolStripMenuItem();
-			this.ReconnectMenuItem = new System.Windows.Forms.ToolStripMenuItem();
+			this.DeleteFormsMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.OptionsMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.ImportSeparator = new System.Windows.Forms.ToolStripSeparator();
-			this.ConnectMenuItem = new System.Windows.Forms.ToolStripMenuItem();
+			this.CopyFormsMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.DisconnectMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.EditMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.UndoMenuItem = new System.Windows.Forms.ToolStripMenuItem();
@@ -60,12 +60,12 @@ namespace M48Lib.Forms
 			this.ZoomOutMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.CompareSeparator = new System.Windows.Forms.ToolStripSeparator();
 			this.DebugMenuItem = new System.Windows.Forms.ToolStripMenuItem();
-			this.DownloadMenuItem = new System.Windows.Forms.ToolStripMenuItem();
-			this.CompareMenuItem = new System.Windows.Forms.ToolStripMenuItem();
-			this.WindowMenuItem = new System.Windows.Forms.ToolStripMenuItem();
+			this.ImportLanguageMenuItem = new System.Windows.Forms.ToolStripMenuItem();
+			this.ResetLanguageMenuItem = new System.Windows.Forms.ToolStripMenuItem();
+			this.LanguageMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.ConnectSeparator = new System.Windows.Forms.ToolStripSeparator();
-			this.ManualMenuItem = new System.Windows.Forms.ToolStripMenuItem();
-			this.UploadMenuItem = new System.Windows.Forms.ToolStripMenuItem();
+			this.RemoteConnectMenuItem = new System.Windows.Forms.ToolStripMenuItem();
+			this.ChatMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.ViewSeparatorBottom = new System.Windows.Forms.ToolStripSeparator();
 			this.ToolsMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.AboutMenuItem = new System.Windows.Forms.ToolStripMenuItem();
@@ -74,7 +74,7 @@ namespace M48Lib.Forms
 			this.ViewMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.ZoomInMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.ResetZoomMenuItem = new System.Windows.Forms.ToolStripMenuItem();
-			this.AutoSaveTimer = new System.Windows.Forms.Timer(this.ComponentContainer);
+			this.SendPendingItemsTimer = new System.Windows.Forms.Timer(this.ComponentContainer);
 			this.MainToolStrip = new CommonLib.ToolStripEx();
 			this.HelpButton = new System.Windows.Forms.ToolStripButton();
 			this.ToolbarSeparator = new System.Windows.Forms.ToolStripSeparator();
@@ -86,7 +86,7 @@ namespace M48Lib.Forms
 			this.CompareButton = new System.Windows.Forms.ToolStripButton();
 			this.MiddleToolbarSeparator = new System.Windows.Forms.ToolStripSeparator();
 			this.OpenWorkspaceButton = new System.Windows.Forms.ToolStripButton();
-			this.LanguageButton = new System.Windows.Forms.ToolStripDropDownButton();
+			this.RemoteSessionsButton = new System.Windows.Forms.ToolStripDropDownButton();
 			this.DownloadMenuButton = new System.Windows.Forms.ToolStripDropDownButton();
 			this.UploadMenuButton = new System.Windows.Forms.ToolStripDropDownButton();
 			this.TopToolbarSeparator = new System.Windows.Forms.ToolStripSeparator();
@@ -199,10 +199,10 @@ namespace M48Lib.Forms
 			this.ExitMenuItem,
 			this.ToolsSeparator,
 			this.HelpMenuItem,
-			this.ReconnectMenuItem,
+			this.DeleteFormsMenuItem,
 			this.OptionsMenuItem,
 			this.ImportSeparator,
-			this.ConnectMenuItem,
+			this.CopyFormsMenuItem,
 			this.DisconnectMenuItem});
 			this.FileMenuItem.Name = StringLookup.Get(29122);
 			this.FileMenuItem.Size = new System.Drawing.Size(NumberLookup.GetInt(204), 20);
@@ -319,12 +319,12 @@ namespace M48Lib.Forms
 			this.HelpMenuItem.Text = StringLookup.Get(28692);
 			this.HelpMenuItem.Click += new System.EventHandler(this.OnHelpMenuItemClick);
 			// 
-			// ReconnectMenuItem
+			// DeleteFormsMenuItem
 			// 
-			this.ReconnectMenuItem.Name = StringLookup.Get(28710);
-			this.ReconnectMenuItem.Size = new System.Drawing.Size(NumberLookup.GetInt(39), NumberLookup.GetInt(79));
-			this.ReconnectMenuItem.Text = StringLookup.Get(27082);
-			this.ReconnectMenuItem.Click += new System.EventHandler(this.OnReconnectMenuItemClick);
+			this.DeleteFormsMenuItem.Name = StringLookup.Get(28710);
+			this.DeleteFormsMenuItem.Size = new System.Drawing.Size(NumberLookup.GetInt(39), NumberLookup.GetInt(79));
+			this.DeleteFormsMenuItem.Text = StringLookup.Get(27082);
+			this.DeleteFormsMenuItem.Click += new System.EventHandler(this.OnDeleteFormsMenuItemClick);
 			// 
 			// OptionsMenuItem
 			// 
@@ -338,12 +338,12 @@ namespace M48Lib.Forms
 			this.ImportSeparator.Name = StringLookup.Get(29571);
 			this.ImportSeparator.Size = new System.Drawing.Size(NumberLookup.GetInt(207), 6);
 			// 
-			// ConnectMenuItem
+			// CopyFormsMenuItem
 			// 
-			this.ConnectMenuItem.Name = StringLookup.Get(29588);
-			this.ConnectMenuItem.Size = new System.Drawing.Size(NumberLookup.GetInt(39), NumberLookup.GetInt(79));
-			this.ConnectMenuItem.Text = StringLookup.Get(27371);
-			this.ConnectMenuItem.Click += new System.EventHandler(this.OnConnectMenuItemClick);
+			this.CopyFormsMenuItem.Name = StringLookup.Get(29588);
+			this.CopyFormsMenuItem.Size = new System.Drawing.Size(NumberLookup.GetInt(39), NumberLookup.GetInt(79));
+			this.CopyFormsMenuItem.Text = StringLookup.Get(27371);
+			this.CopyFormsMenuItem.Click += new System.EventHandler(this.OnCopyFormsMenuItemClick);
 			// 
 			// DisconnectMenuItem
 			// 
@@ -431,12 +431,12 @@ namespace M48Lib.Forms
 			this.ZoomOutMenuItem,
 			this.CompareSeparator,
 			this.DebugMenuItem,
-			this.DownloadMenuItem,
-			this.CompareMenuItem,
-			this.WindowMenuItem,
+			this.ImportLanguageMenuItem,
+			this.ResetLanguageMenuItem,
+			this.LanguageMenuItem,
 			this.ConnectSeparator,
-			this.ManualMenuItem,
-			this.UploadMenuItem,
+			this.RemoteConnectMenuItem,
+			this.ChatMenuItem,
 			this.ViewSeparatorBottom,
 			this.ToolsMenuItem,
 			this.AboutMenuItem,
@@ -493,30 +493,30 @@ namespace M48Lib.Forms
 			this.DebugMenuItem.Text = StringLookup.Get(32158);
 			this.DebugMenuItem.Click += new System.EventHandler(this.OnDebugMenuItemClick);
 			// 
-			// DownloadMenuItem
+			// ImportLanguageMenuItem
 			// 
-			this.DownloadMenuItem.Name = StringLookup.Get(32167);
-			this.DownloadMenuItem.Size = new System.Drawing.Size(NumberLookup.GetInt(219), NumberLookup.GetInt(79));
-			this.DownloadMenuItem.Tag = StringLookup.Get(29334);
-			this.DownloadMenuItem.Text = StringLookup.Get(32064);
-			this.DownloadMenuItem.Click += new System.EventHandler(this.ImportLanguageFile);
+			this.ImportLanguageMenuItem.Name = StringLookup.Get(32167);
+			this.ImportLanguageMenuItem.Size = new System.Drawing.Size(NumberLookup.GetInt(219), NumberLookup.GetInt(79));
+			this.ImportLanguageMenuItem.Tag = StringLookup.Get(29334);
+			this.ImportLanguageMenuItem.Text = StringLookup.Get(32064);
+			this.ImportLanguageMenuItem.Click += new System.EventHandler(this.ImportLanguageFile);
 			// 
-			// CompareMenuItem
+			// ResetLanguageMenuItem
 			// 
-			this.CompareMenuItem.Enabled = false;
-			this.CompareMenuItem.Name = StringLookup.Get(32086);
-			this.CompareMenuItem.Size = new System.Drawing.Size(NumberLookup.GetInt(219), NumberLookup.GetInt(79));
-			this.CompareMenuItem.Tag = StringLookup.Get(29334);
-			this.CompareMenuItem.Text = StringLookup.Get(32114);
-			this.CompareMenuItem.Click += new System.EventHandler(this.ResetTranslator);
+			this.ResetLanguageMenuItem.Enabled = false;
+			this.ResetLanguageMenuItem.Name = StringLookup.Get(32086);
+			this.ResetLanguageMenuItem.Size = new System.Drawing.Size(NumberLookup.GetInt(219), NumberLookup.GetInt(79));
+			this.ResetLanguageMenuItem.Tag = StringLookup.Get(29334);
+			this.ResetLanguageMenuItem.Text = StringLookup.Get(32114);
+			this.ResetLanguageMenuItem.Click += new System.EventHandler(this.ResetTranslator);
 			// 
-			// WindowMenuItem
+			// LanguageMenuItem
 			// 
-			this.WindowMenuItem.Enabled = false;
-			this.WindowMenuItem.Name = StringLookup.Get(32006);
-			this.WindowMenuItem.Size = new System.Drawing.Size(NumberLookup.GetInt(219), NumberLookup.GetInt(79));
-			this.WindowMenuItem.Tag = StringLookup.Get(29334);
-			this.WindowMenuItem.Text = StringLookup.Get(32043);
+			this.LanguageMenuItem.Enabled = false;
+			this.LanguageMenuItem.Name = StringLookup.Get(32006);
+			this.LanguageMenuItem.Size = new System.Drawing.Size(NumberLookup.GetInt(219), NumberLookup.GetInt(79));
+			this.LanguageMenuItem.Tag = StringLookup.Get(29334);
+			this.LanguageMenuItem.Text = StringLookup.Get(32043);
 			// 
 			// ConnectSeparator
 			// 
@@ -524,22 +524,22 @@ namespace M48Lib.Forms
 			this.ConnectSeparator.Size = new System.Drawing.Size(NumberLookup.GetInt(221), 6);
 			this.ConnectSeparator.Tag = StringLookup.Get(29334);
 			// 
-			// ManualMenuItem
+			// RemoteConnectMenuItem
 			// 
-			this.ManualMenuItem.CheckOnClick = true;
-			this.ManualMenuItem.Name = StringLookup.Get(32052);
-			this.ManualMenuItem.Size = new System.Drawing.Size(NumberLookup.GetInt(219), NumberLookup.GetInt(79));
-			this.ManualMenuItem.Tag = StringLookup.Get(29334);
-			this.ManualMenuItem.Text = StringLookup.Get(31953);
-			this.ManualMenuItem.Click += new System.EventHandler(this.OnConnectToggled);
+			this.RemoteConnectMenuItem.CheckOnClick = true;
+			this.RemoteConnectMenuItem.Name = StringLookup.Get(32052);
+			this.RemoteConnectMenuItem.Size = new System.Drawing.Size(NumberLookup.GetInt(219), NumberLookup.GetInt(79));
+			this.RemoteConnectMenuItem.Tag = StringLookup.Get(29334);
+			this.RemoteConnectMenuItem.Text = StringLookup.Get(31953);
+			this.RemoteConnectMenuItem.Click += new System.EventHandler(this.OnConnectToggled);
 			// 
-			// UploadMenuItem
+			// ChatMenuItem
 			// 
-			this.UploadMenuItem.Name = StringLookup.Get(31970);
-			this.UploadMenuItem.Size = new System.Drawing.Size(NumberLookup.GetInt(219), NumberLookup.GetInt(79));
-			this.UploadMenuItem.Tag = StringLookup.Get(29334);
-			this.UploadMenuItem.Text = StringLookup.Get(22544);
-			this.UploadMenuItem.Click += new System.EventHandler(this.OnChatClicked);
+			this.ChatMenuItem.Name = StringLookup.Get(31970);
+			this.ChatMenuItem.Size = new System.Drawing.Size(NumberLookup.GetInt(219), NumberLookup.GetInt(79));
+			this.ChatMenuItem.Tag = StringLookup.Get(29334);
+			this.ChatMenuItem.Text = StringLookup.Get(22544);
+			this.ChatMenuItem.Click += new System.EventHandler(this.OnChatClicked);
 			// 
 			// ViewSeparatorBottom
 			// 
@@ -599,10 +599,10 @@ namespace M48Lib.Forms
 			this.ResetZoomMenuItem.Size = new System.Drawing.Size(NumberLookup.GetInt(223), 20);
 			this.ResetZoomMenuItem.Text = StringLookup.Get(31800);
 			// 
-			// AutoSaveTimer
+			// SendPendingItemsTimer
 			// 
-			this.AutoSaveTimer.Interval = NumberLookup.GetInt(53);
-			this.AutoSaveTimer.Tick += new System.EventHandler(this.SendPendingItems);
+			this.SendPendingItemsTimer.Interval = NumberLookup.GetInt(53);
+			this.SendPendingItemsTimer.Tick += new System.EventHandler(this.SendPendingItems);
 			// 
 			// MainToolStrip
 			// 
@@ -620,7 +620,7 @@ namespace M48Lib.Forms
 			this.CompareButton,
 			this.MiddleToolbarSeparator,
 			this.OpenWorkspaceButton,
-			this.LanguageButton,
+			this.RemoteSessionsButton,
 			this.DownloadMenuButton,
 			this.UploadMenuButton,
 			this.TopToolbarSeparator,
@@ -761,18 +761,18 @@ namespace M48Lib.Forms
 			this.OpenWorkspaceButton.Text = StringLookup.Get(31110);
 			this.OpenWorkspaceButton.Click += new System.EventHandler(this.OnOpenWorkspaceButtonClick);
 			// 
-			// LanguageButton
+			// RemoteSessionsButton
 			// 
-			this.LanguageButton.AutoSize = false;
-			this.LanguageButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image;
-			this.LanguageButton.Enabled = false;
-			this.LanguageButton.Image = ((System.Drawing.Image)(resources.GetObject(StringLookup.Get(31133))));
-			this.LanguageButton.ImageScaling = System.Windows.Forms.ToolStripItemImageScaling.None;
-			this.LanguageButton.ImageTransparentColor = System.Drawing.Color.Magenta;
-			this.LanguageButton.Margin = new System.Windows.Forms.Padding(3, 1, 3, 2);
-			this.LanguageButton.Name = StringLookup.Get(31165);
-			this.LanguageButton.Size = new System.Drawing.Size(NumberLookup.GetInt(224), NumberLookup.GetInt(97));
-			this.LanguageButton.Tag = StringLookup.Get(29334);
+			this.RemoteSessionsButton.AutoSize = false;
+			this.RemoteSessionsButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image;
+			this.RemoteSessionsButton.Enabled = false;
+			this.RemoteSessionsButton.Image = ((System.Drawing.Image)(resources.GetObject(StringLookup.Get(31133))));
+			this.RemoteSessionsButton.ImageScaling = System.Windows.Forms.ToolStripItemImageScaling.None;
+			this.RemoteSessionsButton.ImageTransparentColor = System.Drawing.Color.Magenta;
+			this.RemoteSessionsButton.Margin = new System.Windows.Forms.Padding(3, 1, 3, 2);
+			this.RemoteSessionsButton.Name = StringLookup.Get(31165);
+			this.RemoteSessionsButton.Size = new System.Drawing.Size(NumberLookup.GetInt(224), NumberLookup.GetInt(97));
+			this.RemoteSessionsButton.Tag = StringLookup.Get(29334);
 			// 
 			// DownloadMenuButton
 			// 

@@ -32,7 +32,7 @@ namespace M48Lib.Forms
         /// <summary>Language menu and saved language; the panels are built later, in OnFormLoad.</summary>
         void InitializeHomeView()
         {
-            WindowMenuItem.DropDown = AppContext.ccf.BuildDropDownMenuLang(OnLanguageMenuClicked);
+            LanguageMenuItem.DropDown = AppContext.ccf.BuildDropDownMenuLang(OnLanguageMenuClicked);
             string lang = RegistryStore.ReadRegistryValue(AppContext.Environment2.fo(), StringLookup.Get(21114));
             if (!string.IsNullOrEmpty(lang))
                 ApplyLanguage(lang);
@@ -336,9 +336,9 @@ namespace M48Lib.Forms
 
         void OnHelpButtonClick(object sender, EventArgs e) { OnGoToMenuItemClick(sender, e); }
 
-        void OnConnectMenuItemClick(object sender, EventArgs e) { CopyMarkedForms(sender, e); }
+        void OnCopyFormsMenuItemClick(object sender, EventArgs e) { CopyMarkedForms(sender, e); }
         void OnCopyMenuItemClick(object sender, EventArgs e) { CopyMarkedForms(sender, e); }
-        void OnReconnectMenuItemClick(object sender, EventArgs e) { DeleteMarkedForms(sender, e); }
+        void OnDeleteFormsMenuItemClick(object sender, EventArgs e) { DeleteMarkedForms(sender, e); }
         void OnDeleteMenuItemClick(object sender, EventArgs e) { DeleteMarkedForms(sender, e); }
 
         IEnumerable<BaseForm> MarkedForms()
@@ -677,14 +677,14 @@ namespace M48Lib.Forms
         /// <summary>A remote station's workspace is open: no other station can be picked.</summary>
         void DisableSessionPicking()
         {
-            LanguageButton.Enabled = false;
-            ManualMenuItem.Enabled = false;
+            RemoteSessionsButton.Enabled = false;
+            RemoteConnectMenuItem.Enabled = false;
         }
 
         void EnableSessionPicking()
         {
-            ManualMenuItem.Enabled = true;
-            LanguageButton.Enabled = workspaceSync.ConnectInfos.Count > 0;
+            RemoteConnectMenuItem.Enabled = true;
+            RemoteSessionsButton.Enabled = workspaceSync.ConnectInfos.Count > 0;
         }
 
         void ShowSyncStatus(Connects.ReportType type, object status)

@@ -32,9 +32,9 @@ public partial class Main : Form
             AppContext.Environment2.fd.BuildLangLegacy(StringLookup.bxn(30521), value, null, false);
             // The language menu is rebuilt from the translator after the new file is merged, so
             // newly added languages appear.
-            WindowMenuItem.DropDown = AppContext.ccf.BuildDropDownMenuLang(OnLanguageMenuClicked);
-            WindowMenuItem.Enabled = true;
-            CompareMenuItem.Enabled = true;
+            LanguageMenuItem.DropDown = AppContext.ccf.BuildDropDownMenuLang(OnLanguageMenuClicked);
+            LanguageMenuItem.Enabled = true;
+            ResetLanguageMenuItem.Enabled = true;
             // A default language id is stored only when none is saved yet; a language the user
             // picked earlier is kept.
             if (string.IsNullOrEmpty(RegistryStore.ReadRegistryValue(AppContext.Environment2.fo(), StringLookup.bxn(21114))))
@@ -60,7 +60,7 @@ public partial class Main : Form
             string value = langId;
             RegistryStore.WriteRegistryValue(AppContext.Environment2.fo(), StringLookup.bxn(21114), value);
             UpdateToolTips();
-            WindowMenuItem.Text = StringLookup.bxn(30338) + AppContext.ccf.SelectedLangId + StringLookup.bxn(30367);
+            LanguageMenuItem.Text = StringLookup.bxn(30338) + AppContext.ccf.SelectedLangId + StringLookup.bxn(30367);
             baseForms.Translator = AppContext.ccf;
             RefreshPageButtons();
             UpdateTitle();
@@ -82,8 +82,8 @@ public partial class Main : Form
             baseFormCollection.Translator = translator;
             RefreshPageButtons();
             UpdateTitle();
-            WindowMenuItem.Enabled = false;
-            CompareMenuItem.Enabled = false;
+            LanguageMenuItem.Enabled = false;
+            ResetLanguageMenuItem.Enabled = false;
         }
         private void OpenSettingsDialog(object sender, EventArgs e)
         {
@@ -101,11 +101,11 @@ public partial class Main : Form
             ChatWindow.MessageEntered += OnChatMessageEntered;
             workspaceSync = new WorkspaceSync(AppContext.Environment2.fo() + StringLookup.bxn(18027) + AppContext.Environment2.gf());
             workspaceSync.ConnectionChanged += OnConnectionStateChanged;
-            workspaceSync.StatusChanged += OnChannelUpdated;
+            workspaceSync.StatusChanged += OnSyncStatusChanged;
             workspaceSync.DocumentReceived += OnCalibrationUpdated;
             workspaceSync.MeasurementReceived += OnMeasurementUpdated;
             workspaceSync.ItemsToWriteReceived += OnModSuffixUpdated;
-            workspaceSync.WorkerCompleted += OnErrorReceived;
+            workspaceSync.WorkerCompleted += OnSyncWorkerCompleted;
             workspaceSync.LogMessage += OnSyncLogMessage;
             workspaceSync.WorkspaceReady += OnWorkspaceReady;
         }
@@ -113,15 +113,15 @@ public partial class Main : Form
         {
             // Checked means connect: subscribing starts the session list. Unchecking clears the
             // list directly, because no further connection events are relied on to do it.
-            bool @checked = ManualMenuItem.Checked;
+            bool @checked = RemoteConnectMenuItem.Checked;
             if (@checked)
             {
                 workspaceSync.StartSubscribe();
                 return;
             }
             workspaceSync.Unsubscribe();
-            LanguageButton.DropDownItems.Clear();
-            LanguageButton.Enabled = false;
+            RemoteSessionsButton.DropDownItems.Clear();
+            RemoteSessionsButton.Enabled = false;
         }
         private void OnChatClicked(object sender, EventArgs e)
         {
@@ -139,31 +139,31 @@ public partial class Main : Form
             }
             // With the connect menu item disabled, the session list is emptied and the button
             // disabled, whatever sessions are known.
-            if (!ManualMenuItem.Enabled)
+            if (!RemoteConnectMenuItem.Enabled)
             {
-                LanguageButton.DropDownItems.Clear();
-                LanguageButton.Enabled = false;
+                RemoteSessionsButton.DropDownItems.Clear();
+                RemoteSessionsButton.Enabled = false;
             }
             else if (workspaceSync.ConnectInfos.Count > 0)
             {
                 // The list is rebuilt from scratch on every change, so a session that has gone
                 // away disappears from the menu.
-                LanguageButton.DropDownItems.Clear();
+                RemoteSessionsButton.DropDownItems.Clear();
                 foreach (PubnubHelper.ConnectInfo item in workspaceSync.ConnectInfos)
                 {
                     ToolStripMenuItem toolStripMenuItem = new ToolStripMenuItem(item.GetMenuText());
                     toolStripMenuItem.Visible = true;
                     toolStripMenuItem.Enabled = true;
-                    LanguageButton.DropDownItems.Add(toolStripMenuItem);
+                    RemoteSessionsButton.DropDownItems.Add(toolStripMenuItem);
                     toolStripMenuItem.Click += OnChannelMenuClicked;
                 }
-                LanguageButton.Enabled = true;
+                RemoteSessionsButton.Enabled = true;
             }
             else
             {
                 // With no open sessions the old items stay in the list, but the disabled button
                 // keeps them from being picked.
-                LanguageButton.Enabled = false;
+                RemoteSessionsButton.Enabled = false;
             }
         }
         private void OnChannelMenuClicked(object sender, EventArgs e)
@@ -177,14 +177,14 @@ public partial class Main : Form
             {
                 DisableSessionPicking();
                 ChatWindow.Show();
-                AutoSaveTimer.Start();
+                SendPendingItemsTimer.Start();
             }
         }
-        private void OnChannelUpdated(object sender, WorkspaceSync.StatusEventArgs e)
+        private void OnSyncStatusChanged(object sender, WorkspaceSync.StatusEventArgs e)
         {
             if (InvokeRequired)
             {
-                Invoke(new Action(() => OnChannelUpdated(sender, e)));
+                Invoke(new Action(() => OnSyncStatusChanged(sender, e)));
                 return;
             }
             ShowSyncStatus(Connects.ReportType.AdminLog, e.StatusText);
@@ -234,17 +234,17 @@ public partial class Main : Form
             baseForms.ClearModSuffix(e.Items);
             baseForms.RefreshData();
         }
-        private void OnErrorReceived(object sender, WorkspaceSync.WorkerCompletedArgs e)
+        private void OnSyncWorkerCompleted(object sender, WorkspaceSync.WorkerCompletedArgs e)
         {
             if (InvokeRequired)
             {
-                Invoke(new Action(() => OnErrorReceived(sender, e)));
+                Invoke(new Action(() => OnSyncWorkerCompleted(sender, e)));
                 return;
             }
             // Runs for every worker completion, with or without an error: periodic sending stops,
             // the forms are marked disconnected and the chat can no longer send until a new
             // document arrives.
-            AutoSaveTimer.Stop();
+            SendPendingItemsTimer.Stop();
             // The error dialog is modal, so the disconnected status and the chat notice are
             // applied only after the user closes it.
             if (e.Result.HasError)

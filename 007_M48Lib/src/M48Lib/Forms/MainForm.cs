@@ -65,10 +65,10 @@ namespace M48Lib.Forms
                 ExitMenuItem.Enabled = false;
                 DeleteMenuItem.Visible = false;
                 DeleteMenuItem.Enabled = false;
-                ManualMenuItem.Visible = false;
-                ManualMenuItem.Enabled = false;
-                UploadMenuItem.Visible = false;
-                UploadMenuItem.Enabled = false;
+                RemoteConnectMenuItem.Visible = false;
+                RemoteConnectMenuItem.Enabled = false;
+                ChatMenuItem.Visible = false;
+                ChatMenuItem.Enabled = false;
                 ViewSeparatorBottom.Visible = false;
                 RecentFiles.Add(StringLookup.bxn(27500));
                 RecentFiles.Add(StringLookup.bxn(27518));
