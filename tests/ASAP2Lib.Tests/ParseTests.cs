@@ -37,6 +37,15 @@ public class ParseTests
     }
 
     [Fact]
+    public void DecimalAddressAndExtensionAreReadAsDecimal()
+    {
+        var a = new ASAP2(File.ReadAllText("test.a2l").Replace("VALUE 0x2000 RL_UWORD 0 CM_TEMP -40 150", "VALUE 8192 RL_UWORD 0 CM_TEMP -40 150 ECU_ADDRESS_EXTENSION 1"), "Engine", true);
+        T_CHARACTERISTIC c = a.Get_AdjustableObject("TempLimit");
+        Assert.Equal(0x2000u, c.P_Address);
+        Assert.Equal(1, c.GetParam_ECU_ADDRESS_EXTENSION().P_Extension);
+    }
+
+    [Fact]
     public void UnclosedSectionThrows()
     {
         var e = Assert.ThrowsAny<System.Exception>(() => new ASAP2("/begin PROJECT P \"\" /begin MODULE M \"\"", "M", true));

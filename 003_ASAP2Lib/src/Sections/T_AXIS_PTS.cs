@@ -55,9 +55,12 @@ namespace ASAP2Lib.Sections
         {
             get
             {
-                // Expects a two-character prefix such as "0x" before the hex digits, e.g. "0x1A2B"
-                // gives 6699. A value without the prefix loses its first two digits.
-                return Convert.ToUInt32(Params[(int)Fields.F_Address].Remove(0, 2), 16);
+                // A "0x" prefix is dropped and the rest read as hex, e.g. "0x1A2B" gives 6699; any
+                // other value is read as decimal.
+                string s = Params[(int)Fields.F_Address];
+                if (s.StartsWith("0x", StringComparison.OrdinalIgnoreCase))
+                    return Convert.ToUInt32(s.Remove(0, 2), 16);
+                return Convert.ToUInt32(s, 10);
             }
         }
         public string P_InputQuantity

@@ -23,8 +23,12 @@ namespace ASAP2Lib.Sections
         {
             get
             {
-                // Expects a two-character prefix before the hex digits, e.g. "0x00FF" gives 255.
-                return Convert.ToUInt32(Params[(int)Fields.F_Mask].Remove(0, 2), 16);
+                // A "0x" prefix is dropped and the rest read as hex, e.g. "0x00FF" gives 255; any
+                // other value is read as decimal.
+                string s = Params[(int)Fields.F_Mask];
+                if (s.StartsWith("0x", StringComparison.OrdinalIgnoreCase))
+                    return Convert.ToUInt32(s.Remove(0, 2), 16);
+                return Convert.ToUInt32(s, 10);
             }
         }
     }

@@ -81,11 +81,19 @@ namespace ASAP2Lib.Sections
         public E_Type.Values   P_Type { get { return E_Type.ToValue( Params[ (int)Fields.F_Type ]) ;  } }
         
         /// <summary>
-        /// The address is stored as text with a two-character prefix such as "0x", which is dropped
-        /// before parsing the rest as hex. For example "0x00401000" gives 4198400. A value shorter
-        /// than two characters throws here.
+        /// An address with a "0x" prefix has the prefix dropped and the rest read as hex; any other
+        /// address is read as decimal. For example "0x00401000" gives 4198400.
         /// </summary>
-        public UInt32 P_Address { get { return Convert.ToUInt32(Params[ (int)Fields.F_Address ].Remove(0,2), 16) ; } }
+        public UInt32 P_Address
+        {
+            get
+            {
+                string s = Params[(int)Fields.F_Address];
+                if (s.StartsWith("0x", StringComparison.OrdinalIgnoreCase))
+                    return Convert.ToUInt32(s.Remove(0, 2), 16);
+                return Convert.ToUInt32(s, 10);
+            }
+        }
 
         public string P_Deposit { get { return Params[(int)Fields.F_Deposit]; } }
 
