@@ -12,7 +12,7 @@ Public Class EVSABEX_exchanger
     ' serial port info
     Private gcmder As EVSABEX_Command
     Private WorkerHelper As WorkerHelper
-    Private up As UserSettings = New UserSettings("evsabex_serial_exchanger")
+    Private settings As UserSettings = New UserSettings("evsabex_serial_exchanger")
     Private serialPort As CommonLibVB.SerialPortEx
     ' UDP port info
     Private socketUdp As UdpClient
@@ -228,7 +228,7 @@ Public Class EVSABEX_exchanger
         Else
 
             Me.WorkerHelper.ReportStatus("search for previous used com port")
-            Dim last_com As String = up.Load_LastValidCom().Trim()
+            Dim last_com As String = settings.Load_LastValidCom().Trim()
             If last_com <> "" Then
                 If APP_Connect(last_com, id_message, bps_value, version_max_len) Then Return True
                 If Me.WorkerHelper.IsCancelled Then Return EvalCancelRequest()
@@ -330,7 +330,7 @@ Public Class EVSABEX_exchanger
             ' The port is remembered only after a real version has been read, so the next
             ' automatic search starts from a port that worked.
             If App_Info(version_max_len) <> "" Then
-                up.Save_LastValidCom(Me.serialPort.PortName)
+                settings.Save_LastValidCom(Me.serialPort.PortName)
             Else
                 ' Closes the serial, UDP and TCP links, not only the serial one.
                 CloseConnection()
@@ -843,7 +843,7 @@ Public Class EVSABEX_exchanger
         Else
 
             Me.WorkerHelper.ReportStatus("search for previous used com port")
-            Dim last_com As String = up.Load_LastValidCom().Trim()
+            Dim last_com As String = settings.Load_LastValidCom().Trim()
             If last_com <> "" Then
                 If Boot_Connect_2(last_com) Then Return True
                 If Me.WorkerHelper.IsCancelled Then Return EvalCancelRequest()
