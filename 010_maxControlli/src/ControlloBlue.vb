@@ -109,7 +109,7 @@ Public Class tag_CONTROLLO_BLUE
     ''' 26 is the ordinal of GRAFICA_ID_AZIONE in ControlId. This literal does not follow the
     ''' enum if members are added or moved above it.
     ''' </summary>
-    Private dq() As Integer = {26}
+    Private INDEX() As Integer = {26}
     Public myBlueComboItemList As New List(Of BlueComboItem)
     Public myBlueCheckItems As New BlueCheckItems
 
@@ -147,7 +147,7 @@ Public Class tag_CONTROLLO_BLUE
         Dim dummy() As String = [Enum].GetNames(GetType(ControlId))
         ReDim value(0 To dummy.Length - 1)
         CTRL_NAME = dummy
-        PUSH_INDEX = dq
+        PUSH_INDEX = INDEX
         Me.clear_all()
         myBlueComboItemList.Clear()
     End Sub
