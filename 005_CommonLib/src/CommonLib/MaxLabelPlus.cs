@@ -262,7 +262,7 @@ namespace CommonLib
             Pen p = new Pen( ctrlBack, 3F );
             SolidBrush b = new SolidBrush( ctrlBack );
 
-            SolidBrush fgb = new SolidBrush( this.ForeColor );
+            SolidBrush foreBrush = new SolidBrush( this.ForeColor );
 
             // With AutoDimensioni false nothing here is drawn, so LabelText does not appear and
             // the size is left alone.
@@ -292,19 +292,19 @@ namespace CommonLib
                 {
                     int xx;
                     int yy;
-                    int gorx, gory;
-                    Point npp;
+                    int newX, newY;
+                    Point newLocation;
 
                     if (this.MiddleGrow)
                     {
                         // Moves the label back by half the growth so its centre stays put. For
                         // example, a width going from 40 to 60 moves X left by 10.
-                        gorx = this.Location.X - ((int)NewSize.Width - (int)OldSize.Width) / 2;
-                        gory = this.Location.Y - ((int)NewSize.Height - (int)OldSize.Height) / 2;
+                        newX = this.Location.X - ((int)NewSize.Width - (int)OldSize.Width) / 2;
+                        newY = this.Location.Y - ((int)NewSize.Height - (int)OldSize.Height) / 2;
 
-                        npp = new Point(gorx, gory);
+                        newLocation = new Point(newX, newY);
 
-                        this.Location = npp;
+                        this.Location = newLocation;
                     }
                     else
                     {
@@ -316,14 +316,14 @@ namespace CommonLib
                             case (DrawMode.BottomUp):
                                 xx = this.Location.X;
                                 yy = this.Location.Y + (int)OldSize.Height - (int)NewSize.Height;
-                                npp = new Point(xx, yy);
-                                this.Location = npp;
+                                newLocation = new Point(xx, yy);
+                                this.Location = newLocation;
                                 break;
                             case (DrawMode.RightLeft):
                                 xx = this.Location.X + (int)OldSize.Width - (int)NewSize.Width;
                                 yy = this.Location.Y;
-                                npp = new Point(xx, yy);
-                                this.Location = npp;
+                                newLocation = new Point(xx, yy);
+                                this.Location = newLocation;
                                 break;
                         }
                     }
@@ -341,7 +341,7 @@ namespace CommonLib
                 //di aiuto: 
                 if (this.HelpMessage != "")
                 {
-                    int msza;
+                    int iconSize;
                     int nx;
                     Bitmap ImmagineHelp;
                     switch (this.TextDrawMode)
@@ -350,89 +350,89 @@ namespace CommonLib
                             {
                                 // For vertical text the measured Width is the line thickness, so
                                 // the icon is a square of that side.
-                                msza = (int)NewSize.Width;
+                                iconSize = (int)NewSize.Width;
 
                                 using (Icon ico = Properties.Resources.awu)
                                 using (Bitmap src = ico.ToBitmap())
-                                    ImmagineHelp = SistemaBitmap(src, msza, msza);
+                                    ImmagineHelp = SistemaBitmap(src, iconSize, iconSize);
                                 ImmagineHelp.RotateFlip(RotateFlipType.Rotate270FlipNone);
 
                                 // The text height grows by a 4 px gap plus the icon. BottomUp
                                 // draws the icon at the top, because the text runs upward from the
                                 // bottom.
                                 int yy = h + 4;
-                                h = yy + msza;
+                                h = yy + iconSize;
 
                                 gfx.DrawImage(ImmagineHelp, new Point(1, 1));
                                 ImmagineHelp.Dispose();
 
                                 this.p1.Reset();
-                                this.p1.AddRectangle(new Rectangle(1, 1, msza, msza));
+                                this.p1.AddRectangle(new Rectangle(1, 1, iconSize, iconSize));
                                 this.rgnEntireArea = new Region(this.p1);
 
                                 break;
                             }
                         case (MaxLabelPlus.DrawMode.TopBottom):
                             {
-                                msza = (int)NewSize.Width;
+                                iconSize = (int)NewSize.Width;
 
                                 using (Icon ico = Properties.Resources.awu)
                                 using (Bitmap src = ico.ToBitmap())
-                                    ImmagineHelp = SistemaBitmap(src, msza, msza);
+                                    ImmagineHelp = SistemaBitmap(src, iconSize, iconSize);
                                 ImmagineHelp.RotateFlip(RotateFlipType.Rotate90FlipNone);
 
                                 int yy = h + 4;
-                                h = yy + msza;
+                                h = yy + iconSize;
 
                                 gfx.DrawImage(ImmagineHelp, new Point(1, yy));
                                 ImmagineHelp.Dispose();
 
                                 this.p1.Reset();
-                                this.p1.AddRectangle(new Rectangle(1, yy, msza, msza));
+                                this.p1.AddRectangle(new Rectangle(1, yy, iconSize, iconSize));
                                 this.rgnEntireArea = new Region(this.p1);
 
                                 break;
                             }
                         case (MaxLabelPlus.DrawMode.LeftRight):
                             {
-                                msza = (int)NewSize.Height;
+                                iconSize = (int)NewSize.Height;
 
                                 using (Icon ico = Properties.Resources.awu)
                                 using (Bitmap src = ico.ToBitmap())
-                                    ImmagineHelp = SistemaBitmap(src, msza, msza);
-                                // The icon sits 4 px right of the text. For example, w 50 and msza
+                                    ImmagineHelp = SistemaBitmap(src, iconSize, iconSize);
+                                // The icon sits 4 px right of the text. For example, w 50 and iconSize
                                 // 17 give nx 54 and w 71.
                                 nx = w + 4;
-                                w = nx + msza;
+                                w = nx + iconSize;
 
                                 gfx.DrawImage(ImmagineHelp, new Point(nx, 1));
                                 ImmagineHelp.Dispose();
 
                                 this.p1.Reset();
-                                this.p1.AddRectangle(new Rectangle(nx, 1, msza, msza));
+                                this.p1.AddRectangle(new Rectangle(nx, 1, iconSize, iconSize));
                                 this.rgnEntireArea = new Region(this.p1);
 
                                 break;
                             }
                         case (MaxLabelPlus.DrawMode.RightLeft):
                             {
-                                msza = (int)NewSize.Height;
+                                iconSize = (int)NewSize.Height;
 
                                 using (Icon ico = Properties.Resources.awu)
                                 using (Bitmap src = ico.ToBitmap())
-                                    ImmagineHelp = SistemaBitmap(src, msza, msza);
+                                    ImmagineHelp = SistemaBitmap(src, iconSize, iconSize);
                                 ImmagineHelp.RotateFlip(RotateFlipType.Rotate180FlipNone);
 
                                 nx = 1;
-                                // The icon sits at the left edge and the width grows by msza + 2.
-                                // For example, w 50 and msza 17 give 69.
-                                w = w + 1 + nx + msza;
+                                // The icon sits at the left edge and the width grows by iconSize + 2.
+                                // For example, w 50 and iconSize 17 give 69.
+                                w = w + 1 + nx + iconSize;
 
                                 gfx.DrawImage(ImmagineHelp, new Point(nx, 1));
                                 ImmagineHelp.Dispose();
 
                                 this.p1.Reset();
-                                this.p1.AddRectangle(new Rectangle(nx, 1, msza, msza));
+                                this.p1.AddRectangle(new Rectangle(nx, 1, iconSize, iconSize));
                                 this.rgnEntireArea = new Region(this.p1);
 
                                 break;
@@ -450,24 +450,24 @@ namespace CommonLib
                         // bottom-left corner.
                         gfx.TranslateTransform(3, ysize);
                         gfx.RotateTransform(270);
-                        gfx.DrawString(this.LabelText, this.Font, fgb, 3, 3, StringFormat.GenericTypographic);
+                        gfx.DrawString(this.LabelText, this.Font, foreBrush, 3, 3, StringFormat.GenericTypographic);
                         break;
                     case (DrawMode.TopBottom):
                         // Rotating 90 around (xsize, 3) makes the text run downward along the
                         // right side.
                         gfx.TranslateTransform(xsize, 3);
                         gfx.RotateTransform(90);
-                        gfx.DrawString(this.LabelText, this.Font, fgb, 3, 3, StringFormat.GenericTypographic);
+                        gfx.DrawString(this.LabelText, this.Font, foreBrush, 3, 3, StringFormat.GenericTypographic);
                         break;
                     case (DrawMode.LeftRight):
-                        gfx.DrawString(this.LabelText, this.Font, fgb, 3, 3, StringFormat.GenericTypographic);
+                        gfx.DrawString(this.LabelText, this.Font, foreBrush, 3, 3, StringFormat.GenericTypographic);
                         break;
                     case (DrawMode.RightLeft):
                         // Rotating 180 around the bottom-right corner draws the text upside down.
                         gfx.TranslateTransform(xsize, ysize);
                         gfx.RotateTransform(180);
 
-                        gfx.DrawString(this.LabelText, this.Font, fgb, 3, 3, StringFormat.GenericTypographic);
+                        gfx.DrawString(this.LabelText, this.Font, foreBrush, 3, 3, StringFormat.GenericTypographic);
                         break;
                 }
 
