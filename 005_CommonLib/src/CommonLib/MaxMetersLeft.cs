@@ -111,7 +111,7 @@ namespace CommonLib
         [Browsable(true)]
         [Description("Gets or sets the dividerWidth.")]
         [Category("Appearance")]
-        [DefaultValue(0.46f)]
+        [DefaultValue(default_dividerwidth)]
         public new float DividerWidth
         {
             // Also fixes the control's height: updateRect sets Height to Width divided by this
@@ -132,7 +132,7 @@ namespace CommonLib
         [Browsable(true)]
         [Description("Gets or sets the DividerArrowBase.")]
         [Category("Appearance")]
-        [DefaultValue(1.4f)]
+        [DefaultValue(default_divider_arrow_base)]
         public new float DividerArrowBase
         {
             get { return divider_arrow_y; }
