@@ -357,7 +357,7 @@ namespace ASAP2Lib {
             // An index past the buffer is ignored silently and the cached values stay valid.
             if (dest_index >= _byte_array.Length) return;
 
-            _byte_array[dest_index] = (byte)b;
+            _byte_array[dest_index] = b;
 
             _phys_values_updated = false;
         }

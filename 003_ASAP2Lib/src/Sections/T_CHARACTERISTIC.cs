@@ -402,20 +402,18 @@ namespace ASAP2Lib.Sections
         public string Bytes_to_HEX_String(byte[] b)
         {
             Int64 v_int = this.Bytes_to_INT_Value(b, 0);
-            Int64 v_long = (Int64)v_int;
             byte size = this.Get_RECORD_LAYOUT__DataType_Size();
             // The hex width is two digits per byte of the record-layout data type. For example, a
             // 2-byte type with value 255 gives "0x00FF". A negative value prints all 16 digits of
             // the Int64.
-            return "0x" + v_long.ToString("X" + (size * 2).ToString());
+            return "0x" + v_int.ToString("X" + (size * 2).ToString());
         }
 
         public string PHYS_to_HEX_String(string v_phys)
         {
             Int64 v_int = this.PHYS_to_INT_Value(v_phys);
-            Int64 v_long =(Int64)v_int;
             byte size =  this.Get_RECORD_LAYOUT__DataType_Size();
-            return "0x" + v_long.ToString("X" + (size * 2).ToString());
+            return "0x" + v_int.ToString("X" + (size * 2).ToString());
         }
 
         /// <summary>

@@ -184,7 +184,7 @@ namespace CommonLib.MaxMeters2
             // Ticks and numbers use only the upper half of the meter area.
             tmpThrRect = new RectangleF(outrect.X, outrect.Y, outrect.Width,outrect.Height * 0.5F);
             
-            RectangleF  r = (RectangleF)tmpThrRect;
+            RectangleF  r = tmpThrRect;
 
             // Uses _offset, which ResetAreas sets.
             r.Inflate(-(_offset+Font.Size), -(_offset+Font.Size));

@@ -151,7 +151,7 @@ namespace M48Lib.Dump
 					// 0x0500 after the shift.
 					if (cs.Has_BitMask())
 					{
-						Byte[] old_bytes = dump_file.Blocks.GetBytes((UInt32)address, (UInt32)length);
+						Byte[] old_bytes = dump_file.Blocks.GetBytes(address, (UInt32)length);
 						UInt32 reset_mask = ~cs.Get_BitMask();
 
 						E_DataType data_type = new E_DataType(cs.Get_DataType(), cs.LeastSignificantByteFirst);
@@ -160,7 +160,7 @@ namespace M48Lib.Dump
 						Int64 old_int_value = (Int64)(data_type.Convert_Bytes_To_INT_Value(ref old_bytes, 0, uint.MaxValue) & reset_mask);
 
 						int shift = E_DataType.MaskToRightShift(cs.Get_BitMask());
-						Int64 new_int_value = (Int64)cs.PHYS_to_INT_Value(a.PhysValue);
+						Int64 new_int_value = cs.PHYS_to_INT_Value(a.PhysValue);
 						// The & 63 keeps the shift count inside Int64's 0..63 range.
 						new_int_value = (new_int_value << (shift & 63)) & (Int64)cs.Get_BitMask();
 						new_int_value = old_int_value | new_int_value;

@@ -608,7 +608,7 @@ namespace M48Lib.Communication.Workers
 
             // A final 100 is always sent, because the chunk counter seldom lands on the last
             // chunk.
-            _report_progress(ReportType.UPLOAD_STATUS, (Int32) 100);
+            _report_progress(ReportType.UPLOAD_STATUS, 100);
             return new WorkerResult();
         }
 
@@ -758,7 +758,7 @@ namespace M48Lib.Communication.Workers
                 }
             }
 
-            _report_progress(ReportType.DOWNLOAD_STATUS, (Int32) 100);
+            _report_progress(ReportType.DOWNLOAD_STATUS, 100);
             return new WorkerResult();
         }
 
@@ -770,7 +770,7 @@ namespace M48Lib.Communication.Workers
         private Int32 HandleProgramEcuCallback(Int32 current_progress)
         {
             // Progress from the driver is forwarded unchanged as download percent.
-            _report_progress(ReportType.DOWNLOAD_STATUS, (Int32) current_progress);
+            _report_progress(ReportType.DOWNLOAD_STATUS, current_progress);
 
             // ok i wanna proceed
             return 0;
@@ -823,7 +823,7 @@ namespace M48Lib.Communication.Workers
                 }
             }
 
-            _report_progress(ReportType.UPLOAD_STATUS, (Int32) 100);
+            _report_progress(ReportType.UPLOAD_STATUS, 100);
             return new WorkerResult();
         }
 
@@ -988,7 +988,7 @@ namespace M48Lib.Communication.Workers
                             Byte[] buffer = out_bytes;
                             // Only the low 32 bits of the mask are used, so this path covers types
                             // of up to 4 bytes.
-                            UInt32 mask = (UInt32) (~((UInt32) adjustable.Get_BitMask()));
+                            UInt32 mask = ~adjustable.Get_BitMask();
 
                             E_DataType type = new E_DataType(adjustable.Get_DataType(), adjustable.LeastSignificantByteFirst);
 
@@ -1118,7 +1118,7 @@ namespace M48Lib.Communication.Workers
                         // rawvalue to buffer
                         byte[] buffer = out_bytes;
 
-                        UInt32 bitmask_inverted = (UInt32)(~((UInt32)measurement.Get_BitMask()));
+                        UInt32 bitmask_inverted = ~measurement.Get_BitMask();
                         ASAP2Lib.E_DataType vc_dummy = new ASAP2Lib.E_DataType(measurement.P_DataType, measurement.LeastSignificantByteFirst);
                         // Bits outside the mask are kept from the current ECU value; the new value
                         // is put into the masked bits below.
@@ -1264,7 +1264,7 @@ namespace M48Lib.Communication.Workers
                 Int32 pointer_moved = 0;
 
                 Byte[] out_bytes = new byte[amount];
-                Int32 error_code = LcanDriver.ShortUpload((Byte)amount, (Byte)0, (UInt32)address, ref pointer_moved, out_bytes);
+                Int32 error_code = LcanDriver.ShortUpload((Byte)amount, (Byte)0, address, ref pointer_moved, out_bytes);
                 if (error_code != 0)
                 {
                     return new WorkerResult(WorkerResult.ProcType.WARNING, "Error during Short Upload. Error-Code: " + error_code);
@@ -1332,7 +1332,7 @@ namespace M48Lib.Communication.Workers
                 Int32 pointer_moved = 0;
 
                 Byte[] out_bytes = new byte[amount];
-                Int32 error_code = LcanDriver.ShortUpload((Byte)amount, (Byte)0, (UInt32)address, ref pointer_moved, out_bytes);
+                Int32 error_code = LcanDriver.ShortUpload((Byte)amount, (Byte)0, address, ref pointer_moved, out_bytes);
                 if (error_code != 0)
                 {
                     return null;
