@@ -515,8 +515,7 @@ namespace MyApp.BaseForm
                     {
                         for (int j = 0; j < this.structArrayControl.CurrentOptions.GridColumns.Count; j++)
                         {
-                            T_MEASUREMENT variablesMatrixmeasurement = m_measurements_matrix[i, j];
-                            T_MEASUREMENT measurement = variablesMatrixmeasurement;
+                            T_MEASUREMENT measurement = m_measurements_matrix[i, j];
                             if (measurement != null)
                             {
                                 // Each read is fetched again by name from the ASAP2 object, so the
@@ -544,8 +543,7 @@ namespace MyApp.BaseForm
                 {
                     for (int j = 0; j < this.structArrayControl.CurrentOptions.GridColumns.Count; j++)
                     {
-                        T_CHARACTERISTIC variablesMatrixadjustable = m_characteristics_matrix[i, j];
-                        T_CHARACTERISTIC adjustable = variablesMatrixadjustable;
+                        T_CHARACTERISTIC adjustable = m_characteristics_matrix[i, j];
                         if (adjustable != null)
                         {
                             // ASCII adjustables are excluded here because they are read as map
@@ -580,8 +578,7 @@ namespace MyApp.BaseForm
                 {
                     for (int j = 0; j < this.structArrayControl.CurrentOptions.GridColumns.Count; j++)
                     {
-                        T_CHARACTERISTIC variablesMatrixadjustable = m_characteristics_matrix[i, j];
-                        T_CHARACTERISTIC adjustable = variablesMatrixadjustable;
+                        T_CHARACTERISTIC adjustable = m_characteristics_matrix[i, j];
                         if (adjustable != null)
                         {
                             if (adjustable.Is_Type_ASCII)
@@ -618,8 +615,7 @@ namespace MyApp.BaseForm
                     {
                         for (int j = 0; j < this.structArrayControl.CurrentOptions.GridColumns.Count; j++)
                         {
-                            T_MEASUREMENT variablesMatrixmeasurement = m_measurements_matrix[i, j];
-                            T_MEASUREMENT measurement = variablesMatrixmeasurement;
+                            T_MEASUREMENT measurement = m_measurements_matrix[i, j];
                             if (measurement != null)
                             {
                                 string value = this.structArrayControl.GetValue(i, j);
@@ -663,8 +659,7 @@ namespace MyApp.BaseForm
             {
                 for (int colIndex = 0; colIndex < this.structArrayControl.CurrentOptions.GridColumns.Count; colIndex++)
                 {
-                    T_MEASUREMENT variablesMatrixmeasurement = m_measurements_matrix[rowIndex, colIndex];
-                    T_MEASUREMENT measurement = variablesMatrixmeasurement;
+                    T_MEASUREMENT measurement = m_measurements_matrix[rowIndex, colIndex];
                     string measurementPName = (measurement != null) ? measurement.P_Name : null;
                     // When a cell has no measurement, its name is null, so it matches only an item
                     // whose Name is also null.
@@ -701,8 +696,7 @@ namespace MyApp.BaseForm
             {
                 for (int colIndex = 0; colIndex < this.structArrayControl.CurrentOptions.GridColumns.Count; colIndex++)
                 {
-                    T_CHARACTERISTIC variablesMatrixadjustable = m_characteristics_matrix[rowIndex, colIndex];
-                    T_CHARACTERISTIC adjustable = variablesMatrixadjustable;
+                    T_CHARACTERISTIC adjustable = m_characteristics_matrix[rowIndex, colIndex];
                     string adjstablePName = (adjustable != null) ? adjustable.P_Name : null;
                     bool ok = (adjstablePName == calibration_item.Name);
                     if (ok)
@@ -760,8 +754,7 @@ namespace MyApp.BaseForm
                 {
                     for (int j = 0; j < this.structArrayControl.CurrentOptions.GridColumns.Count; j++)
                     {
-                        T_CHARACTERISTIC variablesMatrixadjustable = m_characteristics_matrix[i, j];
-                        T_CHARACTERISTIC adjustable = variablesMatrixadjustable;
+                        T_CHARACTERISTIC adjustable = m_characteristics_matrix[i, j];
                         if (adjustable != null)
                         {
                             string value = this.structArrayControl.GetValue(i, j);
@@ -815,8 +808,7 @@ namespace MyApp.BaseForm
             {
                 for (int colIndex = 0; colIndex < this.structArrayControl.CurrentOptions.GridColumns.Count; colIndex++)
                 {
-                    T_MEASUREMENT variablesMatrixmeasurement = m_measurements_matrix[rowIndex, colIndex];
-                    T_MEASUREMENT measurement = variablesMatrixmeasurement;
+                    T_MEASUREMENT measurement = m_measurements_matrix[rowIndex, colIndex];
                     string measurementPname = (measurement != null) ? measurement.P_Name : null;
                     bool ok = (measurementPname == item.Section.P_Name);
                     if (ok)
@@ -850,8 +842,7 @@ namespace MyApp.BaseForm
             {
                 for (int colIndex = 0; colIndex < this.structArrayControl.CurrentOptions.GridColumns.Count; colIndex++)
                 {
-                    T_CHARACTERISTIC variablesMatrixadjustable = m_characteristics_matrix[rowIndex, colIndex];
-                    T_CHARACTERISTIC adjustable = variablesMatrixadjustable;
+                    T_CHARACTERISTIC adjustable = m_characteristics_matrix[rowIndex, colIndex];
                     string adjstablePName = (adjustable != null) ? adjustable.P_Name : null;
                     bool ok = (adjstablePName == item.Section.P_Name);
                     if (ok)
@@ -893,8 +884,7 @@ namespace MyApp.BaseForm
             {
                 for (int colIndex = 0; colIndex < this.structArrayControl.CurrentOptions.GridColumns.Count; colIndex++)
                 {
-                    T_CHARACTERISTIC variablesMatrixadjustable = m_characteristics_matrix[rowIndex, colIndex];
-                    T_CHARACTERISTIC adjustable = variablesMatrixadjustable;
+                    T_CHARACTERISTIC adjustable = m_characteristics_matrix[rowIndex, colIndex];
                     string asciiName = (adjustable != null) ? adjustable.P_Name : null;
                     bool ok = (asciiName == item.Name);
                     if (ok)
@@ -919,8 +909,7 @@ namespace MyApp.BaseForm
 
         public override HelpItemCollection CollectHelpItems()
         {
-            HelpItemCollection items = new HelpItemCollection();
-            return items;
+            return new HelpItemCollection();
         }
 
         #region Windows Options

@@ -1619,9 +1619,7 @@ namespace MyApp.BaseForm
 
         public override MapVectorToWriteCollection ConvertValuesToMapVectorsToWrite()
         {
-            MapVectorToWriteCollection collection = new MapVectorToWriteCollection();
-
-            return collection;
+            return new MapVectorToWriteCollection();
         }
 
         public override void UpdateAdjustableReadValue(AdjustableRead item, bool add_to_write_list)

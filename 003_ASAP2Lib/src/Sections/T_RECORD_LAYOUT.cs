@@ -118,8 +118,7 @@ namespace ASAP2Lib.Sections
         {
             var type = Get_DataType();
             var d = new E_DataType(type);
-            var size = d.Get_Size();
-            return size;
+            return d.Get_Size();
         }
     };
 }

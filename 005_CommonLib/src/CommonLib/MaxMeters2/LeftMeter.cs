@@ -450,8 +450,7 @@ namespace CommonLib.MaxMeters2
             // Calculate Text
             //
 
-            string f_v = string.Format("{0:" + ValueFormat + "}", _real_value);
-            string txtDisplay = f_v;
+            string txtDisplay = string.Format("{0:" + ValueFormat + "}", _real_value);
 
             if (Unit.Length > 0)
             {

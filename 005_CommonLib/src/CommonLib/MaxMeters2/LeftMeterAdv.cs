@@ -853,8 +853,7 @@ namespace CommonLib.MaxMeters2
             float x = _numbers_rect.Width / 2 + _numbers_rect.X;
             float y = _numbers_rect.Height / 2 + _numbers_rect.Y;
             PointF postext = new PointF(x, y);
-            string real_value_text = string.Format("{0:" + ValueFormat + "}", _real_value);
-            string str = real_value_text;
+            string str = string.Format("{0:" + ValueFormat + "}", _real_value);
             Color c = ValueColor;
 
             if (Unit.Length > 0)
