@@ -594,7 +594,7 @@ namespace CommonLib.MaxMeters2
 		[Browsable(true)]
 		[Description("Gets or sets the max value.")]
 		[System.ComponentModel.Category("Layout")]
-		[DefaultValue(100)]
+		[DefaultValue(_max_default)]
 		public float Max
 		{
 			get
@@ -618,7 +618,7 @@ namespace CommonLib.MaxMeters2
 		[Browsable(true)]
 		[Description("Gets or sets the min value.")]
 		[System.ComponentModel.Category("Layout")]
-		[DefaultValue(0)]
+		[DefaultValue(_min_default)]
 		public float Min
 		{
 			get
@@ -643,7 +643,7 @@ namespace CommonLib.MaxMeters2
 		[Browsable(true)]
 		[Description("Numero di barre grandi da far vedere fra min e max.")]
 		[System.ComponentModel.Category("Layout")]
-		[DefaultValue(11)]
+		[DefaultValue(_default_num_bars)]
 		public int NumBars
 		{
 			get
@@ -675,7 +675,7 @@ namespace CommonLib.MaxMeters2
 		[Browsable(true)]
 		[Description("Numero di sotto barre da far vedere fra 2 barre grandi.")]
 		[System.ComponentModel.Category("Layout")]
-		[DefaultValue(4)]
+		[DefaultValue(_default_num_sub_bars)]
 		public int NumSubBars
 		{
 			get
@@ -749,7 +749,7 @@ namespace CommonLib.MaxMeters2
 		[Browsable(true)]
 		[Description("Gets or sets the layout start (degrees).")]
 		[System.ComponentModel.Category("Layout")]
-		[DefaultValue(150)]
+		[DefaultValue(_start_angle_default)]
 		public int StartAngle
 		{
 			get
@@ -777,7 +777,7 @@ namespace CommonLib.MaxMeters2
 		[Browsable(true)]
 		[Description("Gets or sets the layout stop (degrees).")]
 		[System.ComponentModel.Category("Layout")]
-		[DefaultValue(30)]
+		[DefaultValue(_stop_angle_default)]
 		public int StopAngle
 		{
 			get
@@ -890,7 +890,7 @@ namespace CommonLib.MaxMeters2
 		[Browsable(true)]
 		[Description("Gets or sets the decimals.")]
 		[System.ComponentModel.Category("Appearance")]
-		[DefaultValue(2)]
+		[DefaultValue(_default_decimals)]
 		public int Decimals
 		{
 			get
@@ -913,7 +913,7 @@ namespace CommonLib.MaxMeters2
 		/// </summary>
 		protected double _border_width = 0;
 		[Browsable(true), System.ComponentModel.Category("Appearance")]
-		[DefaultValue(2d)]
+		[DefaultValue(_default_border_width)]
 		public double BorderSize
 		{
 			get
@@ -979,7 +979,7 @@ namespace CommonLib.MaxMeters2
 		/// </summary>
 		protected int _arrow_angle_span = 16;
 		[Browsable(true), System.ComponentModel.Category("Appearance")]
-		[DefaultValue(10)]
+		[DefaultValue(_default_arrow_angle_span)]
 		public int ArrowAngleSpan
 		{
 			get
@@ -1005,7 +1005,7 @@ namespace CommonLib.MaxMeters2
 		/// </summary>
 		protected float _divider_arrow_base = 31;
 		[Browsable(true), System.ComponentModel.Category("Appearance")]
-		[DefaultValue(1.4f)]
+		[DefaultValue(_default_divider_arrow_base)]
 		public float DividerArrowBase
 		{
 			get
@@ -1028,7 +1028,7 @@ namespace CommonLib.MaxMeters2
 		/// </summary>
 		protected double _bar_len = 41;
 		[Browsable(true), System.ComponentModel.Category("Appearance")]
-		[DefaultValue(5d)]
+		[DefaultValue(_default_bar_len)]
 		public double BarsLength
 		{
 			get
@@ -1058,7 +1058,7 @@ namespace CommonLib.MaxMeters2
 		/// </summary>
 		protected int _bar_outer_margin = 9;
 		[Browsable(true), System.ComponentModel.Category("Appearance")]
-		[DefaultValue(2)]
+		[DefaultValue(_default_bar_outer_margin)]
 		public int BarOuterMargin
 		{
 			get
@@ -1084,7 +1084,7 @@ namespace CommonLib.MaxMeters2
 		/// </summary>
 		protected int _bar_inner_margin = 10;
 		[Browsable(true), System.ComponentModel.Category("Appearance")]
-		[DefaultValue(5)]
+		[DefaultValue(_default_bar_inner_margin)]
 		public int BarInnerMargin
 		{
 			get

@@ -590,7 +590,7 @@ namespace MyApp.BaseForm
 
       //Cache collection for faster access
       _pageKeyMenuToolStripItems = new List<ToolStripMenuItem>();
-      for (int i = 1; i <= send_to_page_max_value; i += 1)
+      for (int i = PageUtilities.PAGE_START; i <= send_to_page_max_value; i += 1)
       {
         var item = new System.Windows.Forms.ToolStripMenuItem(PageUtilities.GetPageName(i), null, this.MenuItemPageNr_Click) { CheckOnClick = true };
         _pageKeyMenuToolStripItems.Add(item);
@@ -607,7 +607,7 @@ namespace MyApp.BaseForm
       contextMenuStrip1.Items.Add("Copy Form To...");
 
       var pageKeyCopyFormToMenuToolStripItems = new List<ToolStripMenuItem>();
-      for (int i = 1; i <= send_to_page_max_value; i += 1)
+      for (int i = PageUtilities.PAGE_START; i <= send_to_page_max_value; i += 1)
       {
         var item = new System.Windows.Forms.ToolStripMenuItem(PageUtilities.GetPageName(i), null, this.MenuItemCopyFormToPageNr_Click);
         pageKeyCopyFormToMenuToolStripItems.Add(item);
