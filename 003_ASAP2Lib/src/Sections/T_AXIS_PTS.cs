@@ -58,7 +58,7 @@ namespace ASAP2Lib.Sections
                 // A "0x" prefix is dropped and the rest read as hex, e.g. "0x1A2B" gives 6699; any
                 // other value is read as decimal.
                 string s = Params[(int)Fields.F_Address];
-                if (s.StartsWith("0x", StringComparison.OrdinalIgnoreCase))
+                if (s.StartsWith(Common.HEX_PREFIX, StringComparison.OrdinalIgnoreCase))
                     return Convert.ToUInt32(s.Remove(0, 2), 16);
                 return Convert.ToUInt32(s, 10);
             }

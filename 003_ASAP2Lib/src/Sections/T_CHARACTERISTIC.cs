@@ -89,7 +89,7 @@ namespace ASAP2Lib.Sections
             get
             {
                 string s = Params[(int)Fields.F_Address];
-                if (s.StartsWith("0x", StringComparison.OrdinalIgnoreCase))
+                if (s.StartsWith(Common.HEX_PREFIX, StringComparison.OrdinalIgnoreCase))
                     return Convert.ToUInt32(s.Remove(0, 2), 16);
                 return Convert.ToUInt32(s, 10);
             }

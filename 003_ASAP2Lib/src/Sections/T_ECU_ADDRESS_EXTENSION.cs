@@ -29,7 +29,7 @@ namespace ASAP2Lib.Sections
                 // A value with a "0x" prefix has the prefix dropped and the rest read as hex;
                 // any other value is read as decimal. Example: "0x10" gives 16.
                 string s = Params[(int)Fields.F_Extension];
-                if (s.StartsWith("0x", StringComparison.OrdinalIgnoreCase))
+                if (s.StartsWith(Common.HEX_PREFIX, StringComparison.OrdinalIgnoreCase))
                     return Convert.ToInt16(s.Remove(0, 2), 16);
                 return Convert.ToInt16(s, 10);
             }
