@@ -89,7 +89,7 @@ Public Class CAN_Logger
     End Sub
 
     Private Sub CAN_Logger_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
-        TimerRefresh.Enabled = Visible
+        TimerRefresh.Enabled = Visible AndAlso Not CheckBoxPause.Checked
     End Sub
 
     Private Sub ButtonAddId_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonAddId.Click
