@@ -8,6 +8,8 @@ Public Class Timeout
     Private _autoEvent As System.Threading.AutoResetEvent
     ' タイムアウトフラグ
     Private _otFlg As Boolean = False
+    ' カウンタとフラグの排他用
+    Private ReadOnly _lock As New Object()
 
     Private Sub _StartThread()
 
@@ -82,8 +84,10 @@ Public Class Timeout
     Public Sub Start(ByVal msec As UInt32)
 
         ' Start(0) signals on the next pass of the loop.
-        _timeout = msec
-        _otFlg = True
+        SyncLock _lock
+            _timeout = msec
+            _otFlg = True
+        End SyncLock
 
     End Sub
 
@@ -91,6 +95,7 @@ Public Class Timeout
     Private Sub _timeCatch()
 
         Do
+            SyncLock _lock
             'タイムアウト値が生成されていれば
             If _timeout > 0 Then
 
@@ -111,6 +116,7 @@ Public Class Timeout
                     End If
                 End If
             End If
+            End SyncLock
             ' Each pass waits at least 1 ms, so Start(500) takes at least 500 ms to reach zero,
             ' often longer.
             System.Threading.Thread.Sleep(1)
