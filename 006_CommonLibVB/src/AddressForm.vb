@@ -33,9 +33,12 @@ Public Class AddressForm
 
     Private Sub AddressForm_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         Me.CurrentAddress = Me.textBoxAddress.Text
-        ' CInt runs on every close, including Cancel, and throws if the port text is not a whole
-        ' number.
-        Me.CurrentPort = CInt(Me.textBoxPort.Text)
+        ' CInt runs on every close; if the port text is not a whole number it throws only when
+        ' closing with Ok, and other close paths keep the previous CurrentPort.
+        Try
+            Me.CurrentPort = CInt(Me.textBoxPort.Text)
+        Catch ex As Exception When Me.dr <> Windows.Forms.DialogResult.OK
+        End Try
 
         ' Any close path other than Ok leaves dr at Cancel, so closing from the title bar reports
         ' Cancel too.

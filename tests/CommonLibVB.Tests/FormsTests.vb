@@ -13,6 +13,11 @@ Public Class FormsTests
             Assert.Equal(DialogResult.OK, f.DialogResult)
             Assert.Equal(5000, f.CurrentPort)
         End Using
+        Using f As New AddressForm("127.0.0.1", 5000)
+            Find(Of TextBox)(f, "textBoxPort").Text = ""
+            Invoke(f, "AddressForm_FormClosing", f, New FormClosingEventArgs(CloseReason.UserClosing, False))
+            Assert.Equal(DialogResult.Cancel, f.DialogResult)
+        End Using
         Using d As New DialogBoxMemory("Overwrite?")
             d.Show()
             Find(Of Button)(d, "YesToAll_Button").PerformClick()
