@@ -1,5 +1,6 @@
 Imports System.ComponentModel
 Imports System.Drawing.Drawing2D
+Imports System.Runtime.Serialization
 
 Namespace AnalogClock
     ''' <summary>
@@ -20,7 +21,7 @@ Namespace AnalogClock
         Private _visible As Boolean
         Private _relativeRadius As Single
         ''' <summary>
-        ''' Excluded from serialization, so a deserialized instance does not get its path back.
+        ''' Excluded from serialization; a deserialized instance rebuilds its path.
         ''' </summary>
         <NonSerialized()> Private _basePath As New GraphicsPath
         Private _drawObject As DrawingObject
@@ -252,6 +253,12 @@ Namespace AnalogClock
 
         Protected Overridable Sub OnPropertyChanged(ByVal e As PropertyChangedEventArgs) Implements IElement.OnPropertyChanged
             RaiseEvent PropertyChanged(Me, e)
+        End Sub
+
+        <OnDeserialized()> _
+        Private Sub RestoreBasePath(ByVal context As StreamingContext)
+            _basePath = New GraphicsPath
+            UpdateBasePath()
         End Sub
 
 #Region " IDisposable "

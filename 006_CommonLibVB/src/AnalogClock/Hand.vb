@@ -1,6 +1,7 @@
 Imports system.Drawing
 Imports system.ComponentModel
 Imports system.drawing.drawing2d
+Imports System.Runtime.Serialization
 Namespace AnalogClock
 ''' <summary>
 ''' Keeps an unrotated base path pointing up from the pivot and a rotated copy that Paint draws.
@@ -384,6 +385,14 @@ Public Class Hand
         Me._clone = New GraphicsPath
 
         ' Step 4
+        Me.UpdateBasePath()
+    End Sub
+
+    <OnDeserialized()> _
+    Private Sub RestorePaths(ByVal context As StreamingContext)
+        Me._basePath = New GraphicsPath
+        Me._matrix = New Matrix
+        Me._clone = New GraphicsPath
         Me.UpdateBasePath()
     End Sub
 

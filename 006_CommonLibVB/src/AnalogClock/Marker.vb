@@ -4,6 +4,7 @@ Imports System.ComponentModel.Design.Serialization
 Imports System.Drawing
 Imports System.Drawing.Drawing2D
 Imports System.Reflection
+Imports System.Runtime.Serialization
 
 Namespace AnalogClock
     ''' <summary>
@@ -331,6 +332,12 @@ Namespace AnalogClock
 
             ' The path must exist before UpdateBasePath runs, because every path builder resets
             ' and refills _path in place.
+            _path = New GraphicsPath()
+            UpdateBasePath()
+        End Sub
+
+        <OnDeserialized()>
+        Private Sub RestorePath(context As StreamingContext)
             _path = New GraphicsPath()
             UpdateBasePath()
         End Sub
