@@ -12,7 +12,7 @@ Public Structure DrawingObject
     Private _drawObject As DrawObject
     Private _penWidth As Single
 
-    <DefaultValue(GetType(DrawMode), "Brush"), _
+    <DefaultValue(GetType(DrawObject), "Brush"), _
     Description("Indicates the drawing object (Pen or Brush) for the element.")> _
     Public Property DrawObject() As DrawObject
         Get
