@@ -14,8 +14,11 @@ Public Class ElementPaintEventArgs
         Set(ByVal value As Brush)
             ' Stores a clone, so the caller keeps and disposes its own brush. Nothing leaves the
             ' current brush in place.
-            If value IsNot Nothing Then _
+            If value IsNot Nothing Then
+                Dim oldBrush As Brush = Me._brush
                 Me._brush = CType(value.Clone(), Brush)
+                If oldBrush IsNot Nothing Then oldBrush.Dispose()
+            End If
         End Set
     End Property
 
