@@ -687,7 +687,9 @@ Namespace AnalogClock
                     ' The brush is cloned, so the caller keeps ownership of its own brush and
                     ' these arguments dispose only the clone. Assigning Nothing leaves the
                     ' previously set brush in place.
+                    Dim oldBrush As Brush = myBrush
                     myBrush = CType(value.Clone(), Brush)
+                    If oldBrush IsNot Nothing Then oldBrush.Dispose()
 
                 End If
             End Set
