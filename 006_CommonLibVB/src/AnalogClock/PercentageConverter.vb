@@ -18,11 +18,11 @@ Namespace AnalogClock
                 ' Drops the percent sign so "50%" and "50 %" parse alike.
                 Dim str As String = CType(value, String).Replace("%"c, " "c).Trim()
                 Dim temp As String = str
-                Dim num As Single = Single.Parse(temp, CultureInfo.CurrentCulture)
+                Dim num As Single = Single.Parse(temp, culture)
                 ' Only a trailing or inner "%" with a value of 0 to 100 is scaled down, e.g. "25%"
                 ' becomes 0.25.
                 If CType(value, String).IndexOf("%", StringComparison.Ordinal) > 0 AndAlso num >= 0 AndAlso num <= 100 Then
-                    temp = (num / 100).ToString(CultureInfo.CurrentCulture)
+                    temp = (num / 100).ToString(culture)
                 End If
 
                 Dim final As Single = 1
