@@ -62,7 +62,7 @@ Public Class Symbol
             Return _text
         End Get
         Set(ByVal value As String)
-            If _text.Equals(value) Then Return
+            If String.Equals(_text, value) Then Return
 
             _text = value
             OnPropertyChanged(New PropertyChangedEventArgs("Text"))
@@ -295,7 +295,7 @@ Public Class Symbol
     Public Sub New(ByVal clockRadius As Single, ByVal relativeRadius As Single, ByVal angle As Single, ByVal index As Integer, ByVal offset As Point)
         Me.New(angle, _
                 Symbol.numerics(index), _
-                New Font("Engravers MT", 9.75F, FontStyle.Bold), _
+                Nothing, _
                 Color.Black, _
                 offset, _
                 index, _
