@@ -161,7 +161,7 @@ Public Class AutoCompare
 
         Private Sub Parse()
 
-            Dim lines As String() = Text.Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+            Dim lines As String() = Text.Split(New String() {vbCrLf, vbLf, vbCr}, StringSplitOptions.RemoveEmptyEntries)
 
             If lines.Length = 0 Then Return
 

@@ -6,6 +6,7 @@ Public Class ToolsTests
         Dim base As String = NewDir()
         Dim cmp As New AutoCompare(base)
         IO.File.WriteAllText(Path.Combine(base, "config", "SW1.txt"), "16" & vbCrLf & "&H4;2" & vbCrLf & "12;1")
+        IO.File.WriteAllText(Path.Combine(base, "config", "SW3.txt"), "16" & vbLf & "&H4;2" & vbLf & "12;1")
         Dim reference As Byte() = Enumerable.Range(0, 16).Select(Function(i) CByte(i)).ToArray()
         IO.File.WriteAllBytes(Path.Combine(base, "bin", "CAL1.bin"), reference)
         cmp = New AutoCompare(base)
@@ -25,6 +26,9 @@ Public Class ToolsTests
         Assert.Equal(2, log.Length)
         Assert.EndsWith(vbTab & "7" & vbTab & "8" & vbTab & " FAIL - 2 bytes changed", log(0))
         Assert.EndsWith(" PASS", log(1))
+        ' A config file with LF line ends reads the same.
+        cmp.DoCompare("SW3", "CAL1", image)
+        Assert.Equal({9, 15}, cmp.CompareResults.Diff.ToArray())
 
         Dim ranges As New AutoCompare.ConfigFile.ExcludeRangeCollection()
         ranges.Add(10, 20)
