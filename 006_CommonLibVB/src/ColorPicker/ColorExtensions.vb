@@ -39,17 +39,19 @@ Public Module ColorExtensions
         ' The largest possible score is sqrt(sqrt(3 * 255^2) / 10), about 6.65, so the first
         ' candidate always beats 1000.
         Dim minDistance As Double = 1000
-        ' Every public static property of Color is a candidate, and the match takes the property's
+        ' Every public static property of Color is a candidate, except that a fully transparent
+        ' one is only considered for a fully transparent color. The match takes the property's
         ' name.
         For Each pi As PropertyInfo In GetType(Color).GetProperties(BindingFlags.Public Or BindingFlags.Static)
             Dim c2 As Color = pi.GetValue(Nothing, Nothing)
+            If c2.A = 0 AndAlso c.A <> 0 Then Continue For
             Dim diff As Double = _
                 Math.Sqrt( _
                 Math.Pow(CInt(c.R) - CInt(c2.R), 2) + _
                 Math.Pow(CInt(c.G) - CInt(c2.G), 2) + _
                 Math.Pow(CInt(c.B) - CInt(c2.B), 2))
             ' Both square root and division by 10 preserve order, so the ranking is the same as
-            ' plain RGB distance. Alpha is ignored.
+            ' plain RGB distance. Alpha is otherwise ignored.
             diff = Math.Sqrt(diff / 10)
             ' Strict comparison keeps the first candidate found when two are equally close.
             If diff < minDistance Then
