@@ -40,7 +40,7 @@ Partial Class DialogBoxMemory
         Me.ButtonLayout.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 102.0!))
         Me.ButtonLayout.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 102.0!))
         Me.ButtonLayout.Controls.Add(Me.YesToAllButton, 1, 1)
-        Me.ButtonLayout.Controls.Add(Me.YesButton, 1, 1)
+        Me.ButtonLayout.Controls.Add(Me.YesButton, 0, 1)
         Me.ButtonLayout.Controls.Add(Me.CancelButton, 8, 1)
         Me.ButtonLayout.Controls.Add(Me.NoButton, 7, 1)
         Me.ButtonLayout.Location = New System.Drawing.Point(98, 203)
@@ -103,7 +103,7 @@ Partial Class DialogBoxMemory
         Me.AutoScaleDimensions = New System.Drawing.SizeF(7.0!, 14.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         MyBase.CancelButton = Me.CancelButton
-        Me.ClientSize = New System.Drawing.Size(140, 45)
+        Me.ClientSize = New System.Drawing.Size(407, 375)
         Me.Controls.Add(Me.MessageLabel)
         Me.Controls.Add(Me.ButtonLayout)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
