@@ -127,6 +127,7 @@ Public Class FormSelection
 
     Public Function GetSelectedItem() As String
         ' Blocks until the dialog closes. Returns an empty string unless the choice was confirmed.
+        Me.p_close_flag = False
         Me.ShowDialog()
         Return Me.selected_item
     End Function
