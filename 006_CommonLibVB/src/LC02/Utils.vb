@@ -21,7 +21,7 @@ Public Class Utils
             ' The name begins three bytes before the matched bytes.
             Dim j As Integer = i - 3
             Dim found As Boolean = True
-            If (j > 0) Then
+            If (j >= 0 And j + 15 < b.Length) Then
                ' ASCII 0 and 1 followed by "LUFT_2XXXX" "LUFT_1XXXX" followed by space
                For k As Integer = 0 To 1
                   Dim b1 As Byte = b(j + k)
