@@ -552,11 +552,15 @@ Partial Public Class MaxTabbedPanelBase
             'Procede con l'aggiornamento delle immagini per il bottone attivato
             Dim callback As Image.GetThumbnailImageAbort = New Image.GetThumbnailImageAbort(AddressOf ThumbnailCallback)
             Dim bmp As Image = Items(SelectedIndex).Immagine
+            Dim oldImage As Image = TitleImage.Image
             If (bmp IsNot Nothing) Then
                 bmp = bmp.GetThumbnailImage(Constants.bcb(22), Constants.bcb(22), callback, IntPtr.Zero)
                 TitleImage.Image = bmp
             Else
                 TitleImage.Image = Nothing
+            End If
+            If (oldImage IsNot Nothing) Then
+                oldImage.Dispose()
             End If
             TitleLabel.Text = Items(SelectedIndex).Text
         End If
@@ -879,7 +883,6 @@ Partial Public Class MaxTabbedPanelBase
             w3 = w0 + w1 + w2
         End If
         Dim pos As Double = (TitlePanel.Width - w3) / Constants.bce(1)
-        pos = w2 * Constants.bcb(7)
         If TitleImage.Image Is Nothing Then
             TitleImage.Left = Constants.bcb(1)
             TitleLabel.Left = CInt(pos)
