@@ -25,6 +25,7 @@ Public Class MaxTabbedPanelHoriz
                 Dim curBtn As New RadioButton
                 If curItem.Visibile = False Then btnHiddenCount += 1
                 curBtn.Visible = curItem.Visibile
+                curBtn.Enabled = curItem.Enabled
                 curBtn.AutoSize = False
                 curBtn.Appearance = Appearance.Button
                 curBtn.FlatStyle = FlatStyle.Flat
@@ -81,7 +82,7 @@ Public Class MaxTabbedPanelHoriz
             Dim curBtn As New RadioButton
             ' Only properties of an existing button change here. Positions stay as the full
             ' rebuild laid them out.
-            If Me.FindButton(SelectedKey, curBtn) = True Then
+            If Me.FindButton(item.Key, curBtn) = True Then
                 curBtn.Image = item.Immagine
                 curBtn.BackgroundImage = item.BackGroundImmagine
                 curBtn.Text = item.Text
@@ -97,6 +98,7 @@ Public Class MaxTabbedPanelHoriz
         Dim rc As New Rectangle(ptStart, sz)
         Dim myPen As New Pen(InternalBorderColor, InternalBorderSize)
         e.Graphics.DrawRectangle(myPen, rc)
+        myPen.Dispose()
     End Sub
 
     Private Sub MaxTabbedPanelHoriz_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
