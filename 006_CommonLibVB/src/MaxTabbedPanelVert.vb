@@ -97,7 +97,7 @@ Partial Public Class MaxTabbedPanelVert
             Else
                 'trova il pulsante presente in lista di pulsanti radio
                 Dim btn As New RadioButton
-                If FindButton(Me.SelectedKey, btn) Then
+                If FindButton(item.Key, btn) Then
                     btn.Image = item.Immagine
                     btn.Text = item.Text
                     btn.Name = item.Key
@@ -120,9 +120,10 @@ Partial Public Class MaxTabbedPanelVert
                                  sender.Height - Me.InternalBorderSize)
         'Creazione del Rettangolo da disegnare
         Dim rect As Rectangle = New Rectangle(rectLocation, rectSize)
-        Dim borderPen As New Pen(Me.InternalBorderColor, Me.InternalBorderSize)
-        'Disegna il rettangolo
-        e.Graphics.DrawRectangle(borderPen, rect)
+        Using borderPen As New Pen(Me.InternalBorderColor, Me.InternalBorderSize)
+            'Disegna il rettangolo
+            e.Graphics.DrawRectangle(borderPen, rect)
+        End Using
     End Sub
 
 
