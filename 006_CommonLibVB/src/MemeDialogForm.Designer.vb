@@ -57,7 +57,7 @@ Partial Class MemeDialogForm
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.ClientSize = New System.Drawing.Size(122, 116)
+        Me.ClientSize = New System.Drawing.Size(122, 230)
         Me.Controls.Add(Me.MemeLabel)
         Me.Controls.Add(Me.MemePicture)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow
