@@ -51,15 +51,15 @@ Public Class PanelMap
             Dim j As Integer = i
             'Adesso posso costruire il primo rettangolo
             If y < w Then  'Rettalgolo orizzontale
-                _items(i).CellWidth = _items(i).PixelArea / y
+                _items(i).CellWidth = If(y > 0, _items(i).PixelArea / y, 0)
                 _items(i).CellHeight = y
-                ' The loop runs, and j moves past i, only while the first tile's ratio is below
-                ' this start value.
+                ' The loop always runs once, so j moves past i, and then repeats while the first
+                ' tile's ratio improves on this value.
                 Dim best As Double = MAX_VALUE
                 Dim calc As Double = y
                 Dim this_w As Double = 0
                 'Il secondo rettangolo lo devo metterlo fuori
-                While best > _items(i).MaxAspectRatio
+                While j = i OrElse best > _items(i).MaxAspectRatio
                     best = _items(i).MaxAspectRatio
                     j += 1
                     'Salvo le dimensioni. Ci serve perchè se nella prossima iterazione il rapporto peggiora ripristino le dimensioni precedenti
@@ -107,13 +107,13 @@ Public Class PanelMap
             Else    'Rettangolo verticale'
                 ' This mirrors the column case: tiles in a row share one height and split w by
                 ' area.
-                _items(i).CellHeight = _items(i).PixelArea / w
+                _items(i).CellHeight = If(w > 0, _items(i).PixelArea / w, 0)
                 _items(i).CellWidth = w
                 Dim best As Double = MAX_VALUE
                 Dim calc As Double = w
                 Dim this_h As Double = 0
                 'Il secondo rettangolo lo devo metterlo fuori
-                While best > _items(i).MaxAspectRatio
+                While j = i OrElse best > _items(i).MaxAspectRatio
                     best = _items(i).MaxAspectRatio
                     j += 1
                     'Salvo le dimensioni
@@ -175,7 +175,12 @@ Public Class PanelMap
     Private Sub DisplayItems()
         Dim m As Double = _items.MaxValue
         'Disegna gli item
+        Dim old_controls(Controls.Count - 1) As Control
+        Controls.CopyTo(old_controls, 0)
         Controls.Clear()
+        For Each old_control As Control In old_controls
+            old_control.Dispose()
+        Next
 
         ' Controls.Clear above has dropped the old tiles, so each call replaces every label.
         For i As Integer = 0 To _items.Count - 1
@@ -251,12 +256,12 @@ Public Class PanelMap
         Try
             ' _items is replaced only after Deserialize succeeds, so on failure the current items
             ' and layout stay.
-            Dim f As Stream = File.Open(nome_file, FileMode.Open)
-            Dim sr As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
-            ' The binder rejects any type outside this control's nested types, PointF and SizeF.
-            sr.Binder = New PanelItemBinder
-            _items = CType(sr.Deserialize(f), PanelItemCollection)
-            f.Close()
+            Using f As Stream = File.Open(nome_file, FileMode.Open)
+                Dim sr As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+                ' The binder rejects any type outside this control's nested types, PointF and SizeF.
+                sr.Binder = New PanelItemBinder
+                _items = CType(sr.Deserialize(f), PanelItemCollection)
+            End Using
         Catch ex As Exception
             error_msg = ex.Message
             Return False
@@ -269,10 +274,10 @@ Public Class PanelMap
     Public Function Save(ByVal nome_file As String, ByRef error_msg As String) As Boolean
         Try
             ' FileMode.Create overwrites an existing file.
-            Dim f As Stream = File.Open(nome_file, FileMode.Create)
-            Dim sr As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
-            sr.Serialize(f, _items)
-            f.Close()
+            Using f As Stream = File.Open(nome_file, FileMode.Create)
+                Dim sr As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+                sr.Serialize(f, _items)
+            End Using
         Catch ex As Exception
             error_msg = ex.Message
             Return False
@@ -347,11 +352,14 @@ Public Class PanelMap
 #Region " Public Functions "
         ''' <summary>Update del campo percentuale</summary>
         Public Sub UpdatePerc()
-            Dim t As Integer = TotalNum
+            Dim t As Double = 0
+            For i As Integer = 0 To Count - 1
+                t += Me(i).Num
+            Next
             'Assegno le percentuali
             For i As Integer = 0 To Count - 1
-                ' Perc is the item's share of the rounded total, e.g. 60 out of 100 gives 0.6.
-                Me(i).Perc = Me(i).Num / TotalNum
+                ' Perc is the item's share of the total, e.g. 60 out of 100 gives 0.6.
+                Me(i).Perc = Me(i).Num / t
             Next
         End Sub
         ''' <summary>Trova il valore massimo</summary>

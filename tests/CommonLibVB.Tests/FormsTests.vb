@@ -44,6 +44,17 @@ Public Class FormsTests
             Assert.Equal(n, map.Items.Count)
             Assert.False(map.Load(file & ".none", err))
         End Using
+        ' Values below one and a zero value each get a tile inside the panel.
+        Using f As New Form With {.Size = New Size(400, 300)}
+            Dim map As New PanelMap()
+            f.Controls.Add(map)
+            map.RemoveItem(0)
+            map.AddItem("a", 1.4)
+            map.AddItem("b", 1.4)
+            Assert.All(map.Controls.Cast(Of Control)(), Sub(c) Assert.True(c.Right <= map.Width + 2 AndAlso c.Bottom <= map.Height + 2))
+            map.AddItem("none", 0)
+            Assert.Equal(3, map.Controls.Count)
+        End Using
     End Sub
 
     <Fact>
