@@ -74,6 +74,8 @@ Public Class ResizeableControl
     End If
 
 
+    G.Dispose()
+
     If bDown And Handle <> ResizeEdge.None Then
 
       SourceControl.SuspendLayout()
