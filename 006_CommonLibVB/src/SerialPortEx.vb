@@ -66,6 +66,9 @@ Public Class SerialPortEx
     ''' </summary>
     Public Overloads Sub Dispose()
         ' Passing False skips disposing the Container.
+        If Me.IsOpen Then
+            BaseStream.Close()
+        End If
         Me.Dispose(False)
     End Sub
 #End Region
