@@ -178,6 +178,7 @@ Public Class SerialPortNameSelector
             ' With no ports the placeholder is the only item and the control stays disabled.
             ' SelectorEnabled will not re-enable it while this text is selected.
             serialselector_ctrl_as_object.Items.Add(Me.NO_PORTS_TXT)
+            serialselector_ctrl_as_object.SelectedIndex = 0
             serialselector_ctrl_as_object.Enabled = False
         End If
     End Sub
