@@ -145,6 +145,8 @@ Public Class TermForm
         Try
             IO.File.WriteAllLines(m_macro_file, m_macros)
         Catch ex As Exception
+            MsgBox("The macros could not be saved to " & m_macro_file & "." & vbNewLine _
+                   & ex.Message, MsgBoxStyle.Exclamation, APP_TITLE)
         End Try
     End Sub
 #End Region
