@@ -46,9 +46,9 @@ Partial Class TermFormHexMessage
       'ButtonOk
       '
       Me.ButtonOk.Anchor = System.Windows.Forms.AnchorStyles.Left
-      Me.ButtonOk.Location = New System.Drawing.Point(147, 148)
+      Me.ButtonOk.Location = New System.Drawing.Point(190, 26)
       Me.ButtonOk.Name = "ButtonOk"
-      Me.ButtonOk.Size = New System.Drawing.Size(149, 95)
+      Me.ButtonOk.Size = New System.Drawing.Size(158, 60)
       Me.ButtonOk.TabIndex = 1
       Me.ButtonOk.Text = "OK"
       Me.ButtonOk.UseVisualStyleBackColor = True
@@ -56,9 +56,9 @@ Partial Class TermFormHexMessage
       'ButtonCancel
       '
       Me.ButtonCancel.Anchor = System.Windows.Forms.AnchorStyles.Left
-      Me.ButtonCancel.Location = New System.Drawing.Point(150, 148)
+      Me.ButtonCancel.Location = New System.Drawing.Point(190, 112)
       Me.ButtonCancel.Name = "ButtonCancel"
-      Me.ButtonCancel.Size = New System.Drawing.Size(149, 95)
+      Me.ButtonCancel.Size = New System.Drawing.Size(158, 60)
       Me.ButtonCancel.TabIndex = 2
       Me.ButtonCancel.Text = "Cancel"
       Me.ButtonCancel.UseVisualStyleBackColor = True
