@@ -51,8 +51,9 @@ Public Class HorizontalTabbedPanel
         Dim points2 = New Point(CInt(Defaults.InternalBorderSize / 1), CInt(Defaults.InternalBorderSize / 1))
         Dim size2 = New Size(sender.Width - Defaults.InternalBorderSize, sender.Height - Defaults.InternalBorderSize)
         Dim rect2 = New Rectangle(points2, size2)
-        Dim pen2 = New Pen(Defaults.InternalBorderColor, Defaults.InternalBorderSize)
-        e.Graphics.DrawRectangle(pen2, rect2)
+        Using pen2 = New Pen(Defaults.InternalBorderColor, Defaults.InternalBorderSize)
+            e.Graphics.DrawRectangle(pen2, rect2)
+        End Using
 
     End Sub
     Private Sub Me_Resize(sender As Object, e As EventArgs) Handles Me.Resize

@@ -8,8 +8,9 @@ Public Class TipLabel
             ' The minus 1 keeps the outline inside the client area. The base text is painted
             ' first, under it.
             Dim r As New Rectangle(0, 0, Width - 1, Height - 1)
-            Dim g As New Pen(Color.DarkGray, 3.0F)
-            .Graphics.DrawRectangle(g, r)
+            Using g As New Pen(Color.DarkGray, 3.0F)
+                .Graphics.DrawRectangle(g, r)
+            End Using
         End With
     End Sub
 
