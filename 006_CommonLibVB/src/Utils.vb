@@ -178,7 +178,7 @@ Public Class Utils
         Return SQRT
     End Function
     Public Shared Function GetRandomColor() As Color
-        Dim r As New Random()
+        Static r As New Random()
         ' Random.Next excludes its upper bound, so each channel is 0 to 185; alpha is 255.
         Return Color.FromArgb(r.Next(0, 186), r.Next(0, 186), r.Next(0, 186))
     End Function
