@@ -129,7 +129,7 @@ Partial Public Class MaxTabbedPanelVert
 
     Private Sub MaxBar_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         If IsSizeFixed() Then
-            Me.bPanel.Left = 0
+            Me.bPanel.Top = 0
         End If
     End Sub
 

@@ -32,7 +32,7 @@ Public Class VerticalTabbedPanel
         Next
     End Sub
     Private Sub VerticalTabbedPanel_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
-        If canMerge() Then ButtonsPanel.Left = 0
+        If canMerge() Then ButtonsPanel.Top = 0
     End Sub
     Public Overloads Sub MaxBar_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         MyBase.MaxBar_Load(sender, e)
