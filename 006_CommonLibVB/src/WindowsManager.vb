@@ -175,15 +175,16 @@ Public Class WindowsManager
         ' last.
         keybd_event(VK_STARTKEY, 0, 0, 0)
         keybd_event(&H4D, 0, 0, 0)
+        keybd_event(&H4D, 0, KEYEVENTF_KEYUP, 0)
         keybd_event(VK_STARTKEY, 0, KEYEVENTF_KEYUP, 0)
     End Sub
     Public Shared Sub HideTaskBar()
         ' Each property setter sends ABM_SETSTATE, which replaces the whole state, so the setter
         ' called last decides the final taskbar state.
-        TaskBarAutoHide = True
         TaskBarAlwaysOnTop = False
+        TaskBarAutoHide = True
         SetWindowPos( _
-            FindWindow("Shell_TrayWnd", ""), 0, 0, 0, 0, 0, &H2A)
+            FindWindow("Shell_TrayWnd", ""), 0, 0, 0, 0, 0, &H2A Or SWP_HIDEWINDOW Or SWP_NOSIZE)
     End Sub
     Public Shared Sub ShowTaskBar()
         TaskBarAutoHide = False
@@ -200,9 +201,9 @@ Public Class WindowsManager
 
             abd.cbSize = Len(abd)
 
-            ' True unless the state is exactly ABS_ALWAYSONTOP: states 0, 1 and 3 return True, 2
-            ' returns False.
-            Return CInt(SHAppBarMessage(ABMsg.ABM_GETSTATE, abd)) <> ABS_ALWAYSONTOP
+            ' True when the ABS_AUTOHIDE bit is set: states 1 and 3 return True, 0 and 2
+            ' return False.
+            Return (CInt(SHAppBarMessage(ABMsg.ABM_GETSTATE, abd)) And ABS_AUTOHIDE) = ABS_AUTOHIDE
         End Get
         Set(ByVal value As Boolean)
             Dim abd As New APPBARDATA
@@ -223,9 +224,9 @@ Public Class WindowsManager
 
             abd.cbSize = Len(abd)
 
-            ' True unless the state is exactly ABS_AUTOHIDE: states 0, 2 and 3 return True, 1
-            ' returns False.
-            Return CInt(SHAppBarMessage(ABMsg.ABM_GETSTATE, abd)) <> ABS_AUTOHIDE
+            ' True when the ABS_ALWAYSONTOP bit is set: states 2 and 3 return True, 0 and 1
+            ' return False.
+            Return (CInt(SHAppBarMessage(ABMsg.ABM_GETSTATE, abd)) And ABS_ALWAYSONTOP) = ABS_ALWAYSONTOP
         End Get
         Set(ByVal value As Boolean)
             Dim abd As New APPBARDATA
