@@ -67,7 +67,7 @@ Partial Class ZedGraphFormLegend
         '
         'ZedGraphFormLegend
         '
-        Me.AutoScaleDimensions = New System.Drawing.SizeF(1.0!, 2.0!)
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(165, 31)
         Me.Controls.Add(Me.Panel1)
