@@ -50,7 +50,9 @@ Public Class ZedGraphFormLegend
     End Sub
 
     Public Sub UpdateLegend(ByVal vars As ZedGraphVarCollection)
-        Me.PanelLabels.Controls.Clear()
+        While Me.PanelLabels.Controls.Count > 0
+            Me.PanelLabels.Controls(0).Dispose()
+        End While
         m_legendColors.Clear()
         Me.Panel1.BackColor = Color.White
         Me.LabelSize.Visible = False
