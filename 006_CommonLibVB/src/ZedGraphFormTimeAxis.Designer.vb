@@ -123,7 +123,7 @@ Partial Class ZedGraphFormTimeAxis
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.CancelButton = Me.CancelDialogButton
-        Me.ClientSize = New System.Drawing.Size(162, 163)
+        Me.ClientSize = New System.Drawing.Size(345, 274)
         Me.Controls.Add(Me.MaxLabel)
         Me.Controls.Add(Me.NumericUpDownMax)
         Me.Controls.Add(Me.MinLabel)
