@@ -19,8 +19,12 @@ Imports System.IO
         Dim stream As Stream = File.Open(p_nome_file, FileMode.Open)
         Dim bformatter As New BinaryFormatter
 
-        Dim g = bformatter.Deserialize(stream)
-        stream.Close()
+        Dim g As Object
+        Try
+            g = bformatter.Deserialize(stream)
+        Finally
+            stream.Close()
+        End Try
         g.DataSalvataggio = DateTime.Now
 
         Return g
@@ -28,9 +32,10 @@ Imports System.IO
     Public Shared Sub Save(p_nome_file As String, o As ZedGraphOptions)
         o.DataSalvataggio = DateTime.Now
         o.GraphVars.RemoveDouble()
-        Dim stream As Stream = File.Open(p_nome_file, FileMode.Create)
-        Dim bformatter As New BinaryFormatter
-        bformatter.Serialize(stream, o)
-        stream.Close()
+        Using stream As New MemoryStream
+            Dim bformatter As New BinaryFormatter
+            bformatter.Serialize(stream, o)
+            File.WriteAllBytes(p_nome_file, stream.ToArray())
+        End Using
     End Sub
 End Class
