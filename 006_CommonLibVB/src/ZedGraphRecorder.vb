@@ -457,7 +457,12 @@ Public Class ZedGraphRecorder
             If _vars.Count Then
                 ' Forced update first so points newer than the last step are flushed, then
                 ' SaveData, which needs _is_recorder_started still True.
+                Dim steps_before As Integer = _curve_step
                 RecorderUpdate(True)
+                If _is_recorder_started AndAlso _curve_step = steps_before Then
+                    MessageBox.Show("The latest recorded points could not be written to the temporary folder and will be missing from the saved data.", _
+                                    "Save Recorded Data", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                End If
                 SaveData()
                 _is_recorder_started = False
             End If
@@ -632,6 +637,7 @@ Public Class ZedGraphRecorder
                 Try
                     Dim s As String = ""
                     Dim x As Double = 0
+                    Dim new_last_x(_zc.GraphPane.CurveList.Count - 1) As Double
                     For k As Integer = 0 To _zc.GraphPane.CurveList.Count - 1
                         Dim c As ZedGraph.CurveItem = _zc.GraphPane.CurveList(k)
 
@@ -652,12 +658,16 @@ Public Class ZedGraphRecorder
                         Next
                         ' LastX takes the X of the last point, not the largest; a curve with no
                         ' points sets it back to 0.
-                        _vars(k).LastX = x
+                        new_last_x(k) = x
                     Next
 
                     ' The ASCII encoding turns non-ASCII characters in legend text into '?', and
                     ' the export groups series by that written name.
                     IO.File.WriteAllText(_temp_folder & "\" & String.Format("{0}_curve_step.txt", _curve_step), s, System.Text.Encoding.ASCII)
+
+                    For k As Integer = 0 To new_last_x.Length - 1
+                        _vars(k).LastX = new_last_x(k)
+                    Next
 
                     ' The counter and timer advance only after a successful write; on IOException
                     ' both stay unchanged, so the next RecorderUpdate tries again.

@@ -18,6 +18,10 @@ Public Class ChartTests
             chart.UpdateObject(0, "Unknown", "5", False, t0)
 
             Dim recorder As ZedGraphRecorder = Member(chart, "_recorder")
+            ' Points of a step that could not be written are written with the next one.
+            chart.ChangeRecorderTempFolder(Path.Combine(tmp, "gone", "sub"))
+            recorder.RecorderUpdate(True)
+            chart.ChangeRecorderTempFolder(tmp)
             recorder.RecorderUpdate(True)
             Dim xls As String = Path.Combine(tmp, "out.xls")
             Invoke(recorder, "SaveDataXLS", xls)
