@@ -36,7 +36,7 @@ Partial Class ZedGraphViewer
         '
         'ZedGraphViewer
         '
-        Me.AutoScaleDimensions = New System.Drawing.SizeF(1.0!, 2.0!)
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(127, 331)
         Me.Controls.Add(Me.GraphControl)
