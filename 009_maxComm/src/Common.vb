@@ -53,7 +53,7 @@ Public Module Common
             ' verifico se c'è un proxy che può funzionare
             If Not objhTTPRequest.Proxy Is Nothing Then
                 temp_poxy = objhTTPRequest.Proxy.GetProxy(objhTTPRequest.RequestUri).ToString
-                If temp_poxy <> sInURL Then
+                If temp_poxy <> objhTTPRequest.RequestUri.ToString Then
                     objhTTPRequest.UseDefaultCredentials = True
                     objhTTPRequest.Proxy = New WebProxy(temp_poxy, False)
                     objhTTPRequest.Proxy.Credentials = CredentialCache.DefaultCredentials
@@ -62,11 +62,15 @@ Public Module Common
 
 
             objhTTPResponse = CType(objhTTPRequest.GetResponse(), HttpWebResponse)
-            objStream = objhTTPResponse.GetResponseStream()
-            sOutBuff = New StreamReader(objStream, System.Text.Encoding.ASCII).ReadToEnd().Trim()
+            Using objhTTPResponse
+                objStream = objhTTPResponse.GetResponseStream()
+                Using objStream
+                    sOutBuff = New StreamReader(objStream, System.Text.Encoding.UTF8).ReadToEnd().Trim()
 
-            objStream.Close()
-            objhTTPResponse.Close()
+                    objStream.Close()
+                End Using
+                objhTTPResponse.Close()
+            End Using
 
             stx_to_eval = "<!-- start PHP Output -->"
             etx_to_eval = "<!-- end PHP Output -->"
@@ -87,7 +91,7 @@ Public Module Common
     End Function
 
     Public Function Split(expression As String, delimiter As String, qualifier As String, ignoreCase As Boolean) As String()
-        Dim pattern As String = String.Format("(?:^|{0})(?:""(?<token>(?:(?:[^""]|"""")*))""|(?<token>[^{0}]*))", Regex.Escape(delimiter), Regex.Escape(qualifier))
+        Dim pattern As String = String.Format("(?:^|{0})(?:{1}(?<token>(?:(?:[^{1}]|{1}{1})*)){1}|(?<token>[^{0}]*))", Regex.Escape(delimiter), Regex.Escape(qualifier))
         Dim ro As RegexOptions = RegexOptions.Multiline Or RegexOptions.Compiled
         If ignoreCase Then
             ro = ro Or RegexOptions.IgnoreCase
@@ -103,16 +107,16 @@ Public Module Common
             Case Is > 0
                 m_str = "Error: " + CStr(err_code)
                 If msg_help = "" Then
-                    MsgBox(msg + m_str, vbNo + vbInformation, title)
+                    MsgBox(msg + m_str, vbOKOnly + vbInformation, title)
                 Else
-                    MsgBox(msg + m_str + msg_help, vbNo + vbInformation, title)
+                    MsgBox(msg + m_str + msg_help, vbOKOnly + vbInformation, title)
                 End If
                 Return False
             Case -1
-                MsgBox(msg, vbNo + vbInformation, title)
+                MsgBox(msg, vbOKOnly + vbInformation, title)
                 Return False
             Case Else
-                MsgBox(msg, vbNo + vbExclamation, title)
+                MsgBox(msg, vbOKOnly + vbExclamation, title)
                 Return True
         End Select
     End Function

@@ -406,20 +406,22 @@ namespace CommonLib
                 if (proxy != null)
                 {
                     string ProxyString = proxy.GetProxy(req.RequestUri).ToString();
-                    if (ProxyString != url)
+                    if (ProxyString != req.RequestUri.ToString())
                     {
                         req.UseDefaultCredentials = true;
                         req.Proxy = new WebProxy(ProxyString, false);
                         req.Proxy.Credentials = CredentialCache.DefaultCredentials;
                     }
                 }
-                HttpWebResponse resp = (HttpWebResponse)req.GetResponse();
-                Stream stream = resp.GetResponseStream();
-                StreamReader sr = new StreamReader(stream);
-                string page_content = sr.ReadToEnd().Trim();
-                stream.Close();
-                resp.Close();
-                return page_content;
+                using (HttpWebResponse resp = (HttpWebResponse)req.GetResponse())
+                using (Stream stream = resp.GetResponseStream())
+                {
+                    StreamReader sr = new StreamReader(stream);
+                    string page_content = sr.ReadToEnd().Trim();
+                    stream.Close();
+                    resp.Close();
+                    return page_content;
+                }
             }
             catch (Exception)
             {
@@ -441,7 +443,7 @@ namespace CommonLib
                 if (proxy != null)
                 {
                     string ProxyString = proxy.GetProxy(req.RequestUri).ToString();
-                    if (ProxyString != url)
+                    if (ProxyString != req.RequestUri.ToString())
                     {
                         req.UseDefaultCredentials = true;
                         req.Proxy = new WebProxy(ProxyString, false);
@@ -449,12 +451,15 @@ namespace CommonLib
                     }
                 }
                 req.Headers.Add(HttpRequestHeader.LastModified, "Mon, 05 Jan 2004 00:00:00 GMT");
-                HttpWebResponse resp = (HttpWebResponse)req.GetResponse();
-                Stream stream = resp.GetResponseStream();
-                StreamReader sr = new StreamReader(stream, enc);
-                string page_content = sr.ReadToEnd().Trim();
-                stream.Close();
-                resp.Close();
+                string page_content;
+                using (HttpWebResponse resp = (HttpWebResponse)req.GetResponse())
+                using (Stream stream = resp.GetResponseStream())
+                {
+                    StreamReader sr = new StreamReader(stream, enc);
+                    page_content = sr.ReadToEnd().Trim();
+                    stream.Close();
+                    resp.Close();
+                }
                 string start_text = "<BODY>"; string end_text = "</BODY>";
                 if (!page_content.StartsWith(start_text)) return "";
                 if (!page_content.EndsWith(end_text)) return "";
