@@ -1042,7 +1042,10 @@ Public Class CustomGrid
         If Columns.Count = 0 Then Exit Sub
         Dim start_width As Integer = 0, col_start As Integer = 0    ' Column start; start width (in caso di presenza della colonna di header)
         If RowsHeaderOn Then
-            Dim sz As SizeF = CreateGraphics().MeasureString("0", RowsHeaderFont, ClientRectangle.Width, New StringFormat)
+            Dim sz As SizeF
+            Using mg As Graphics = CreateGraphics(), msf As New StringFormat
+                sz = mg.MeasureString("0", RowsHeaderFont, ClientRectangle.Width, msf)
+            End Using
             start_width = CInt(sz.Height + 5.0F)
             col_start = 1
         End If
@@ -1062,7 +1065,10 @@ Public Class CustomGrid
         If Rows.Count = 0 Then Exit Sub
         Dim start_height As Integer = 0, row_start As Integer = 0
         If ColsHeaderOn Then
-            Dim sz As SizeF = CreateGraphics().MeasureString("0", ColsHeaderFont, ClientRectangle.Width, New StringFormat)
+            Dim sz As SizeF
+            Using mg As Graphics = CreateGraphics(), msf As New StringFormat
+                sz = mg.MeasureString("0", ColsHeaderFont, ClientRectangle.Width, msf)
+            End Using
             start_height = CInt(sz.Height + 5.0F)
             row_start = 1
         End If
@@ -1278,6 +1284,7 @@ Public Class CustomGrid
         If _dot_border_width > 0 Then
             Dim bordo As New Pen(_dot_border_color, _dot_border_width)
             g.DrawEllipse(bordo, rect)
+            bordo.Dispose()
         End If
     End Sub
 
@@ -1304,6 +1311,7 @@ Public Class CustomGrid
                 q.AddLine(pp(1), pp(2))
                 q.AddLine(pp(2), pp(0))
                 g.FillPath(la_brush, q)
+                q.Dispose()
             End If
             If RowsHeaderOn Then ' Disegno il puntatore sull'header delle righe
                 pp(0) = New Point(0, CInt(p.Y))
@@ -1314,7 +1322,7 @@ Public Class CustomGrid
                 q.AddLine(pp(1), pp(2))
                 q.AddLine(pp(2), pp(0))
                 g.FillPath(la_brush, q)
-                la_brush.Dispose()
+                q.Dispose()
             End If
         Else
             With linea
@@ -1328,6 +1336,7 @@ Public Class CustomGrid
             Dim path As New GraphicsPath
             path.AddLine(pp(0), pp(1))
             g.DrawPath(linea, path)
+            path.Dispose()
         End If
 
         If RowsHeaderOn Then
@@ -1336,7 +1345,10 @@ Public Class CustomGrid
             Dim path As New GraphicsPath
             path.AddLine(pp(0), pp(1))
             g.DrawPath(linea, path)
+            path.Dispose()
         End If
+        la_brush.Dispose()
+        linea.Dispose()
     End Sub
 
     ''' <summary>
@@ -1506,6 +1518,7 @@ Public Class CustomGrid
         frm.HelpInterpolaText = GridModHelpInterpolaText
         frm.TopMost = True
         frm.ShowDialog()
+        frm.Dispose()
     End Sub
 
     ''' <summary>
@@ -2217,6 +2230,7 @@ Public Class CustomGrid
 
     Protected Overrides Sub OnPaint(e As PaintEventArgs)
         MyBase.OnPaint(e)
+        If Rows.Count = 0 Or Columns.Count = 0 Then Exit Sub
         Dim agg_col As Boolean = ColsHeaderOn And RowsHeaderOn
         If agg_col Then
             Dim sz As New Size(Rows(0).Cells(0).Size.Width + Rows(0).Cells(1).Size.Width - 1, Rows(0).Cells(0).Size.Height + Rows(1).Cells(0).Size.Height - 1)
@@ -2231,7 +2245,9 @@ Public Class CustomGrid
                 Dim strItemSize As SizeF = e.Graphics.MeasureString(testo, ColsHeaderFont, sz)
                 Dim tx As Single = (sz.Width - strItemSize.Width) / 2.0F + 1.0F
                 Dim ty As Single = (sz.Height - strItemSize.Height) / 2.0F + 1.0F
-                e.Graphics.DrawString(testo, ColsHeaderFont, New SolidBrush(ColsHeaderForeColor), tx, ty)
+                Using fore_brush As New SolidBrush(ColsHeaderForeColor)
+                    e.Graphics.DrawString(testo, ColsHeaderFont, fore_brush, tx, ty)
+                End Using
             End If
         End If
 
@@ -2260,22 +2276,24 @@ Public Class CustomGrid
             Dim title_size As SizeF = e.Graphics.MeasureString(ColsHeaderTitle, ColsHeaderFont, cdim)
             Dim title_x As Single = (cdim.Width - title_size.Width) / 2.0F + start.X
             Dim title_y As Single = (cdim.Height - title_size.Height) / 2.0F + start.Y
-            e.Graphics.DrawString(ColsHeaderTitle, ColsHeaderFont, New SolidBrush(ColsHeaderForeColor), title_x, title_y)
+            Dim cols_fore_brush As New SolidBrush(ColsHeaderForeColor)
+            e.Graphics.DrawString(ColsHeaderTitle, ColsHeaderFont, cols_fore_brush, title_x, title_y)
 
             If _slow_mode = False And _hide_dot_values = False AndAlso DotEnabled AndAlso CurrentColVarValue.Trim <> "" Then
                 Dim col_txt As String = "Row: " & CurrentColVarValue
                 Dim col_txt_size As SizeF = e.Graphics.MeasureString(col_txt, ColsHeaderFont, cdim)
                 Dim col_txt_x As Single = cdim.Width - col_txt_size.Width + start.X
                 Dim col_txt_y As Single = (cdim.Height - col_txt_size.Height) / 2.0F + start.Y
-                e.Graphics.DrawString(col_txt, ColsHeaderFont, New SolidBrush(ColsHeaderForeColor), col_txt_x, col_txt_y)
+                e.Graphics.DrawString(col_txt, ColsHeaderFont, cols_fore_brush, col_txt_x, col_txt_y)
                 If Not RowsHeaderOn Then
                     col_txt = "Col: " & GetDotColValueTxt()
                     col_txt_size = e.Graphics.MeasureString(col_txt, ColsHeaderFont, cdim)
                     col_txt_x = start.X
                     col_txt_y = (cdim.Height - col_txt_size.Height) / 2.0F + start.Y
-                    e.Graphics.DrawString(col_txt, ColsHeaderFont, New SolidBrush(ColsHeaderForeColor), col_txt_x, col_txt_y)
+                    e.Graphics.DrawString(col_txt, ColsHeaderFont, cols_fore_brush, col_txt_x, col_txt_y)
                 End If
             End If
+            cols_fore_brush.Dispose()
         End If
 
         If RowsHeaderOn Then
@@ -2307,11 +2325,15 @@ Public Class CustomGrid
             Dim bm As New Bitmap(widthScale, heightScale)
             Dim myGraphics As Graphics = Graphics.FromImage(bm)
             myGraphics.Clear(RowsHeaderBackColor)
-            myGraphics.DrawString(RowsHeaderTitle, RowsHeaderFont, New SolidBrush(RowsHeaderForeColor), 0.0F, 0.0F, sf)
+            Using rows_fore_brush As New SolidBrush(RowsHeaderForeColor)
+                myGraphics.DrawString(RowsHeaderTitle, RowsHeaderFont, rows_fore_brush, 0.0F, 0.0F, sf)
+            End Using
+            myGraphics.Dispose()
             ' DirectionVertical draws text top to bottom; turning the bitmap 180 degrees makes the
             ' row title read bottom to top.
             bm.RotateFlip(RotateFlipType.Rotate180FlipNone)
             e.Graphics.DrawImage(bm, sx, sy)
+            bm.Dispose()
 
             If _slow_mode = False And _hide_dot_values = False AndAlso DotEnabled AndAlso CurrentRowVarValue.Trim <> "" Then
                 Dim row_txt As String = "Col: " & CurrentRowVarValue
@@ -2324,9 +2346,13 @@ Public Class CustomGrid
                 Dim myBitmap As New Bitmap(widthScale, heightScale)
                 Dim myGraphics2 As Graphics = Graphics.FromImage(myBitmap)
                 myGraphics2.Clear(RowsHeaderBackColor)
-                myGraphics2.DrawString(row_txt, RowsHeaderFont, New SolidBrush(RowsHeaderForeColor), 0.0F, 0.0F, sf)
+                Using rows_fore_brush2 As New SolidBrush(RowsHeaderForeColor)
+                    myGraphics2.DrawString(row_txt, RowsHeaderFont, rows_fore_brush2, 0.0F, 0.0F, sf)
+                End Using
+                myGraphics2.Dispose()
                 myBitmap.RotateFlip(RotateFlipType.Rotate180FlipNone)
                 e.Graphics.DrawImage(myBitmap, rx, ry)
+                myBitmap.Dispose()
             End If
         End If
 
