@@ -2855,7 +2855,7 @@ Public Class CustomGrid
                             ' row-major. Example: start (3, 4) with a 2 x 3 block makes cell (4,
                             ' 6) read Values(1 * 3 + 2) = Values(5). Cells outside the block keep
                             ' their value, but it is still limited and reformatted.
-                            If rowscliped.NumRows > r0 - start_row And rowscliped.NumCols > c0 - start_col Then
+                            If c0 >= start_col And rowscliped.NumRows > r0 - start_row And rowscliped.NumCols > c0 - start_col Then
                                 d = String2Double(rowscliped.Values((r0 - start_row) * rowscliped.NumCols + c0 - start_col))
                             Else
                                 d = w1

@@ -58,8 +58,8 @@ Public Class CustomGridMixed
             Dim selected_cell_cnt As Integer = 0
 
             'conto il numero di celle attualmente selezionate
-            For y As Integer = 0 To Me.GridRows.Count - 1
-                For x As Integer = 0 To GridColumns.Count - 1
+            For y As Integer = 0 To Me.GridRows.Count
+                For x As Integer = 0 To GridColumns.Count
                     If Me.Rows(y).Cells(x).Selected = True Then
                         selected_cell_cnt += 1
                         'aggiorno i punteggi
@@ -399,7 +399,7 @@ Public Class CustomGridMixed
             Dim borderWidth As Integer = 2
             Dim borderColor As Color = Color.Navy
 
-            e.Paint(e.CellBounds, DataGridViewPaintParts.ContentBackground)
+            e.Paint(e.CellBounds, DataGridViewPaintParts.All And Not DataGridViewPaintParts.SelectionBackground)
 
             ' The rectangle is inset by one pixel and shrunk by the border width plus one. That
             ' keeps the 2-pixel pen, which is centred on the edge, inside the cell bounds.
@@ -419,7 +419,8 @@ Public Class CustomGridMixed
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         MyBase.OnPaint(e)
         ' Overpaints the corner cell with a diagonal gradient from the column-header colour to the
-        ' row-header colour. Row 0 must exist.
+        ' row-header colour. Nothing is drawn before row 0 exists.
+        If Me.Rows.Count = 0 Then Exit Sub
         Dim max_size As Size = Me.Rows(0).Cells(0).Size
         Dim sz As New Size(max_size.Width - 1, max_size.Height - 1)
 
@@ -667,7 +668,7 @@ Public Class CustomGridMixed
                             ' Cells beyond the block keep their value. Example: a block of width 3
                             ' anchored at (2, 2) puts Values(1*3 + 1) = Values(4) into cell (3,
                             ' 3).
-                            If bf.size_h > row - max_row_orig And bf.size_w > col - max_col_orig Then
+                            If col >= max_col_orig And bf.size_h > row - max_row_orig And bf.size_w > col - max_col_orig Then
                                 value_to_set_to = String2Double(bf.Values(((row - max_row_orig) * bf.size_w) + (col - max_col_orig)))
                             Else
                                 value_to_set_to = content
@@ -743,7 +744,10 @@ Public Class CustomGridMixed
             ' client width is shared by the data columns, and at least one is needed because \ by
             ' zero throws. Example: width 500, header 15, three data columns gives 485 \ 3 = 161
             ' and offset 2, so column 1 gets 162 and the others 161.
-            Dim ct_size As SizeF = Me.CreateGraphics.MeasureString(" ", GridRows.HeaderFont, .ClientRectangle.Width, New StringFormat)
+            Dim ct_size As SizeF
+            Using g As Graphics = Me.CreateGraphics, sf As New StringFormat
+                ct_size = g.MeasureString(" ", GridRows.HeaderFont, .ClientRectangle.Width, sf)
+            End Using
             Dim header_height As Integer = ct_size.Height + 2
             Dim col_width As Integer = (.ClientRectangle.Width - header_height) \ (.Columns.Count - 1)
             Dim offset As Integer = .ClientRectangle.Width - header_height - ((.Columns.Count - 1) * col_width)
@@ -762,7 +766,10 @@ Public Class CustomGridMixed
     Private Sub set_row_height()
         If Me.Rows.Count = 0 Then Exit Sub
         With Me
-            Dim ct_size As SizeF = Me.CreateGraphics.MeasureString(" ", GridColumns.HeaderFont, .ClientRectangle.Width, New StringFormat)
+            Dim ct_size As SizeF
+            Using g As Graphics = Me.CreateGraphics, sf As New StringFormat
+                ct_size = g.MeasureString(" ", GridColumns.HeaderFont, .ClientRectangle.Width, sf)
+            End Using
             Dim header_height As Integer = ct_size.Height + 2
             Dim row_height As Integer = (.ClientRectangle.Height - header_height) \ (.Rows.Count - 1)
             ' Same split vertically. Row 0 uses the column-header font's height plus 2, and the
