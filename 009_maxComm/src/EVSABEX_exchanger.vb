@@ -128,20 +128,26 @@ Public Class EVSABEX_exchanger
             Me.clientTcp.Client.Disconnect(False)
         Catch ex As Exception
         End Try
+
+        Try
+            Me.clientTcp.Close()
+            Me.clientTcp = Nothing
+        Catch ex As Exception
+        End Try
     End Sub
 
     ''' <summary>
     ''' Waits for the reply to the last message sent. The Integer argument picks this overload;
     ''' a String picks the one that only reports and returns True. While a TCP client is
-    ''' connected, every caller's timeout is replaced by APP_wait_longer (300 ms), including the
-    ''' 500 ms erase wait and the 1000 ms boot waits.
+    ''' connected, every caller's timeout is raised to at least APP_wait_longer (300 ms); longer
+    ''' waits such as the 500 ms erase wait and the 1000 ms boot waits are kept.
     ''' </summary>
     Private Function EvalAPPResponse(ByVal timeout As Integer) As Boolean
 
         Dim tcpClientToCheck = Me.clientTcp
         If tcpClientToCheck IsNot Nothing Then
             If Me.clientTcp.Connected Then
-                timeout = APP_wait_longer
+                timeout = Math.Max(timeout, APP_wait_longer)
             End If
         End If
 
@@ -347,6 +353,7 @@ Public Class EVSABEX_exchanger
 #Region "ethernet connection"
     Public Function App_Connect_UDP(ByVal p_host As String, ByVal p_port As Integer) As Boolean
 
+        If Me.socketUdp IsNot Nothing Then Me.socketUdp.Close()
         Me.socketUdp = New UdpClient()
         Me.socketUdp.Connect(p_host, p_port)
         Me.gcmder.SetUdpClient(Me.socketUdp)
