@@ -145,6 +145,7 @@ Public Class CheckBoxPlus
         _help.Location = loc
         ' This is modal, so the handler does not return until the popup closes.
         _help.ShowDialog()
+        _help.Dispose()
     End Sub
 
     Private Sub myButton_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles HintImage.MouseEnter

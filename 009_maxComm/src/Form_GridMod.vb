@@ -112,7 +112,7 @@ Public Class Form_GridMod
 
         If chk_collect.Checked Then
             If e.KeyCode = Keys.Up Then
-                If row_with_focus >= 0 AndAlso row_with_focus <= (dgv.RowCount - 1) Then
+                If row_with_focus >= 1 AndAlso row_with_focus <= (dgv.RowCount - 1) Then
                     dgv.Rows(row_with_focus - 1).Cells(0).Value = String2Double(txt_read.Text)
                 End If
             End If
@@ -368,8 +368,8 @@ Public Class Form_GridMod
         Panel_Aided.Left = Panel_Main.Left
         Panel_Linear.Left = Panel_Main.Left
 
-        ' For example, a 26-pixel difference between Width and ClientSize.Width gives 2.
-        left_right_bord = CInt((Me.Width - ClientSize.Width) / 13)
+        ' For example, a 26-pixel difference between Width and ClientSize.Width gives 13.
+        left_right_bord = CInt((Me.Width - ClientSize.Width) / 2)
 
         bottom_bord = Me.Height - ClientSize.Height - left_right_bord * 2
 
@@ -709,7 +709,7 @@ Public Class Form_GridMod
 
         Dim newtext As String = ""
         For Each s As String In lines
-            Dim vals() As String = s.Trim().Split(semiCollonSeparators, StringSplitOptions.RemoveEmptyEntries)
+            Dim vals() As String = s.Split(semiCollonSeparators, StringSplitOptions.RemoveEmptyEntries)
             For Each val As String In vals
                 val = val.Trim()
                 newtext = newtext & val & ","
@@ -1262,19 +1262,20 @@ Public Class Form_GridMod
     End Sub
 
     Private Sub btn_help_Click(sender As Object, e As EventArgs) Handles btn_help.Click
-        Dim frm_help As New Form_HelpInterpola
-        frm_help.ShowDialog()
+        Using frm_help As New Form_HelpInterpola
+            frm_help.ShowDialog()
+        End Using
     End Sub
 
 #End Region
 
 #Region "Linear Graph"
     Private Shared Function CompareXs(p1 As PointF, p2 As PointF) As Integer
-        Return CInt(p1.X - p2.X)
+        Return p1.X.CompareTo(p2.X)
     End Function
 
     Private Shared Function CompareYs(p1 As PointF, p2 As PointF) As Integer
-        Return CInt(p1.Y - p2.Y)
+        Return p1.Y.CompareTo(p2.Y)
     End Function
 
     ''' <summary>
