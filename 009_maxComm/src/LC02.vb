@@ -508,8 +508,8 @@ Public Class LC02_eeprom
             Me.ID = -1
             Me.Vars = New List(Of VarInfo)
 
-            Dim s As Char() = {Chr(10)}
-            ' Lines are split on LF only. The first non-empty line is the block ID, and CInt
+            Dim s As Char() = {Chr(13), Chr(10)}
+            ' Lines are split on CR and LF. The first non-empty line is the block ID, and CInt
             ' throws if it is not numeric.
             Dim riga As String() = txt.Split(s, StringSplitOptions.RemoveEmptyEntries)
             Dim first As Boolean = True

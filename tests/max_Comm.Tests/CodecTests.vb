@@ -43,6 +43,11 @@ Public Class CodecTests
         Assert.False(b6.Valid)
         Assert.True(b6.Descriptor.LenFromDump)
         Assert.Equal(New Byte() {1, 2}, b6.ByteList().ToArray())
+        ' a descriptor file with CRLF line ends reads the same
+        File.WriteAllText(desc, File.ReadAllText(desc).Replace(vbLf, vbCrLf))
+        Dim crlf As New LC02_eeprom.BLOCKS()
+        Assert.True(New LC02_eeprom(dump).ReadBlocks(crlf, New LC02_eeprom.BlockDescriptors(desc)))
+        Assert.Equal(New Byte() {&H34, &H12}, crlf.Items(0).Descriptor.Vars(0).ByteList.ToArray())
         ' a blank window holds no blocks
         Dim blank(&H100) As Byte
         For i As Integer = 0 To blank.Length - 1
