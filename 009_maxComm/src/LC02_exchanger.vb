@@ -177,9 +177,11 @@ Public Class LC02_exchanger
 
     Private Sub DecrementTimeouts()
         'timeout attesa risposta
-        If (answerTimeout > 0) Then answerTimeout -= 1
+        Dim a As Integer = answerTimeout
+        If (a > 0) Then Interlocked.CompareExchange(answerTimeout, a - 1, a)
         'timeout attesa risposta nel bootmode
-        If (bootTimeout > 0) Then bootTimeout -= 1
+        Dim b As Integer = bootTimeout
+        If (b > 0) Then Interlocked.CompareExchange(bootTimeout, b - 1, b)
     End Sub
 
     '#################################################
