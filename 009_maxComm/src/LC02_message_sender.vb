@@ -1408,7 +1408,7 @@ Public Class LC02_message_sender
             .bytes_to_read = 8
         End With
 
-        num_bytes_msg = &H57
+        num_bytes_msg = C_LC02.BYTES_TO_READ_APP_CTRL_CMD + 7
         msg(0) = mLC02_sc.command_name
         msg(1) = num_bytes_msg
         msg(2) = 0
