@@ -195,11 +195,13 @@ Public Class Exchanger
         ' This runs on every timer tick, nominally every 10 ms, on a thread-pool thread. Counters
         ' stop at zero and never go negative, so a tick count of 22 means a wait of about 220 ms.
         ' Because the polling loops sleep 50 ms, they may notice an answer up to 50 ms late.
-        If timeoutEcheggio > 0 Then
-            timeoutEcheggio -= 1
+        Dim echeggio As Integer = timeoutEcheggio
+        If echeggio > 0 Then
+            Threading.Interlocked.CompareExchange(timeoutEcheggio, echeggio - 1, echeggio)
         End If
-        If timeoutRicezione > 0 Then
-            timeoutRicezione -= 1
+        Dim ricezione As Integer = timeoutRicezione
+        If ricezione > 0 Then
+            Threading.Interlocked.CompareExchange(timeoutRicezione, ricezione - 1, ricezione)
         End If
     End Sub
 
@@ -762,10 +764,10 @@ Public Class Exchanger
             Dim out As String = ""
             For i As Integer = 0 To len - 1
                 Dim c As Integer = Get_Local_Buffer_Var(i, 1, False)
-                ' Only zero bytes are dropped. Any other byte, including the &H12 fill written by
-                ' Calibration_Name_To_Bytes, becomes a character before Trim, which removes only
+                ' Zero bytes and the &H12 fill written by Calibration_Name_To_Bytes are dropped.
+                ' Any other byte becomes a character before Trim, which removes only
                 ' white space.
-                If c <> 0 Then
+                If c <> 0 AndAlso c <> &H12 Then
                     out = String.Concat(out, Chr(c))
                 End If
             Next
