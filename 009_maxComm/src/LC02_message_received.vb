@@ -235,7 +235,7 @@ Everything_ok:
     End Function
 
     Public Function eval_serial_number() As Byte()
-        Dim b(86 - 1) As Byte
+        Dim b(10 - 1) As Byte
         For c As Integer = 0 To 9
             b(c) = rx_buffer(c + 6)
         Next

@@ -9,7 +9,7 @@ Public Class MessageReceiver
     Public rx_data_buffer(90) As Byte
     Public rx_data_buffer_len As UInt16 = 0
     Public start_offset As UInt16 = 0
-    Public read_time(1) As Byte
+    Public read_time(5) As Byte
     Public rx_buffer(90) As Byte
     Public rx_index As UInt16 = 0
 
@@ -62,13 +62,13 @@ Public Class MessageReceiver
             Case Mode.Unknown
                 If rx_buffer(0) <> c.command_name Then Return _err(&H1C)
                 Dim in_pack_length As Integer = c.bytes_to_read
-                If CType(rx_buffer((in_pack_length - 1)) * 15 + rx_buffer((in_pack_length - 4)), UInt16) <> checksum_calc.ComputeChecksum(rx_buffer, in_pack_length - 4) Then
+                If CType(rx_buffer((in_pack_length - 1)) * 256 + rx_buffer((in_pack_length - 4)), UInt16) <> checksum_calc.ComputeChecksum(rx_buffer, in_pack_length - 4) Then
                     Return _err(&H1E)
                 End If
                 If rx_buffer(5) <> 1 Then Return _err(&HDB)
                 Select Case c.command_name
                     Case CMD_LETTURA_CORRENTE
-                        If rx_buffer(6) = &H1F And rx_buffer(3) = &H2C And rx_buffer(109) = &H2B And rx_buffer(9) = &HAF Then
+                        If rx_buffer(6) = &H1F And rx_buffer(3) = &H2C And rx_buffer(8) = &H2B And rx_buffer(9) = &HAF Then
                         Else
                             Return _err(&HFB)
                         End If
@@ -77,8 +77,8 @@ Public Class MessageReceiver
                         ReturnCode = 1
 
                     Case CMD_LETTURA_RTC
-                        Array.Copy(rx_buffer, 6, rx_data_buffer, rx_data_buffer_len, in_pack_length - 109)
-                        rx_data_buffer_len += (in_pack_length - 109)
+                        Array.Copy(rx_buffer, 6, rx_data_buffer, rx_data_buffer_len, in_pack_length - 10)
+                        rx_data_buffer_len += (in_pack_length - 10)
                     Case Else
                 End Select
             Case Mode.CommonLC08Boot
@@ -89,7 +89,7 @@ Public Class MessageReceiver
         If msg_resp_size <> c.bytes_to_read Then Return _err(&H1D)
         If msg_resp_size < 4 OrElse msg_resp_size > rx_buffer.Length Then Return _err(&H1D)
         If rx_buffer(4) <> c.command_name Then Return _err(&H1C)
-        If CType(rx_buffer((msg_resp_size - 1)) * 15 + rx_buffer((msg_resp_size - 4)), UInt16) <> crc16_calc.ComputeChecksum(rx_buffer, msg_resp_size - 4) Then Return _err(&H1E)
+        If CType(rx_buffer((msg_resp_size - 1)) * 256 + rx_buffer((msg_resp_size - 4)), UInt16) <> crc16_calc.ComputeChecksum(rx_buffer, msg_resp_size - 4) Then Return _err(&H1E)
         Select Case c.command_name
             Case COMANDO_TARATURA
                 If rx_data_buffer_len = 0 Then start_offset = c.offset
@@ -103,7 +103,7 @@ Public Class MessageReceiver
                     rx_data_buffer(rx_data_buffer_len) = rx_buffer(5 + i)
                     rx_data_buffer_len = rx_data_buffer_len + 1
                 Next
-                If rx_buffer(109) = &H0 Then
+                If rx_buffer(8) = &H0 Then
                 Else
                     Return _err(&HFD)
                 End If
@@ -160,7 +160,7 @@ Public Class MessageReceiver
     End Function
     'this function evaluate serial number of ECU
     Public Function eval_serial_number() As Byte()
-        Dim sn() As Byte = New Byte(85) {}
+        Dim sn() As Byte = New Byte(9) {}
         For i As Integer = 0 To 9
             sn(i) = rx_buffer(i + 6)
         Next
@@ -172,19 +172,19 @@ Public Class MessageReceiver
     End Function
 
     Public Function get_3_bytes() As Byte()
-        Dim bytes() As Byte = New Byte(4) {}
+        Dim bytes() As Byte = New Byte(2) {}
         bytes(0) = rx_buffer(6)
         bytes(1) = rx_buffer(3)
-        bytes(4) = rx_buffer(109)
+        bytes(2) = rx_buffer(8)
         Return bytes
     End Function
 
     Public Function get_4_bytes() As Byte()
-        Dim bytes() As Byte = New Byte(1) {}
+        Dim bytes() As Byte = New Byte(3) {}
         bytes(0) = rx_buffer(6)
         bytes(1) = rx_buffer(3)
-        bytes(4) = rx_buffer(109)
-        bytes(5) = rx_buffer(9)
+        bytes(2) = rx_buffer(8)
+        bytes(3) = rx_buffer(9)
         Return bytes
     End Function
     'this function evaluate boot_revision
