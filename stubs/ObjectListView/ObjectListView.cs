@@ -2,8 +2,8 @@
 // types and members that this project calls, written on the WinForms ListView: columns show the
 // values of their aspect getters, rows are the model objects, a cell edit starts on a click and
 // raises the starting/validating/finishing events, cells can be formatted by events, rows can be
-// dragged as an OLVDataObject and dropped with ModelCanDrop/ModelDropped, and TreeListView shows
-// a tree of models as indented rows.
+// dragged as an OLVDataObject and dropped with ModelCanDrop/ModelDropped, a column can fill the
+// free width, and TreeListView shows a tree of models as indented rows.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -35,6 +35,7 @@ namespace BrightIdeasSoftware
         public bool Sortable { get; set; } = true;
         public bool Searchable { get; set; } = true;
         public Font HeaderFont { get; set; }
+        public bool FillsFreeSpace { get; set; }
 
         public object GetValue(object rowObject)
         {
@@ -433,6 +434,16 @@ namespace BrightIdeasSoftware
             CellEditFinishing?.Invoke(this, args);
             Controls.Remove(args.Control);
             RefreshItem(args.ListViewItem);
+        }
+
+        // A column that fills free space takes the width the other columns leave.
+        protected override void OnResize(EventArgs e)
+        {
+            base.OnResize(e);
+            int free = ClientSize.Width - Columns.Cast<ColumnHeader>().Where(c => !(c is OLVColumn o && o.FillsFreeSpace)).Sum(c => c.Width);
+            if (free > 0)
+                foreach (OLVColumn c in Columns.OfType<OLVColumn>().Where(c => c.FillsFreeSpace))
+                    c.Width = free;
         }
 
         protected override void OnMouseClick(MouseEventArgs e)

@@ -100,6 +100,7 @@ Public Class StatusTreeView
             .HeaderFont = fontSubItem
             .Sortable = False
             .Width = 14
+            .FillsFreeSpace = True
         End With
     End Sub
 
