@@ -71,14 +71,14 @@ Public Class AxisPosCenter
     End Function
 
     Public Function Clone() As Object Implements System.ICloneable.Clone
-        Return New AxisPos(Me.Value)
+        Return New AxisPosCenter(Me.Value)
     End Function
 
     ''' <summary>
     ''' Ritorna true o false se è uguale a 0
     ''' </summary>
     Public Function IsZero() As Boolean
-        If Me.Value < 0.001F Then
+        If Math.Abs(Me.Value) < 0.001F Then
             Return True
         Else
             Return False
@@ -237,7 +237,7 @@ Public Class MaxProfileVelocity
     End Function
 
     Public Function Clone() As Object Implements System.ICloneable.Clone
-        Return New AxisPos(Me.Value)
+        Return New MaxProfileVelocity(Me.Value)
     End Function
 
 
@@ -343,7 +343,7 @@ Public Class TransferSpeed
     End Function
 
     Public Function Clone() As Object Implements System.ICloneable.Clone
-        Return New AxisPos(Me.Value)
+        Return New TransferSpeed(Me.Value)
     End Function
 
 End Class
@@ -375,9 +375,9 @@ Public Class MaxProfileVelocities
     Public Sub New(b() As Byte)
         MyBase.New
         Me.X = New MaxProfileVelocity(b, 0)
-        Me.Y = New MaxProfileVelocity(b, 2)
-        Me.Z = New MaxProfileVelocity(b, 9)
-        Me.R = New MaxProfileVelocity(b, 36)
+        Me.Y = New MaxProfileVelocity(b, 4)
+        Me.Z = New MaxProfileVelocity(b, 8)
+        Me.R = New MaxProfileVelocity(b, 12)
     End Sub
     ''' <summary>
     ''' costruttore base 
@@ -471,9 +471,9 @@ Public Class MaxAccelerations
     Public Sub New(b() As Byte)
         MyBase.New
         Me.X = New MaxAcceleration(b, 0)
-        Me.Y = New MaxAcceleration(b, 2)
-        Me.Z = New MaxAcceleration(b, 9)
-        Me.R = New MaxAcceleration(b, 36)
+        Me.Y = New MaxAcceleration(b, 4)
+        Me.Z = New MaxAcceleration(b, 8)
+        Me.R = New MaxAcceleration(b, 12)
 
     End Sub
     ''' <summary>
@@ -565,9 +565,9 @@ Public Class TransferSpeeds
     Public Sub New(b() As Byte)
         MyBase.New
         Me.X = New TransferSpeed(b, 0)
-        Me.Y = New TransferSpeed(b, 2)
-        Me.Z = New TransferSpeed(b, 9)
-        Me.R = New TransferSpeed(b, 36)
+        Me.Y = New TransferSpeed(b, 4)
+        Me.Z = New TransferSpeed(b, 8)
+        Me.R = New TransferSpeed(b, 12)
     End Sub
     ''' <summary>
     ''' costruttore base 
@@ -791,9 +791,9 @@ Public Class Coord
     Public Sub New(b() As Byte)
         MyBase.New
         Me.X = New AxisPos(b, 0)
-        Me.Y = New AxisPos(b, 2)
-        Me.Z = New AxisPos(b, 9)
-        Me.R = New AxisPos(b, 36)
+        Me.Y = New AxisPos(b, 4)
+        Me.Z = New AxisPos(b, 8)
+        Me.R = New AxisPos(b, 12)
     End Sub
     ''' <summary>
     ''' costruttore base 
