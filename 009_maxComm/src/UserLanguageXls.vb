@@ -350,17 +350,35 @@ Public Class UserLanguageXls
 
         User_Language_Close()
 
+        Dim old_enc As Byte() = Nothing
         If IO.File.Exists(m_lang_xls_enc_file) Then
             Try
+                old_enc = IO.File.ReadAllBytes(m_lang_xls_enc_file)
                 IO.File.Delete(m_lang_xls_enc_file)
             Catch ex As Exception
                 Return False
             End Try
         End If
 
-        CryptEngine.Compress_Encrypt_File_To_File(m_lang_default_file, m_lang_xls_enc_file)
+        Dim ok As Boolean = False
+        Try
+            CryptEngine.Compress_Encrypt_File_To_File(m_lang_default_file, m_lang_xls_enc_file)
+            ok = Open()
+        Catch ex As Exception
+            ok = False
+        End Try
 
-        If Not Open() Then Return False
+        If Not ok Then
+            User_Language_Close()
+            If old_enc IsNot Nothing Then
+                Try
+                    IO.File.WriteAllBytes(m_lang_xls_enc_file, old_enc)
+                    Open()
+                Catch ex As Exception
+                End Try
+            End If
+            Return False
+        End If
 
         m_Modified = False
         Return True
@@ -985,9 +1003,12 @@ Public Class UserLanguageXls
 
         Try
             Dim fileStream As System.IO.FileStream = System.IO.File.OpenRead(m_lang_xls_file)
-            Me.wb = ExcelXmlWorkbook.Import(fileStream)
-            fileStream.Close()
-            fileStream.Dispose()
+            Try
+                Me.wb = ExcelXmlWorkbook.Import(fileStream)
+            Finally
+                fileStream.Close()
+                fileStream.Dispose()
+            End Try
 
             If wb Is Nothing Then
                 m_enabled = False
@@ -1142,7 +1163,7 @@ Public Class UserLanguageXls
 
         m_toolbutton.DropDown = menu
 
-        m_toolbutton.Image = m_imagelist.Images.Item(m_lang_list(selected).ImageKey)
+        If selected >= 0 Then m_toolbutton.Image = m_imagelist.Images.Item(m_lang_list(selected).ImageKey)
 
         m_toolbutton.Visible = True
 
