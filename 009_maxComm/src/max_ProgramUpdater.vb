@@ -93,7 +93,7 @@ Public Class max_ProgramUpdater
         Call Load_LangFile(p_lang)
 
         Dim url As String
-        url = PATH_CHECK_UPDATE + p_program_name + "&curr_ver=" + p_ver_sw
+        url = PATH_CHECK_UPDATE + HttpUtility.UrlEncode(p_program_name) + "&curr_ver=" + HttpUtility.UrlEncode(p_ver_sw)
         'abilito la richiesta
         If p_ask_version = False Then
             Call reset_version_info()
@@ -143,7 +143,7 @@ Public Class max_ProgramUpdater
         'lettura  messaggi nella lingua scelta 
         Call Load_LangFile(p_lang)
 
-        Dim url As String = PATH_CHECK_UPDATE + p_program_name + "&curr_ver=" + p_ver_sw + "&u_code=" + p_user_code + "&u_mode=" + CStr(p_user_mode) + "&u_conf_rev=" + CStr(p_config_rev) + "&u_conf_mod=" + CStr(p_config_mod)
+        Dim url As String = PATH_CHECK_UPDATE + HttpUtility.UrlEncode(p_program_name) + "&curr_ver=" + HttpUtility.UrlEncode(p_ver_sw) + "&u_code=" + HttpUtility.UrlEncode(p_user_code) + "&u_mode=" + CStr(p_user_mode) + "&u_conf_rev=" + CStr(p_config_rev) + "&u_conf_mod=" + CStr(p_config_mod)
 
 
         If p_check_version = False Then
@@ -212,7 +212,7 @@ Public Class max_ProgramUpdater
     Public Function GetRemoteControlSessionId() As Long
         Dim programma_web_mess As String
 
-        programma_web_mess = Common.OpenMessaggioURL(PATH_CHECK_UPDATE + program_name + "&curr_ver=" + program_ver + "&u_code=" + program_user_code + "&u_mode=" + CStr(program_user_mode) + "&u_conf_rev=" + CStr(program_config_rev) + "&u_conf_mod=" + CStr(program_config_mod) + "&session_code=1", 178)
+        programma_web_mess = Common.OpenMessaggioURL(PATH_CHECK_UPDATE + HttpUtility.UrlEncode(program_name) + "&curr_ver=" + HttpUtility.UrlEncode(program_ver) + "&u_code=" + HttpUtility.UrlEncode(program_user_code) + "&u_mode=" + CStr(program_user_mode) + "&u_conf_rev=" + CStr(program_config_rev) + "&u_conf_mod=" + CStr(program_config_mod) + "&session_code=1", 178)
 
         If programma_web_mess = "" OrElse IsNumeric(programma_web_mess) = False Then Return -1
 
@@ -258,7 +258,7 @@ Public Class max_ProgramUpdater
     End Function
 
     Private Function EncodeVersionNumber(ByVal v As Version) As Long
-        Return CLng(CLng(0 + v.Major * 13 ^ 19) + v.Minor * 13 ^ 23) + v.Build
+        Return (CLng(v.Major) << 32) + (CLng(v.Minor) << 16) + v.Build
     End Function
 
     Private Function DetermineIfNewVerIsAvaiable(ByVal check_all_numbers As Boolean) As Boolean
@@ -291,8 +291,9 @@ Public Class max_ProgramUpdater
 
             Try
                 'effettuo il download del file
-                My.Computer.Network.DownloadFile(SITE_PACK + file_from_web, FileBrowse.FileName, "", "", True, 21, True)
+                My.Computer.Network.DownloadFile(SITE_PACK + file_from_web, FileBrowse.FileName, "", "", True, 100000, True)
             Catch ex As Exception
+                Call HelpMessaggio(msg_lang(lang_list.check_reg_error), True, ex.Message, path_updated_msg)
                 Return "" ' -- ERRORE 
             End Try
 
@@ -307,7 +308,7 @@ Public Class max_ProgramUpdater
         If last_ver_chk_lib = New Version(0, 0, 0, 0) Then Return False
         ' verifico se c'è una nuova versione disponuile
         If DetermineIfNewVerIsAvaiable(check_all_numbers) = False Then
-            Call LabelAggiorna(msg_lang(lang_list.updated_alert_title), False)
+            Call LabelAggiorna(msg_lang(lang_list.updated_questions_2), False)
             Return False
         End If
 
@@ -321,9 +322,9 @@ Public Class max_ProgramUpdater
         If file_name = "" Then Return False
 
         Try
-            Shell("""" + file_name + """", vbNormalFocus, False)
+            System.Diagnostics.Process.Start(file_name)
         Catch ex As Exception
-            Call HelpMessaggio(msg_lang(lang_list.updated_questions_2), True, msg_lang(lang_list.check_reg_error), path_updated_msg)
+            Call HelpMessaggio(msg_lang(lang_list.check_reg_error), True, ex.Message, path_updated_msg)
             Return False
         End Try
         Return True
