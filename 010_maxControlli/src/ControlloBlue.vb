@@ -234,7 +234,7 @@ Public Class tag_CONTROLLO_BLUE
 
     Public ReadOnly Property IdTableColHeader() As Integer
         Get
-            Dim tmp As String = text(ControlId.GRAFICA_PRIMA_COLONNA_ID_VAR).Trim
+            Dim tmp As String = text(ControlId.GRAFICA_PRIMA_COLONNA_ID_VET_BREAKPS).Trim
             Select Case tmp
                 Case Is = ""
                     Return -1
