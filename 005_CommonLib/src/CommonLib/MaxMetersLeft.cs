@@ -155,7 +155,7 @@ namespace CommonLib
         public new Drawing.Color BackColor
         {
             // Hides Control.BackColor. The colour is kept in its own field, and base.BackColor is
-            // left transparent by InitializeComponentsik.
+            // left transparent by SetDefault.
             get { return backgound_color; }
             set { backgound_color = value; this.Invalidate(); }
         }
@@ -300,11 +300,11 @@ namespace CommonLib
             SetStyle(WinForms.ControlStyles.Selectable, bz.asi(1) != 0);
             // Properties are assigned through their setters, so each value passes its range rule
             // and triggers Invalidate.
-            InitializeComponentsik();
+            SetDefault();
             passive_Bar_brush = new Drawing.TextureBrush(Resources.aww);
         }
 
-        private void InitializeComponentsik()
+        private void SetDefault()
         {
             Name = bv.ase(9952);
             ArrowColor = Drawing.Color.DarkRed;

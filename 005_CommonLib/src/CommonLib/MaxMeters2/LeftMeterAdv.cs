@@ -67,7 +67,7 @@ namespace CommonLib.MaxMeters2
             ValueFont = new Font("Tahoma", 20, GraphicsUnit.World);
 
             CalcularareSuprafeteFolosite();
-            Resize += Voulaeza;
+            Resize += LeftMeterAdv_Resize;
         }
 
         /// <summary>
@@ -912,7 +912,7 @@ namespace CommonLib.MaxMeters2
         }
         #endregion
         #region Resize
-        private void Voulaeza(object obj, EventArgs a)
+        private void LeftMeterAdv_Resize(object obj, EventArgs a)
         {
             CalcularareSuprafeteFolosite();
         }
