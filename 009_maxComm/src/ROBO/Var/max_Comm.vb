@@ -10,7 +10,7 @@ Public Class AxisPosCenter
     Public Value As Single
 
 
-    Private Const Kilo As Single = 10000.0F
+    Private Const FixedPointScale As Single = 10000.0F
 
     ''' <summary>
     ''' Crea oggetto posizione vuoto (Value = NaN)
@@ -50,7 +50,7 @@ Public Class AxisPosCenter
         ' CLng rounds to the nearest whole number, with halves going to the even neighbour. For
         ' example, 12.34567 mm × 10000 = 123456.7, which becomes 123457, and -5 mm becomes -50000.
         ' Unlike AxisPos, this keeps the sign.
-        Dim robo_fixed As Long = CLng(Me.Value * AxisPosCenter.Kilo)
+        Dim robo_fixed As Long = CLng(Me.Value * AxisPosCenter.FixedPointScale)
         ' Clamps to the signed 32-bit range so CInt below cannot overflow. For example, 300000 mm
         ' × 10000 = 3,000,000,000, which is sent as 2147483647.
         If robo_fixed > Int32.MaxValue Then
@@ -191,7 +191,7 @@ Public Class MaxProfileVelocity
     Implements ICloneable
     Public Value As Single
 
-    Private Const Kilo As Single = 10.0F
+    Private Const FixedPointScale As Single = 10.0F
 
     ''' <summary>
     ''' Crea oggetto velocità vuoto (Value = NaN)
@@ -208,7 +208,7 @@ Public Class MaxProfileVelocity
     ''' <param name="pos">posizione del valore nei byte</param>
     Public Sub New(b() As Byte, pos As Byte)
         ' The stored integer carries one decimal, so a raw 125 reads back as 12.5.
-        Me.Value = CommonLib.MyBuffer.GetULong(b, pos, False) / MaxProfileVelocity.Kilo
+        Me.Value = CommonLib.MyBuffer.GetULong(b, pos, False) / MaxProfileVelocity.FixedPointScale
     End Sub
 
 
@@ -226,7 +226,7 @@ Public Class MaxProfileVelocity
     Public Function ToRoboSpeed() As UInteger
         ' One decimal of fixed point: 12.5 × 10 = 125. CUInt rounds halves to even, so 0.25 × 10 =
         ' 2.5 becomes 2.
-        Return CUInt(Me.Value * MaxProfileVelocity.Kilo)
+        Return CUInt(Me.Value * MaxProfileVelocity.FixedPointScale)
     End Function
     ''' <summary>
     ''' Conversione quota single in byte array robostar 32 bit
@@ -247,7 +247,7 @@ Public Class MaxAcceleration
     Implements ICloneable
     Public Value As Single
 
-    Private Const Kilo As Single = 10.0F
+    Private Const FixedPointScale As Single = 10.0F
 
     ''' <summary>
     ''' Crea oggetto velocità vuoto (Value = NaN)
@@ -263,7 +263,7 @@ Public Class MaxAcceleration
     ''' </summary>
     Public Sub New(b() As Byte, pos As Byte)
         ' A raw value of 37 reads back as 3.7.
-        Me.Value = CommonLib.MyBuffer.GetULong(b, pos, False) / MaxAcceleration.Kilo
+        Me.Value = CommonLib.MyBuffer.GetULong(b, pos, False) / MaxAcceleration.FixedPointScale
     End Sub
 
 
@@ -280,7 +280,7 @@ Public Class MaxAcceleration
     ''' <returns>valore int</returns>
     Public Function ToRoboSpeed() As UInteger
         ' Scaled by 10 like the speeds: 3.7 becomes 37.
-        Return CUInt(Me.Value * MaxAcceleration.Kilo)
+        Return CUInt(Me.Value * MaxAcceleration.FixedPointScale)
     End Function
     ''' <summary>
     ''' Conversione quota single in byte array robostar 32 bit
@@ -299,7 +299,7 @@ Public Class TransferSpeed
     Implements ICloneable
     Public Value As Single
 
-    Private Const Kilo As Single = 10.0F
+    Private Const FixedPointScale As Single = 10.0F
 
     ''' <summary>
     ''' Crea oggetto velocità vuoto (Value = NaN)
@@ -315,7 +315,7 @@ Public Class TransferSpeed
     ''' </summary>
     Public Sub New(b() As Byte, pos As Byte)
         ' A raw value of 1000 reads back as 100.0.
-        Me.Value = CommonLib.MyBuffer.GetULong(b, pos, False) / TransferSpeed.Kilo
+        Me.Value = CommonLib.MyBuffer.GetULong(b, pos, False) / TransferSpeed.FixedPointScale
     End Sub
 
 
@@ -332,7 +332,7 @@ Public Class TransferSpeed
     ''' <returns>valore int</returns>
     Public Function ToRoboSpeed() As UInteger
         ' Scaled by 10: 100.0 becomes 1000.
-        Return CUInt(Me.Value * TransferSpeed.Kilo)
+        Return CUInt(Me.Value * TransferSpeed.FixedPointScale)
     End Function
     ''' <summary>
     ''' Conversione quota single in byte array robostar 32 bit
@@ -908,7 +908,7 @@ Public Class AxisPos
     Public Value As Single
 
 
-    Private Const Kilo As Single = 10000.0F
+    Private Const FixedPointScale As Single = 10000.0F
 
     ''' <summary>
     ''' Crea oggetto posizione vuoto (Value = NaN)
@@ -927,7 +927,7 @@ Public Class AxisPos
     ''' <param name="pos">posizione del valore nei byte</param>
     Public Sub New(b() As Byte, pos As Byte)
         ' The stored integer carries four decimals, so a raw 123457 reads back as 12.3457 mm.
-        Me.Value = CommonLib.MyBuffer.GetULong(b, pos, False) / Var.AxisPos.Kilo
+        Me.Value = CommonLib.MyBuffer.GetULong(b, pos, False) / Var.AxisPos.FixedPointScale
     End Sub
 
 
@@ -953,7 +953,7 @@ Public Class AxisPos
     Public Function ToRoboCoord() As UInteger
         ' Same rounding as CLng elsewhere: 0.00005 mm × 10000 = 0.5, which rounds to 0, while
         ' 0.00015 mm gives 1.5, which rounds to 2.
-        Dim robo_fixed As Long = CLng(Me.Value * AxisPos.Kilo)
+        Dim robo_fixed As Long = CLng(Me.Value * AxisPos.FixedPointScale)
         ' The result is unsigned. Anything below zero is sent as 0, so -5 mm goes out as 0. Values
         ' up to 429496.7295 mm fit, so 300000 mm is sent unchanged as 3,000,000,000.
         If robo_fixed > UInt32.MaxValue Then
