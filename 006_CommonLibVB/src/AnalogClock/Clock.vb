@@ -492,10 +492,7 @@ Namespace AnalogClock
     ''' gives a 200x200 frame with radius 100.
     ''' </summary>
     Private Sub SetClockRectangle()
-      Dim clockSize As Integer = Me.Width
-      Dim clockHolder As Integer = Me.Height
-
-      If clockSize < clockHolder Then
+      If Me.Width < Me.Height Then
         m_frameRectangle = New RectangleF(0, 0, CType(Me.Width, Single), CType(Me.Width, Single))
       ElseIf Me.Width > Me.Height Then
         m_frameRectangle = New RectangleF(0, 0, CType(Me.Height, Single), CType(Me.Height, Single))
