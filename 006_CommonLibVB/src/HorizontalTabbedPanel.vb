@@ -59,7 +59,7 @@ Public Class HorizontalTabbedPanel
     Private Sub Me_Resize(sender As Object, e As EventArgs) Handles Me.Resize
 
         ' When everything fits, clear any scroll offset left from before the resize.
-        If IsSubPanelSmaller() Then
+        If AllButtonsFit() Then
             ButtonsPanel.Left = 0
         End If
 
@@ -75,10 +75,10 @@ Public Class HorizontalTabbedPanel
     ''' <summary>
     ''' True only when the strip is strictly narrower than the view; equal widths return False.
     ''' </summary>
-    Private Function IsSubPanelSmaller() As Boolean
-        Dim subWidth = Me.ButtonsPanel.Width
-        Dim bounds As Integer = Me.SubPanel.Width
-        If subWidth < bounds Then
+    Private Function AllButtonsFit() As Boolean
+        Dim stripWidth = Me.ButtonsPanel.Width
+        Dim viewWidth As Integer = Me.SubPanel.Width
+        If stripWidth < viewWidth Then
             Return True
         Else
             Return False
@@ -141,7 +141,7 @@ Public Class HorizontalTabbedPanel
     End Function
     Private Sub btnLeft_Click(sender As Object, e As EventArgs) Handles ButtonLeft.Click
 
-        If IsSubPanelSmaller() Then
+        If AllButtonsFit() Then
 
             ButtonsPanel.Left = (0)
         Else
@@ -166,7 +166,7 @@ Public Class HorizontalTabbedPanel
     End Sub
     Private Sub btnRight_Click(sender As Object, e As EventArgs) Handles ButtonRight.Click
 
-        If IsSubPanelSmaller() Then
+        If AllButtonsFit() Then
 
             ButtonsPanel.Left = (0)
         Else
@@ -195,20 +195,20 @@ Public Class HorizontalTabbedPanel
     End Sub
     Private Sub btnLeft_MouseDown(sender As Object, e As MouseEventArgs) Handles ButtonLeft.MouseDown
         ' The pressed image shows only while scrolling is possible; MouseLeave always restores it.
-        If Not IsSubPanelSmaller() Then sender.ImageKey = "Delete.bmp"
+        If Not AllButtonsFit() Then sender.ImageKey = "Delete.bmp"
     End Sub
     Private Sub btnRight_MouseDown(sender As Object, e As MouseEventArgs) Handles ButtonRight.MouseDown
-        If Not IsSubPanelSmaller() Then sender.ImageKey = "arrow right pressed.png"
+        If Not AllButtonsFit() Then sender.ImageKey = "arrow right pressed.png"
     End Sub
     Private Sub btnLeft_MouseUp(sender As Object, e As MouseEventArgs) Handles ButtonLeft.MouseUp
     End Sub
     Private Sub btnRight_MouseUp(sender As Object, e As MouseEventArgs) Handles ButtonRight.MouseUp
     End Sub
     Private Sub btnLeft_MouseHover(sender As Object, e As EventArgs) Handles ButtonLeft.MouseHover
-        If Not IsSubPanelSmaller() Then sender.ImageKey = "Delete.bmp"
+        If Not AllButtonsFit() Then sender.ImageKey = "Delete.bmp"
     End Sub
     Private Sub btnRight_MouseHover(sender As Object, e As EventArgs) Handles ButtonRight.MouseHover
-        If Not IsSubPanelSmaller() Then sender.ImageKey = "arrow right pressed.png"
+        If Not AllButtonsFit() Then sender.ImageKey = "arrow right pressed.png"
     End Sub
     Private Sub btnLeft_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonLeft.MouseLeave
         sender.ImageKey = "arrow right.png"
@@ -228,7 +228,7 @@ Public Class HorizontalTabbedPanel
     End Sub
     Public Overrides Sub MovePanel(ByVal delta As Integer)
 
-        If IsSubPanelSmaller() Then
+        If AllButtonsFit() Then
 
             ButtonsPanel.Left = (0)
         Else

@@ -124,17 +124,17 @@ Public Class MaxTabbedPanelHoriz
         If Me.IsButton(index) = True Then
             Dim lft As Integer = Me.Items(index).Radio.Left
             Dim wit As Integer = Me.Items(index).Radio.Width
-            Dim X As Integer = Me.BPanel.Left
-            Dim Y As Integer = Me.SubPanel.Width
+            Dim stripLeft As Integer = Me.BPanel.Left
+            Dim viewWidth As Integer = Me.SubPanel.Width
             ' Already fully inside the view, so nothing moves. Both tests are strict, so touching
             ' the left edge counts as hidden.
-            If (lft + X > 0) And (lft + wit + Me.ButtonsSpace + X < Y) Then
-            ElseIf lft + X < 0 Then
+            If (lft + stripLeft > 0) And (lft + wit + Me.ButtonsSpace + stripLeft < viewWidth) Then
+            ElseIf lft + stripLeft < 0 Then
                 ' Puts the button's left edge ButtonsSpace in from the view's left.
                 Me.BPanel.Left = (0 - lft) + Me.ButtonsSpace
-            ElseIf lft + wit + Me.ButtonsSpace > Y Then
+            ElseIf lft + wit + Me.ButtonsSpace > viewWidth Then
                 ' Puts the button's right edge, plus ButtonsSpace, at the view's right edge.
-                Me.BPanel.Left = (0 - (lft + wit + Me.ButtonsSpace)) + Y
+                Me.BPanel.Left = (0 - (lft + wit + Me.ButtonsSpace)) + viewWidth
             End If
         End If
     End Sub
@@ -142,9 +142,9 @@ Public Class MaxTabbedPanelHoriz
         If Me.IsButton(index) = True Then
             Dim lft As Integer = Me.Items(index).Radio.Left
             Dim wit As Integer = Me.Items(index).Radio.Width
-            Dim X As Integer = Me.BPanel.Left
-            Dim Y As Integer = Me.SubPanel.Width
-            If (lft + X > 0) And (lft + wit + Me.ButtonsSpace + X < Y) Then
+            Dim stripLeft As Integer = Me.BPanel.Left
+            Dim viewWidth As Integer = Me.SubPanel.Width
+            If (lft + stripLeft > 0) And (lft + wit + Me.ButtonsSpace + stripLeft < viewWidth) Then
                 ButtonIsVisible = True
             Else
                 ButtonIsVisible = False
