@@ -263,8 +263,8 @@ Public Class EcuUpdater
         dsPool.Tables(EcuUpdater.Section.BASIC.ToString).Rows.Add(row)
     End Sub
 
-    Private Function CheckAlreadyExist(ByVal echpi_s As EcuUpdater.Section) As Boolean
-        Dim t As String = echpi_s.ToString()
+    Private Function CheckAlreadyExist(ByVal section As EcuUpdater.Section) As Boolean
+        Dim t As String = section.ToString()
 
         Try
             Dim n As Integer = dsPool.Tables(t).Columns.Count
@@ -287,10 +287,10 @@ Public Class EcuUpdater
         '
         ' update
         '
-        Dim echpi_header As String() = GetSubSectionNames(echpi_s)
+        Dim columnNames As String() = GetSubSectionNames(section)
 
-        For i = 0 To (echpi_header.Length - 1) Step 1
-            Dim nome_col As String = echpi_header(i)
+        For i = 0 To (columnNames.Length - 1) Step 1
+            Dim nome_col As String = columnNames(i)
             Try
                 ' Probing row 0 throws both for a missing column and for a DBNull value. In the
                 ' second case Columns.Add fails on the existing name and is ignored, and row 0
@@ -311,15 +311,15 @@ Public Class EcuUpdater
         Return True
     End Function
 
-    Private Sub SubSectionDW(ByVal echpi_s As EcuUpdater.Section)
-        Dim echpi_header() As String
-        echpi_header = GetSubSectionNames(echpi_s)
-        Dim t As String = echpi_s.ToString()
+    Private Sub SubSectionDW(ByVal section As EcuUpdater.Section)
+        Dim columnNames() As String
+        columnNames = GetSubSectionNames(section)
+        Dim t As String = section.ToString()
         ' This throws if the table already exists, so it is only called once the table is missing
         ' or removed.
         Dim dm As DataTable = dsPool.Tables.Add(t)
-        For i = 0 To (echpi_header.Length - 1) Step 1
-            dsPool.Tables(t).Columns.Add(echpi_header(i), GetType(String))
+        For i = 0 To (columnNames.Length - 1) Step 1
+            dsPool.Tables(t).Columns.Add(columnNames(i), GetType(String))
         Next
     End Sub
 
