@@ -176,7 +176,7 @@ Public Class CheckBoxPlus
         End Using
         ' The icon is a square as tall as one line of text plus 3. A measured height of 12.6 gives
         ' 15.6, which becomes 16 by 16.
-        HintImage.BackgroundImage = GetScaleBitmap(My.Resources.AppIcon.ToBitmap, CInt(sz.Height), CInt(sz.Height))
+        HintImage.BackgroundImage = GetScaleBitmap(My.Resources.DocumentDelete.ToBitmap, CInt(sz.Height), CInt(sz.Height))
         HintImage.Visible = True
         HintImage.Width = CInt(sz.Height)
         ' Matching the check box height keeps the icon in line with it in the flow panel.

@@ -15,13 +15,13 @@ Public Class MemeDialogForm
         Me.InitializeComponent()
         Select Case type
             Case MemeType.COOL
-                Me.MemePicture.Image = My.Resources.PrimaryBitmap
+                Me.MemePicture.Image = My.Resources.Pass
                 Me.Text = ""
             Case MemeType.FLIPPING
-                Me.MemePicture.Image = My.Resources.SecondaryBitmap
+                Me.MemePicture.Image = My.Resources.Folder
                 Me.Text = "Подождите, думаю..."
             Case MemeType.OK
-                Me.MemePicture.Image = My.Resources.TertiaryBitmap
+                Me.MemePicture.Image = My.Resources.Favorit
                 Me.Text = "OK"
         End Select
         Me.use_timer = start_timer

@@ -48,7 +48,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Icon similar to (Icon).
         '''</summary>
-        Friend ReadOnly Property AppIcon() As System.Drawing.Icon
+        Friend ReadOnly Property DocumentDelete() As System.Drawing.Icon
             Get
                 Dim obj As Object = Manager.GetObject("DocumentDelete", resourceCulture)
                 Return CType(obj,System.Drawing.Icon)
@@ -58,7 +58,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend ReadOnly Property PrimaryBitmap() As System.Drawing.Bitmap
+        Friend ReadOnly Property Pass() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Manager.GetObject("Pass", resourceCulture)
                 Return CType(obj,System.Drawing.Bitmap)
@@ -68,7 +68,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend ReadOnly Property SecondaryBitmap() As System.Drawing.Bitmap
+        Friend ReadOnly Property Folder() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Manager.GetObject("Folder", resourceCulture)
                 Return CType(obj,System.Drawing.Bitmap)
@@ -78,7 +78,7 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
-        Friend ReadOnly Property TertiaryBitmap() As System.Drawing.Bitmap
+        Friend ReadOnly Property Favorit() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = Manager.GetObject("Favorit", resourceCulture)
                 Return CType(obj,System.Drawing.Bitmap)
