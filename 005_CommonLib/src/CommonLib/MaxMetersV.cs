@@ -82,7 +82,7 @@ namespace CommonLib
 
 		private int minBorderWidthForClearFrame;
 
-		[Browsable(true), Description("Gets or sets the decimals."), Category("Appearance"), DefaultValue(2)]
+		[Browsable(true), Description("Gets or sets the decimals."), Category("Appearance"), DefaultValue(OriginalDecimals)]
 		public int Decimals
 		{
 			get
@@ -124,7 +124,7 @@ namespace CommonLib
 			}
 		}
 
-		[Browsable(true), Description("arrowAngleSpan"), Category("Appearance"), DefaultValue(10)]
+		[Browsable(true), Description("arrowAngleSpan"), Category("Appearance"), DefaultValue(DefaultArrowAngleSpan)]
 		public int ArrowAngleSpan
 		{
 			get
@@ -137,14 +137,14 @@ namespace CommonLib
 				// 10. The other range-checked setters follow the same rule with their own limits.
 				if (value < 0 || value > 34)
 				{
-					value = 10;
+					value = DefaultArrowAngleSpan;
 				}
 				this.arrowAngleSpan = value;
 				base.Invalidate();
 			}
 		}
 
-		[Browsable(true), Description("barHeight"), Category("Appearance"), DefaultValue(5)]
+		[Browsable(true), Description("barHeight"), Category("Appearance"), DefaultValue(DefaultBarHeight)]
 		public int BarHeight
 		{
 			get
@@ -155,14 +155,14 @@ namespace CommonLib
 			{
 				if (value < 0 || value > 30)
 				{
-					value = 5;
+					value = DefaultBarHeight;
 				}
 				this.barHeight = value;
 				base.Invalidate();
 			}
 		}
 
-		[Browsable(true), Description("barOuterMargin"), Category("Appearance"), DefaultValue(2)]
+		[Browsable(true), Description("barOuterMargin"), Category("Appearance"), DefaultValue(DefaultBarOuterMargin)]
 		public int BarOuterMargin
 		{
 			get
@@ -173,14 +173,14 @@ namespace CommonLib
 			{
 				if (value < 0 || value > 30)
 				{
-					value = 2;
+					value = DefaultBarOuterMargin;
 				}
 				this.barOuterMargin = value;
 				base.Invalidate();
 			}
 		}
 
-		[Browsable(true), Description("barInnerMargin"), Category("Appearance"), DefaultValue(5)]
+		[Browsable(true), Description("barInnerMargin"), Category("Appearance"), DefaultValue(DefaultBarInnerMargin)]
 		public int BarInnerMargin
 		{
 			get
@@ -191,14 +191,14 @@ namespace CommonLib
 			{
 				if (value < 0 || value > 30)
 				{
-					value = 5;
+					value = DefaultBarInnerMargin;
 				}
 				this.barInnerMargin = value;
 				base.Invalidate();
 			}
 		}
 
-		[Browsable(true), Description("Gets or sets the width of the border."), Category("Appearance"), DefaultValue(2)]
+		[Browsable(true), Description("Gets or sets the width of the border."), Category("Appearance"), DefaultValue(OriginalBorderWidth)]
 		public int BorderWidth
 		{
 			get
@@ -209,7 +209,7 @@ namespace CommonLib
 			{
 				if (value < 0 || value > 10)
 				{
-					value = 2;
+					value = OriginalBorderWidth;
 				}
 				this.borderWidth = value;
 				base.Invalidate();
@@ -253,17 +253,17 @@ namespace CommonLib
 		{
 			this.Name = "uscStrumetro";
 			this.ArrowColor = Color.DarkRed;
-			this.BorderWidth = 2;
-			this.Decimals = 2;
+			this.BorderWidth = OriginalBorderWidth;
+			this.Decimals = OriginalDecimals;
 			base.StoreMax = true;
 			base.StoredMax = 0f;
-			this.Width = 450;
-			this.Height = 250;
-			this.ArrowAngleSpan = 10;
-			this.BarOuterMargin = 2;
-			this.BarInnerMargin = 5;
+			this.Width = OriginalWidth;
+			this.Height = OriginalHeight;
+			this.ArrowAngleSpan = DefaultArrowAngleSpan;
+			this.BarOuterMargin = DefaultBarOuterMargin;
+			this.BarInnerMargin = DefaultBarInnerMargin;
 			this.Min = 0f;
-			this.BarHeight = 5;
+			this.BarHeight = DefaultBarHeight;
 			base.Max = 30f;
 			// The font is set before AdjustProportionalVariables because its Size is part of the
 			// rect2 inset.
