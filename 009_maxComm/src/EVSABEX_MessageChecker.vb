@@ -186,11 +186,11 @@ Public Class EVSABEX_MessageChecker
 
 		' The length byte must equal the received count minus four, or the result is
 		' max_RETVAL_UNKNOWN.
-		If rx_que.Item(0) = RxCount - 4 Then
+		If rx_que.Item(0) = RxCount - LEN_OVERHEAD Then
 
 			If rx_que.Item(1) = cmd_name Then
 
-				If Not New CommonLib.Checksum.CRC_16_CCITT().CheckBuffer(rx_que.ToArray(), RxCount - 2, 0, False) Then
+				If Not New CommonLib.Checksum.CRC_16_CCITT().CheckBuffer(rx_que.ToArray(), RxCount - LEN_CRC, 0, False) Then
 
 					Return Fail(max_RETVAL_CRC_FAIL)
 
@@ -210,13 +210,13 @@ Public Class EVSABEX_MessageChecker
 
 				End Select
 
-				If RxCount - 4 > data_buf.Length Then
+				If RxCount - LEN_OVERHEAD > data_buf.Length Then
 
 					Return Fail(max_RETVAL_UNKNOWN)
 
 				End If
 
-				System.Array.Copy(rx_que.ToArray(), 2, data_buf, 0, RxCount - 4)
+				System.Array.Copy(rx_que.ToArray(), LEN_HEADER, data_buf, 0, RxCount - LEN_OVERHEAD)
 
 				Return Fail(max_RETVAL_SUCCESS)
 
@@ -232,7 +232,7 @@ Public Class EVSABEX_MessageChecker
 
 	Function CheckApp(ByVal cmd_name As Byte) As Boolean
 
-		If rx_que.Item(0) = RxCount - 4 Then
+		If rx_que.Item(0) = RxCount - LEN_OVERHEAD Then
 
 			' Bit 7 is masked off here because it is the error flag, not part of the echoed
 			' command.
@@ -240,13 +240,13 @@ Public Class EVSABEX_MessageChecker
 
 				If app_checksum_type = EVSABEX_ChecksumType.CCITT Then
 
-					If Not New CommonLib.Checksum.CRC_16_CCITT().CheckBuffer(rx_que.ToArray(), RxCount - 2, 0, False) Then
+					If Not New CommonLib.Checksum.CRC_16_CCITT().CheckBuffer(rx_que.ToArray(), RxCount - LEN_CRC, 0, False) Then
 
 						Return Fail(max_RETVAL_CRC_FAIL)
 
 					End If
 
-				ElseIf Not CommonLib.Checksum.Checksum_16.CheckBuffer(rx_que.ToArray(), RxCount - 2, 0, False) Then
+				ElseIf Not CommonLib.Checksum.Checksum_16.CheckBuffer(rx_que.ToArray(), RxCount - LEN_CRC, 0, False) Then
 
 					Return Fail(max_RETVAL_CRC_FAIL)
 
@@ -267,13 +267,13 @@ Public Class EVSABEX_MessageChecker
 
 				End If
 
-				If RxCount - 4 > data_buf.Length Then
+				If RxCount - LEN_OVERHEAD > data_buf.Length Then
 
 					Return Fail(max_RETVAL_UNKNOWN)
 
 				End If
 
-				System.Array.Copy(rx_que.ToArray(), 2, data_buf, 0, RxCount - 4)
+				System.Array.Copy(rx_que.ToArray(), LEN_HEADER, data_buf, 0, RxCount - LEN_OVERHEAD)
 
 				Return Fail(max_RETVAL_SUCCESS)
 
@@ -295,7 +295,7 @@ Public Class EVSABEX_MessageChecker
 
 		End If
 
-		Dim rx_data_count As Integer = b(pos) + 4
+		Dim rx_data_count As Integer = b(pos) + LEN_OVERHEAD
 
 		If rx_data_count > b.Length - pos Then
 
@@ -303,7 +303,7 @@ Public Class EVSABEX_MessageChecker
 
 		End If
 
-		If rx_data Is Nothing OrElse rx_data_count - 4 > rx_data.Length Then
+		If rx_data Is Nothing OrElse rx_data_count - LEN_OVERHEAD > rx_data.Length Then
 
 			Return CompleteFail(max_RETVAL_UNKNOWN)
 
@@ -318,13 +318,13 @@ Public Class EVSABEX_MessageChecker
 
 		If app_checksum_type = EVSABEX_ChecksumType.CCITT Then
 
-			If Not New CommonLib.Checksum.CRC_16_CCITT().CheckBuffer(b, rx_data_count - 2, pos, False) Then
+			If Not New CommonLib.Checksum.CRC_16_CCITT().CheckBuffer(b, rx_data_count - LEN_CRC, pos, False) Then
 
 				Return CompleteFail(max_RETVAL_CRC_FAIL)
 
 			End If
 
-		ElseIf Not CommonLib.Checksum.Checksum_16.CheckBuffer(b, rx_data_count - 2, pos, False) Then
+		ElseIf Not CommonLib.Checksum.Checksum_16.CheckBuffer(b, rx_data_count - LEN_CRC, pos, False) Then
 
 			Return CompleteFail(max_RETVAL_CRC_FAIL)
 
@@ -342,7 +342,7 @@ Public Class EVSABEX_MessageChecker
 
 		End If
 
-		System.Array.Copy(b, pos + 2, rx_data, 0, rx_data_count - 4)
+		System.Array.Copy(b, pos + LEN_HEADER, rx_data, 0, rx_data_count - LEN_OVERHEAD)
 
 		' pos moves past this frame only on success, so repeated calls walk consecutive frames in
 		' one buffer.
