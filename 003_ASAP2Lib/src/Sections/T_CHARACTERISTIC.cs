@@ -406,14 +406,14 @@ namespace ASAP2Lib.Sections
             // The hex width is two digits per byte of the record-layout data type. For example, a
             // 2-byte type with value 255 gives "0x00FF". A negative value prints all 16 digits of
             // the Int64.
-            return "0x" + v_int.ToString("X" + (size * 2).ToString());
+            return E_DataType.HexCharPrefix + v_int.ToString(E_DataType.HexCharFormatString + (size * 2).ToString());
         }
 
         public string PHYS_to_HEX_String(string v_phys)
         {
             Int64 v_int = this.PHYS_to_INT_Value(v_phys);
             byte size =  this.Get_RECORD_LAYOUT__DataType_Size();
-            return "0x" + v_int.ToString("X" + (size * 2).ToString());
+            return E_DataType.HexCharPrefix + v_int.ToString(E_DataType.HexCharFormatString + (size * 2).ToString());
         }
 
         /// <summary>
