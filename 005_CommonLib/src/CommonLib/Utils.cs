@@ -414,7 +414,7 @@ namespace CommonLib {
             // The cast to int happens before the modulo, so shifts above int.MaxValue turn
             // negative.
             int pos = (int)shift % src.Length;
-            System.Buffer.BlockCopy(src, (int)pos, dst, 0, src.Length - pos);
+            System.Buffer.BlockCopy(src, pos, dst, 0, src.Length - pos);
             System.Buffer.BlockCopy(src, 0, dst, src.Length - pos, pos);
         }
         /// <summary>
@@ -424,7 +424,7 @@ namespace CommonLib {
         public static void RotateRight(byte[] src, ref byte[] dst, uint shift) {
             dst = new byte[src.Length];
             int pos = src.Length - (int)shift % src.Length;
-            System.Buffer.BlockCopy(src, (int)pos, dst, 0, src.Length - pos);
+            System.Buffer.BlockCopy(src, pos, dst, 0, src.Length - pos);
             System.Buffer.BlockCopy(src, 0, dst, src.Length - pos, pos);
         }
 

@@ -83,13 +83,13 @@ namespace CommonLib.Checksum
 
             if (b[offset + len + 0] != compbb[0])
             {
-                return (Boolean)false;
+                return false;
             }
             if (b[offset + len + 1] != compbb[1])
             {
-                return (Boolean)false;
+                return false;
             }
-            return (Boolean)true;
+            return true;
         }
     } // end of Checksum_16
 
@@ -166,7 +166,7 @@ namespace CommonLib.Checksum
         }
         public byte[] ComputeBytes(byte[] b, uint len, Boolean lsb_first)
         {
-            return ComputeBytes(b, len, (uint)0x00, (Boolean)lsb_first);
+            return ComputeBytes(b, len, (uint)0x00, lsb_first);
         }
         public byte[] ComputeBytes(byte[] b, uint len, uint offset, Boolean lsb_first)
         {
@@ -199,13 +199,13 @@ namespace CommonLib.Checksum
 
             if (b[offset + len + 0] != compbb[0])
             {
-                return (Boolean)false;
+                return false;
             }
             if (b[offset + len + 1] != compbb[1])
             {
-                return (Boolean)false;
+                return false;
             }
-            return (Boolean)true;
+            return true;
         }
     } // end of crc16_ccitt
 
@@ -264,7 +264,7 @@ namespace CommonLib.Checksum
         }
         public byte[] ComputeBytes(byte[] b, uint len, Boolean lsb_first)
         {
-            return ComputeBytes(b, len, (uint)0x00, (Boolean)lsb_first);
+            return ComputeBytes(b, len, (uint)0x00, lsb_first);
         }
         public byte[] ComputeBytes(byte[] b, uint len, uint offset, Boolean lsb_first)
         {
@@ -358,7 +358,7 @@ namespace CommonLib.Checksum
         }
         public byte[] ComputeBytes(byte[] b, uint len, Boolean lsb_first)
         {
-            return ComputeBytes(b, len, 0x00, (Boolean)lsb_first);
+            return ComputeBytes(b, len, 0x00, lsb_first);
         }
         public byte[] ComputeBytes(byte[] b, uint len, uint offset, Boolean lsb_first)
         {
