@@ -35,13 +35,11 @@ Class PointFConverter
 
             Try
 
-                Dim original As String = DirectCast(value, String)
-
                 Dim temp(1) As String
 
                 ' Only the first two comma parts are used. With a period decimal separator, "3.5,
                 ' 2" gives (3.5, 2) and "1,2,9" gives (1, 2).
-                Dim src() As String = Split(original, ",")
+                Dim src() As String = Split(s, ",")
 
                 temp = src
                 If IsNothing(temp) Then Exit Try
@@ -60,7 +58,7 @@ Class PointFConverter
                 ' ArgumentException.
                 Throw New ArgumentException _
                           ("Can not convert '" + _
-                           DirectCast(value, String) + _
+                           s + _
                            "' to type Point")
 
             End Try

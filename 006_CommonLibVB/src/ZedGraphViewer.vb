@@ -80,8 +80,8 @@ Public Class ZedGraphViewer
                 new_value.Name = s
 
                 s = CType(r_curve_caption.Item(i).Value, String)
-                If CType(s, String).StartsWith("Name:") Then
-                    s = (s).Remove(0, 5)
+                If s.StartsWith("Name:") Then
+                    s = s.Remove(0, 5)
                 Else
                     s = "check"
                 End If
@@ -89,9 +89,9 @@ Public Class ZedGraphViewer
                 new_value.Scale = Utils.String2Double(s)
 
                 s = CType(r_options.Item(i + 1).Value, String)
-                If CType(s, String).StartsWith("Options:") Then
-                    s = (s).Remove(0, 8)
-                    s = (s).TrimEnd(New [Char]() {ChrW(99)})
+                If s.StartsWith("Options:") Then
+                    s = s.Remove(0, 8)
+                    s = s.TrimEnd(New [Char]() {ChrW(99)})
                 Else
                     s = ""
                 End If

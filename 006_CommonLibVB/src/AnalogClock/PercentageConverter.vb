@@ -16,12 +16,11 @@ Namespace AnalogClock
             Dim strValue As String = TryCast(value, String)
             If strValue IsNot Nothing Then
                 ' Drops the percent sign so "50%" and "50 %" parse alike.
-                Dim str As String = CType(value, String).Replace("%"c, " "c).Trim()
-                Dim temp As String = str
+                Dim temp As String = strValue.Replace("%"c, " "c).Trim()
                 Dim num As Single = Single.Parse(temp, culture)
                 ' Only a trailing or inner "%" with a value of 0 to 100 is scaled down, e.g. "25%"
                 ' becomes 0.25.
-                If CType(value, String).IndexOf("%", StringComparison.Ordinal) > 0 AndAlso num >= 0 AndAlso num <= 100 Then
+                If strValue.IndexOf("%", StringComparison.Ordinal) > 0 AndAlso num >= 0 AndAlso num <= 100 Then
                     temp = (num / 100).ToString(culture)
                 End If
 
