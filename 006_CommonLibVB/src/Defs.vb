@@ -1,4 +1,4 @@
-' Named strings and constants that the files of this part use and that no file held.
+' Named strings and constants that the files of this part use.
 
 ''' <summary>File-dialog filters and titles used by Dialog and Dialog.DialogExt.</summary>
 Friend NotInheritable Class CultureString

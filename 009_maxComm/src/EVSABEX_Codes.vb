@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Command codes, modes, checksum types and return values of the EVSABEX link. The codes that the
 ''' comments of EVSABEX_MessageBuilder give (18, 21, 22, 25, 28, 30, 31) are kept; the others are
-''' chosen here once, and the stand-in ECU in stubs/ reads this same table.
+''' chosen here once.
 ''' </summary>
 Public Class EVSABEX_CommandNames
     Public Enum App As Byte

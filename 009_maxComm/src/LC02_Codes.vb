@@ -1,7 +1,6 @@
 ''' <summary>
 ''' Command codes, frame sizes and small types of the LC02 link. The codes that the sender writes as
-''' numbers stay there; the named ones are chosen here once, and the LC02 peer stand-in in stubs/
-''' reads this same table.
+''' numbers stay there; the named ones are chosen here once.
 ''' </summary>
 Public Class C_LC02
     ' application, standard framing
