@@ -13,7 +13,7 @@ namespace CommonLib
         {
             double angle = (double)(this.StopAngle - this.StartAngle) * (value - base.Min) / (base.Max - base.Min);
             angle = this.barsCounterClockwise ? this.StartAngle + angle : this.StartAngle - angle;
-            RectangleF r = this.rect5;
+            RectangleF r = this.tickInnerRect;
             PointF center = new PointF(r.X + r.Width / 2f, r.Y + r.Height / 2f);
             PointF tip = MaxMetersV.RadPoint(r, angle);
             double side = MaxMetersV.AngleMath.deg2rad(angle + 90.0);

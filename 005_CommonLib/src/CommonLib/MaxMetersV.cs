@@ -10,19 +10,19 @@ namespace CommonLib
 
 	public partial class MaxMetersV : MaxMeters
 	{
-		private RectangleF rect0;
+		private RectangleF shadowRect;
 
-		private RectangleF rect1;
+		private RectangleF frameRect;
 
-		private RectangleF rect2;
+		private RectangleF scaleRect;
 
-		private RectangleF rect3;
+		private RectangleF minorTickOuterRect;
 
-		private RectangleF rect4;
+		private RectangleF tickOuterRect;
 
 		private RectangleF rect6;
 
-		private RectangleF rect5;
+		private RectangleF tickInnerRect;
 
 		private RectangleF rect7;
 
@@ -40,7 +40,7 @@ namespace CommonLib
 
 		private bool barsCounterClockwise;
 
-		private Brush brush0;
+		private Brush borderBrush;
 
 		private const int OriginalWidth = 450;
 
@@ -246,7 +246,7 @@ namespace CommonLib
 			// colour without it.
 			base.SetStyle(ControlStyles.SupportsTransparentBackColor, true);
 			this.SetDefault();
-			this.brush0 = new TextureBrush(Resources.aww);
+			this.borderBrush = new TextureBrush(Resources.aww);
 		}
 
 		private void SetDefault()
@@ -266,7 +266,7 @@ namespace CommonLib
 			this.BarHeight = DefaultBarHeight;
 			base.Max = 30f;
 			// The font is set before AdjustProportionalVariables because its Size is part of the
-			// rect2 inset.
+			// scaleRect inset.
 			this.Font = new Font("Arial", 35.85f, GraphicsUnit.Point);
 			this.AdjustProportionalVariables();
 			base.Resize += delegate(object o, EventArgs e)
@@ -282,8 +282,8 @@ namespace CommonLib
 			this.PaintBackground(e.Graphics);
 			this.PaintBorder(e.Graphics);
 			this.PaintInnerShadow(e.Graphics);
-			// PaintBars rebuilds rect2 to rect5 on every paint, and PaintNumbers and PaintText
-			// read rect2 afterwards. It has to stay ahead of them.
+			// PaintBars rebuilds scaleRect to tickInnerRect on every paint, and PaintNumbers and PaintText
+			// read scaleRect afterwards. It has to stay ahead of them.
 			this.PaintBars(e.Graphics);
 			this.PaintArrows(e.Graphics);
 			this.PaintNumbers(e.Graphics);
@@ -294,7 +294,7 @@ namespace CommonLib
 
 		protected virtual void PaintShadow(Graphics g)
 		{
-			RectangleF r = this.rect0;
+			RectangleF r = this.shadowRect;
 			r.Height *= 2f;
 			if (r.IsEmpty)
 			{
@@ -320,13 +320,13 @@ namespace CommonLib
 			{
 				bot = this.backColor1;
 			}
-			if (this.rect1.IsEmpty)
+			if (this.frameRect.IsEmpty)
 			{
 				return;
 			}
-			using (Brush brush = new LinearGradientBrush(this.rect1, Color.FromArgb(84, 84, 84), bot, 90f))
+			using (Brush brush = new LinearGradientBrush(this.frameRect, Color.FromArgb(84, 84, 84), bot, 90f))
 			{
-				g.FillRectangle(brush, this.rect1);
+				g.FillRectangle(brush, this.frameRect);
 			}
 		}
 
@@ -336,13 +336,13 @@ namespace CommonLib
 			{
 				return;
 			}
-			RectangleF r = this.rect1;
+			RectangleF r = this.frameRect;
 			r.Inflate((float)(-this.BorderWidth / 2), (float)(-this.BorderWidth / 2));
 			if (r.IsEmpty)
 			{
 				return;
 			}
-			using (Pen pen = new Pen(this.brush0, (float)this.BorderWidth))
+			using (Pen pen = new Pen(this.borderBrush, (float)this.BorderWidth))
 			{
 			}
 		}
@@ -353,14 +353,14 @@ namespace CommonLib
 			{
 				return;
 			}
-			RectangleF bounds = this.rect1;
+			RectangleF bounds = this.frameRect;
 			if (bounds.IsEmpty)
 			{
 				return;
 			}
 			// Both gradient stops are the same 51/255 alpha black, so the stroke is a uniform
 			// shade of about 20%.
-			Brush b = new LinearGradientBrush(this.rect1, Color.FromArgb(51, Color.Black), Color.FromArgb(51, Color.Black), 90f);
+			Brush b = new LinearGradientBrush(this.frameRect, Color.FromArgb(51, Color.Black), Color.FromArgb(51, Color.Black), 90f);
 			Rectangle r = new Rectangle((int)bounds.X, (int)bounds.Y, (int)bounds.Width, (int)bounds.Height);
 			using (Pen pen = new Pen(b, 6f))
 			{
@@ -383,7 +383,7 @@ namespace CommonLib
 				// Math.Round accepts only 0 to 15 decimals and throws otherwise. ToString drops
 				// trailing zeros, so 2.50 prints as "2.5".
 				string text = Math.Round(num4, this.Decimals).ToString();
-				PointF itemPosition2 = this.GetItemPosition(num3, MeasureString(g, text, this.Font, (int)this.rect2.Width));
+				PointF itemPosition2 = this.GetItemPosition(num3, MeasureString(g, text, this.Font, (int)this.scaleRect.Width));
 				num4 += num2;
 				if (this.barsCounterClockwise)
 				{
@@ -412,7 +412,7 @@ namespace CommonLib
 
 		protected virtual void PaintBars(Graphics g)
 		{
-			RectangleF frame = this.rect1;
+			RectangleF frame = this.frameRect;
 			float x = frame.X;
 			float y = frame.Y;
 			float width = frame.Width;
@@ -420,20 +420,19 @@ namespace CommonLib
 			frame = new RectangleF(x, y, width, height);
 			RectangleF rect = frame;
 			rect.Inflate(-(this.minBorderWidthForClearFrame + this.Font.Size), -(this.minBorderWidthForClearFrame + this.Font.Size));
-			this.rect3 = frame;
-			this.rect3.Inflate((float)(-(float)(this.borderWidth + this.barOuterMargin)), (float)(-(float)(this.borderWidth + this.barOuterMargin)));
-			this.rect4 = rect;
-			this.rect4.Inflate((float)(this.BarInnerMargin + this.barHeight), (float)(this.BarInnerMargin + this.barHeight));
-			this.rect5 = rect;
-			this.rect5.Inflate((float)this.barInnerMargin, (float)this.barInnerMargin);
+			this.minorTickOuterRect = frame;
+			this.minorTickOuterRect.Inflate((float)(-(float)(this.borderWidth + this.barOuterMargin)), (float)(-(float)(this.borderWidth + this.barOuterMargin)));
+			this.tickOuterRect = rect;
+			this.tickOuterRect.Inflate((float)(this.BarInnerMargin + this.barHeight), (float)(this.BarInnerMargin + this.barHeight));
+			this.tickInnerRect = rect;
+			this.tickInnerRect.Inflate((float)this.barInnerMargin, (float)this.barInnerMargin);
 			if (this.BorderWidth == 0)
 			{
-				RectangleF rect2 = frame;
-				using (Brush brush = new LinearGradientBrush(this.rect1, Color.FromArgb(34, Color.Black), Color.FromArgb(53, Color.White), 90f))
+				using (Brush brush = new LinearGradientBrush(this.frameRect, Color.FromArgb(34, Color.Black), Color.FromArgb(53, Color.White), 90f))
 				{
 					using (Pen pen2 = new Pen(brush, 6f))
 					{
-						g.DrawEllipse(pen2, rect2);
+						g.DrawEllipse(pen2, frame);
 					}
 				}
 				if (this.backColor0 != Color.Transparent)
@@ -443,20 +442,20 @@ namespace CommonLib
 					{
 						backColor = this.backColor1;
 					}
-					using (Brush brush2 = new LinearGradientBrush(rect2, backColor, Color.FromArgb(84, 84, 84), 90f))
+					using (Brush brush2 = new LinearGradientBrush(frame, backColor, Color.FromArgb(84, 84, 84), 90f))
 					{
-						g.FillEllipse(brush2, rect2);
+						g.FillEllipse(brush2, frame);
 					}
 				}
 			}
-			this.rect2 = rect;
+			this.scaleRect = rect;
 			double num = (double)(this.StopAngle - this.StartAngle) / (double)(base.NumBars - 1);
 			double num2 = (double)this.StartAngle;
 			for (int i = 0; i < base.NumBars; i++)
 			{
-				DrawMeterBar(g, this.rect4, this.rect5, num2, 10f, this.barColor);
+				DrawMeterBar(g, this.tickOuterRect, this.tickInnerRect, num2, 10f, this.barColor);
 				// Minor ticks are drawn only in counterclockwise mode and never after the last
-				// major tick. They run from rect3 to rect4, 7 px wide against 10 for major ticks.
+				// major tick. They run from minorTickOuterRect to tickOuterRect, 7 px wide against 10 for major ticks.
 				if (this.barsCounterClockwise && i < base.NumBars - 1)
 				{
 					double num3 = num / (double)(base.NumSubBars + 1);
@@ -465,7 +464,7 @@ namespace CommonLib
 					// 4 sub-bars over 30 degrees the step is 6 and the angles are 0, 6, ..., 30.
 					for (int j = 0; j < base.NumSubBars + 2; j++)
 					{
-						DrawMeterBar(g, this.rect3, this.rect4, num4, 7f, this.barColor);
+						DrawMeterBar(g, this.minorTickOuterRect, this.tickOuterRect, num4, 7f, this.barColor);
 						num4 += num3;
 					}
 				}
@@ -493,8 +492,8 @@ namespace CommonLib
 
 		protected virtual void PaintText(Graphics g)
 		{
-			float x = this.rect2.Width / 2f + this.rect2.X;
-			float num = this.rect2.Height / 2f + this.rect2.Y;
+			float x = this.scaleRect.Width / 2f + this.scaleRect.X;
+			float num = this.scaleRect.Height / 2f + this.scaleRect.Y;
 			PointF point = new PointF(x, num);
 			string text = string.Format("{0:" + this.Formato + "}", this.RealValueToPrint);
 			if (this.TextUnit.Length > 0)
@@ -506,11 +505,11 @@ namespace CommonLib
 			using (Font font = new Font(this.Font.FontFamily, this.Font.Size + 10f, FontStyle.Regular))
 			{
 				Color color = this.TextColor;
-				SizeF sizeF = MeasureString(g, text, font, (int)this.rect2.Width);
-				// The value is centred horizontally in rect2 and starts one ninth of rect2's
+				SizeF sizeF = MeasureString(g, text, font, (int)this.scaleRect.Width);
+				// The value is centred horizontally in scaleRect and starts one ninth of scaleRect's
 				// height above its centre, in a font 10 points larger than Font. The description
 				// is placed directly below it.
-				PointF pointF = new PointF(point.X - sizeF.Width / 2f, point.Y - this.rect2.Height / 9f);
+				PointF pointF = new PointF(point.X - sizeF.Width / 2f, point.Y - this.scaleRect.Height / 9f);
 				g.DrawString(text, font, new SolidBrush(color), pointF);
 				num2 = sizeF.Height + pointF.Y;
 			}
@@ -521,7 +520,7 @@ namespace CommonLib
 			using (Font font2 = new Font(this.Font.FontFamily, this.Font.Size, FontStyle.Regular))
 			{
 				Color color2 = this.TextColor;
-				SizeF sizeF2 = MeasureString(g, this.TextDescription, font2, (int)this.rect2.Width);
+				SizeF sizeF2 = MeasureString(g, this.TextDescription, font2, (int)this.scaleRect.Width);
 				PointF point2 = new PointF(point.X - sizeF2.Width / 2f, num2);
 				g.DrawString(this.TextDescription, font2, new SolidBrush(color2), point2);
 			}
@@ -529,14 +528,14 @@ namespace CommonLib
 
 		protected virtual void PaintReflex(Graphics g)
 		{
-			if (this.rect1.IsEmpty)
+			if (this.frameRect.IsEmpty)
 			{
 				return;
 			}
-			using (Brush brush = new LinearGradientBrush(this.rect1, Color.Transparent, Color.FromArgb(34, Color.White), 90f))
+			using (Brush brush = new LinearGradientBrush(this.frameRect, Color.Transparent, Color.FromArgb(34, Color.White), 90f))
 			{
 				GraphicsPath graphicsPath = new GraphicsPath();
-				RectangleF r = this.rect1;
+				RectangleF r = this.frameRect;
 				r.Inflate((float)(-(float)this.borderWidth), (float)(-(float)this.borderWidth));
 				if (r.IsEmpty)
 				{
@@ -574,7 +573,7 @@ namespace CommonLib
 
 		private PointF GetItemPosition(double angle, SizeF size)
 		{
-			PointF pointF = MaxMetersV.RadPoint(this.rect2, angle);
+			PointF pointF = MaxMetersV.RadPoint(this.scaleRect, angle);
 			// Shifts each label toward the dial centre. At 0 degrees cos is 1, so the label ends
 			// at the point. At 180 it starts there. At 90 its top sits on the point, and at 270
 			// its bottom does.
@@ -602,33 +601,33 @@ namespace CommonLib
 			// same height.
 			int height = (int)((double)base.Width * 0.5454545454545454);
 			this.Height = height;
-			// Must be set before rect2 is derived from it. With the defaults it is 2 + 5 + 2 + 5 =
-			// 14, so rect2 sits 14 + 35.85 points of font size inside rect1 on each side.
+			// Must be set before scaleRect is derived from it. With the defaults it is 2 + 5 + 2 + 5 =
+			// 14, so scaleRect sits 14 + 35.85 points of font size inside frameRect on each side.
 			this.minBorderWidthForClearFrame = this.barOuterMargin + this.barInnerMargin + 2 + this.barHeight;
-			this.rect0 = base.ClientRectangle;
+			this.shadowRect = base.ClientRectangle;
 			// Growing by 3 on each side and then taking 6 off width and height keeps the size and
 			// only moves the origin by (-3,-3). A 450x245 client gives (-3,-3,450,245).
-			this.rect0.Inflate(3f, 3f);
-			this.rect0.Width -= 6f;
-			this.rect0.Height -= 6f;
-			// rect1 grows by 7 per side and then shifts by 3, so (-3,-3,450,245) becomes
+			this.shadowRect.Inflate(3f, 3f);
+			this.shadowRect.Width -= 6f;
+			this.shadowRect.Height -= 6f;
+			// frameRect grows by 7 per side and then shifts by 3, so (-3,-3,450,245) becomes
 			// (-7,-7,464,259) and reaches 7 px past every client edge.
-			this.rect1 = this.rect0;
-			this.rect1.Inflate(7f, 7f);
-			this.rect1.Offset(3f, 3f);
-			this.rect2 = this.rect1;
-			this.rect2.Inflate((float)(-(float)this.minBorderWidthForClearFrame - this.Font.Size), (float)(-(float)this.minBorderWidthForClearFrame - this.Font.Size));
-			this.rect3 = this.rect1;
-			this.rect3.Inflate((float)(-(float)this.borderWidth - this.barOuterMargin), (float)(-(float)this.borderWidth - this.barOuterMargin));
-			this.rect4 = this.rect2;
-			this.rect4.Inflate((float)(this.BarInnerMargin + this.barHeight), (float)(this.BarInnerMargin + this.barHeight));
-			this.rect5 = this.rect2;
-			this.rect5.Inflate((float)this.BarInnerMargin, (float)this.BarInnerMargin);
-			this.rect6 = this.rect2;
+			this.frameRect = this.shadowRect;
+			this.frameRect.Inflate(7f, 7f);
+			this.frameRect.Offset(3f, 3f);
+			this.scaleRect = this.frameRect;
+			this.scaleRect.Inflate((float)(-(float)this.minBorderWidthForClearFrame - this.Font.Size), (float)(-(float)this.minBorderWidthForClearFrame - this.Font.Size));
+			this.minorTickOuterRect = this.frameRect;
+			this.minorTickOuterRect.Inflate((float)(-(float)this.borderWidth - this.barOuterMargin), (float)(-(float)this.borderWidth - this.barOuterMargin));
+			this.tickOuterRect = this.scaleRect;
+			this.tickOuterRect.Inflate((float)(this.BarInnerMargin + this.barHeight), (float)(this.BarInnerMargin + this.barHeight));
+			this.tickInnerRect = this.scaleRect;
+			this.tickInnerRect.Inflate((float)this.BarInnerMargin, (float)this.BarInnerMargin);
+			this.rect6 = this.scaleRect;
 			int num = this.BarInnerMargin + 10;
 			this.rect6.Inflate((float)num, (float)num);
-			this.rect7 = this.rect2;
-			this.rect7.Inflate(-this.rect2.Width / 36f, -this.rect2.Width / 36f);
+			this.rect7 = this.scaleRect;
+			this.rect7.Inflate(-this.scaleRect.Width / 36f, -this.scaleRect.Width / 36f);
 		}
 
 		internal static class AngleMath
