@@ -47,7 +47,7 @@ Public Class HorizontalTabbedPanel
             Me.LabelNoButton.Visible = False
         End If
     End Sub
-    Private Sub MainPanel_Paint(sender As Object, e As PaintEventArgs) Handles ButtonRight.Paint, ButtonLeft.Paint
+    Private Sub ScrollButton_Paint(sender As Object, e As PaintEventArgs) Handles ButtonRight.Paint, ButtonLeft.Paint
         Dim points2 = New Point(CInt(Defaults.InternalBorderSize / 1), CInt(Defaults.InternalBorderSize / 1))
         Dim size2 = New Size(sender.Width - Defaults.InternalBorderSize, sender.Height - Defaults.InternalBorderSize)
         Dim rect2 = New Rectangle(points2, size2)

@@ -92,7 +92,7 @@ Public Class MaxTabbedPanelHoriz
             End If
         End If
     End Sub
-    Private Sub radio_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles ButtonLeft.Paint, ButtonRight.Paint
+    Private Sub ScrollButton_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles ButtonLeft.Paint, ButtonRight.Paint
         Dim ptStart As New Point(InternalBorderSize / 1, InternalBorderSize / 1)
         Dim sz As New Size(sender.Width - InternalBorderSize, sender.Height - InternalBorderSize)
         Dim rc As New Rectangle(ptStart, sz)

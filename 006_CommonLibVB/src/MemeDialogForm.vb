@@ -66,7 +66,7 @@ Public Class MemeDialogForm
         End Select
     End Sub
 
-    Private Sub _Timer1_Tick(sender As System.Object, e As EventArgs) Handles MemeTimer.Tick
+    Private Sub MemeTimer_Tick(sender As System.Object, e As EventArgs) Handles MemeTimer.Tick
         ' Counts ticks down from timer_duration, so with 5 the form closes on the sixth tick.
         Select Case Me.timer_duration
             Case 0

@@ -1683,11 +1683,11 @@ Public Class Form_GridMod
     ''' <summary>
     ''' Adding or removing rows reapplies the generate button visibility.
     ''' </summary>
-    Private Sub TableTags_RowsAdded(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowsAddedEventArgs) Handles dgv.RowsAdded
+    Private Sub dgv_RowsAdded(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowsAddedEventArgs) Handles dgv.RowsAdded
         select_autogen_option()
     End Sub
 
-    Private Sub TableTags_RowsRemoved(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowsRemovedEventArgs) Handles dgv.RowsRemoved
+    Private Sub dgv_RowsRemoved(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowsRemovedEventArgs) Handles dgv.RowsRemoved
         select_autogen_option()
     End Sub
 
