@@ -154,8 +154,7 @@ Public Class MaxTabbedPanelHoriz
         End If
     End Function
     Private Sub ButtonLeft_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonLeft.Click
-        Dim pl As Boolean = Me.IsSizeFixed()
-        If pl = True Then Me.BPanel.Left = 0 : Exit Sub
+        If Me.IsSizeFixed() Then Me.BPanel.Left = 0 : Exit Sub
         Dim p As Integer = Me.SubPanel.Width
         Dim Wpn As Integer = Me.BPanel.Width
         Dim xbtn As Integer = Me.ButtonWidth + ButtonsSpace
@@ -174,8 +173,7 @@ Public Class MaxTabbedPanelHoriz
     End Sub
 
     Private Sub ButtonRight_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonRight.Click
-        Dim pl As Boolean = Me.IsSizeFixed()
-        If pl = True Then Me.BPanel.Left = 0 : Exit Sub
+        If Me.IsSizeFixed() Then Me.BPanel.Left = 0 : Exit Sub
         Dim p As Integer = Me.SubPanel.Width
         Dim Wpn As Integer = Me.BPanel.Width
         Dim xbtn As Integer = Me.ButtonWidth + ButtonsSpace
@@ -233,9 +231,8 @@ Public Class MaxTabbedPanelHoriz
     ''' -250, a delta of -100 gives -350, which is clamped to -300.
     ''' </summary>
     Public Overrides Sub MovePanel(ByVal delta As Integer)
-        Dim pl As Boolean = Me.IsSizeFixed()
         ' When every button fits, the strip stays pinned at 0 and no scroll applies.
-        If pl = True Then Me.BPanel.Left = 0 : Exit Sub
+        If Me.IsSizeFixed() Then Me.BPanel.Left = 0 : Exit Sub
         Dim Left As Integer = Me.BPanel.Left
         Dim pn As Integer = Me.SubPanel.Width
         Dim Wpn As Integer = Me.BPanel.Width

@@ -221,9 +221,7 @@ Partial Public Class MaxTabbedPanelVert
     ''' </summary>
     Private Sub ButtonUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonUp.Click
 
-        Dim IsSizeFixd As Boolean = Me.IsSizeFixed()
-
-        If IsSizeFixd Then
+        If Me.IsSizeFixed() Then
             Me.bPanel.Top = 0
         Else
             'scroll
@@ -250,9 +248,7 @@ Partial Public Class MaxTabbedPanelVert
     ''' </summary>
     Private Sub ButtonDown_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonDown.Click
 
-        Dim IsSizeFixd As Boolean = Me.IsSizeFixed()
-
-        If IsSizeFixd Then
+        If Me.IsSizeFixed() Then
             Me.bPanel.Top = 0
         Else
             'scroll

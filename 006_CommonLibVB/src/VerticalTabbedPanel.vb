@@ -95,8 +95,7 @@ Public Class VerticalTabbedPanel
         End If
     End Function
     Private Sub ButtonUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonUp.Click
-        Dim b As Boolean = canMerge()
-        If b Then
+        If canMerge() Then
             Me.ButtonsPanel.Top = 0
             Exit Sub
         End If
@@ -115,8 +114,7 @@ Public Class VerticalTabbedPanel
         Me.ButtonsPanel.Top = _top
     End Sub
     Private Sub ButtonDown_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonDown.Click
-        Dim b As Boolean = canMerge()
-        If b Then
+        If canMerge() Then
             Me.ButtonsPanel.Top = 0
             Exit Sub
         End If
