@@ -155,15 +155,14 @@ Public Class ZedGraphFormLegend
     Private Sub cmbY_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
         Dim combo As ComboBox = DirectCast(sender, ComboBox)
         Dim selectedIndex As Integer = combo.SelectedIndex 'new selected index
-        Dim lastSelectedIndex As Integer = selectedIndex 'last selected index
         Const nonSelectedIndex As Integer = -1
-        If lastSelectedIndex <> nonSelectedIndex Then
+        If selectedIndex <> nonSelectedIndex Then
             Dim predecessor As String = combo.Name.Remove(0, propertyNamePrefixAxis.Length)
             Dim colorLabel As New Label
             ' The swatch takes the colour of the selected series. AxisChanged passes this row's
             ' legend text and the selected item's text.
             If Utils.FindControlByName1level(Me.PanelLabels, propertyNamePrefixColor + predecessor, colorLabel) Then
-                colorLabel.BackColor = m_legendColors.Item(lastSelectedIndex)
+                colorLabel.BackColor = m_legendColors.Item(selectedIndex)
                 RaiseEvent AxisChanged(predecessor, combo.SelectedItem.ToString)
             End If
 

@@ -606,8 +606,6 @@ Namespace AnalogClock
             Dim m = TryCast(value, Marker)
 
             If m IsNot Nothing Then
-                Dim current = DirectCast(value, Marker)
-
                 If destinationType Is GetType(InstanceDescriptor) Then
 
                     Dim result As InstanceDescriptor = Nothing
@@ -619,8 +617,8 @@ Namespace AnalogClock
                     ctor = GetType(Marker).GetConstructor(New Type() {GetType(String), GetType(Single), GetType(Color), GetType(MarkerStyle), GetType(Boolean), GetType(Single), GetType(Single), GetType(Single), GetType(Single), GetType(DrawingObject), GetType(SmoothMode)})
 
                     If ctor IsNot Nothing Then
-                        result = New InstanceDescriptor(ctor, New Object() {current.Name, current.Angle, current.Color, current.Style, current.Visible,
-            current.ClockRadius, current.Width, current.RelativeLength, current.RelativeRadius, current.DrawObject, current.SmoothMode})
+                        result = New InstanceDescriptor(ctor, New Object() {m.Name, m.Angle, m.Color, m.Style, m.Visible,
+            m.ClockRadius, m.Width, m.RelativeLength, m.RelativeRadius, m.DrawObject, m.SmoothMode})
                     End If
 
                     If result IsNot Nothing Then
@@ -630,9 +628,9 @@ Namespace AnalogClock
                     ctor = GetType(Marker).GetConstructor(New Type() {GetType(String), GetType(Single), GetType(Single), GetType(Single), GetType(Color), GetType(Single), GetType(Single), GetType(Boolean)})
 
                     If ctor IsNot Nothing Then
-                        result = New InstanceDescriptor(ctor, New Object() {current.Name, current.ClockRadius,
-                                                                            current.RelativeRadius, current.Angle, current.Color,
-                                                                            current.Width, current.RelativeLength, current.Visible})
+                        result = New InstanceDescriptor(ctor, New Object() {m.Name, m.ClockRadius,
+                                                                            m.RelativeRadius, m.Angle, m.Color,
+                                                                            m.Width, m.RelativeLength, m.Visible})
                     End If
 
                     If result IsNot Nothing Then
@@ -642,8 +640,8 @@ Namespace AnalogClock
                     ctor = GetType(Marker).GetConstructor(New Type() {GetType(String), GetType(Single), GetType(Single), GetType(Single), GetType(Color), GetType(Single), GetType(Single)})
 
                     If ctor IsNot Nothing Then
-                        result = New InstanceDescriptor(ctor, New Object() {current.Name, current.ClockRadius,
-                                                                            current.RelativeRadius, current.Angle, current.Color, current.Width, current.RelativeLength})
+                        result = New InstanceDescriptor(ctor, New Object() {m.Name, m.ClockRadius,
+                                                                            m.RelativeRadius, m.Angle, m.Color, m.Width, m.RelativeLength})
                     End If
 
                     If result IsNot Nothing Then
@@ -656,10 +654,9 @@ Namespace AnalogClock
             ' converter.
             If (destinationType Is GetType(String)) AndAlso (m IsNot Nothing) Then
 
-                Dim avs As Marker = DirectCast(value, Marker)
                 ' Example: an Angle of 30 displays as "Marker 30°". CStr formats the number with
                 ' the current culture.
-                Return "Marker " & CStr(avs.Angle) & "°"
+                Return "Marker " & CStr(m.Angle) & "°"
             End If
 
             Return MyBase.ConvertTo(context, culture, value, destinationType)

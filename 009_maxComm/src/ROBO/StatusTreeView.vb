@@ -46,9 +46,8 @@ Public Class StatusTreeView
     Private Sub TreeListViewOnFormatRow(ByVal sender As Object, ByVal e As FormatRowEventArgs)
         Dim n As StatusTreeNode = e.Model
         Dim p As StatusTreeNode = GetParent(n)
-        Dim s As StatusTreeNode = p
-        If s IsNot Nothing Then
-            If s.Label = ErrorCodes.ErrorCodesTitle Then
+        If p IsNot Nothing Then
+            If p.Label = ErrorCodes.ErrorCodesTitle Then
                 If n.Value <> ErrorCode.ErrorCodeStringNoError Then
                     'Errore presente
                     e.Item.SubItems(0).ForeColor = Color.Red
