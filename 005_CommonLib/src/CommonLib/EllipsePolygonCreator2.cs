@@ -10,17 +10,17 @@ namespace CommonLib
         {
             double cx = p_center.X - w/2;
             double cy = p_center.Y - h/2;
-            return CreatePolygon_Both_NormAndMinGransularity(new RectangleF((float)cx, (float)cy, (float)w, (float)h), 29, 30);
+            return CreatePolygon_Both_NormAndMinGranularity(new RectangleF((float)cx, (float)cy, w, h), 29, 30);
         }
 
         public static List<PointF> CreateEllipsePoints(float x, float y, float w, float h)
         {
-            return CreatePolygon_Both_NormAndMinGransularity(new RectangleF(x, y, w, h), 29, 30);
+            return CreatePolygon_Both_NormAndMinGranularity(new RectangleF(x, y, w, h), 29, 30);
         }
 
         public static List<PointF> CreateEllipsePoints(RectangleF r)
         {
-            return CreatePolygon_Both_NormAndMinGransularity(r, 29, 30);
+            return CreatePolygon_Both_NormAndMinGranularity(r, 29, 30);
         }
 
         public static List<PointF> CreateEllipsePoints(RectangleF r, int granularity)
@@ -30,10 +30,10 @@ namespace CommonLib
 
         public static List<PointF> CreateEllipsePoints(RectangleF r, int norm_granularity, int min_granularity)
         {
-            return CreatePolygon_Both_NormAndMinGransularity(r, norm_granularity, min_granularity);
+            return CreatePolygon_Both_NormAndMinGranularity(r, norm_granularity, min_granularity);
         }
 
-        private static List<PointF> CreatePolygon_Both_NormAndMinGransularity(RectangleF r, int norm_granularity, int min_granularity)
+        private static List<PointF> CreatePolygon_Both_NormAndMinGranularity(RectangleF r, int norm_granularity, int min_granularity)
         {
             List<PointF> pointList = new List<PointF>();
 
@@ -53,8 +53,8 @@ namespace CommonLib
                 double mathx = Math.PI / 2 - Math.Atan((Math.Tan(mathExpr) * x2) / y2);
 
                 double xx = x1 + x2 * Math.Cos(mathx);
-                double zz = y1 + y2 * Math.Sin(mathx);
-                pointList.Add(new PointF((float)xx, (float)zz));
+                double yy = y1 + y2 * Math.Sin(mathx);
+                pointList.Add(new PointF((float)xx, (float)yy));
 
             }
             pointList.Add(new PointF((float)(x1 + x2 * Math.Cos(0)),
@@ -64,16 +64,16 @@ namespace CommonLib
                 double mathExpr = Math.PI / 2 * mathinteg / granularity;
                 double mathx = Math.PI / 2 - Math.Atan((Math.Tan(mathExpr) * x2) / y2);
                 double xx = x1 + x2 * Math.Cos(mathx);
-                double zz = y1 - y2 * Math.Sin(mathx);
-                pointList.Add(new PointF((float)xx, (float)zz));
+                double yy = y1 - y2 * Math.Sin(mathx);
+                pointList.Add(new PointF((float)xx, (float)yy));
             }
             for (int mathinteg = 0; mathinteg < granularity; mathinteg++)
             {
                 double mathExpr = Math.PI / 2 * mathinteg / granularity;
                 double mathx = Math.PI / 2 - Math.Atan((Math.Tan(mathExpr) * x2) / y2);
                 double xx = x1 - x2 * Math.Cos(mathx);
-                double zz = y1 - y2 * Math.Sin(mathx);
-                pointList.Add(new PointF((float)xx, (float)zz));
+                double yy = y1 - y2 * Math.Sin(mathx);
+                pointList.Add(new PointF((float)xx, (float)yy));
             }
 
             pointList.Add(new PointF((float)(x1 - x2 * Math.Cos(0)),
@@ -83,8 +83,8 @@ namespace CommonLib
                 double mathExpr = Math.PI / 2 * mathinteg / granularity;
                 double mathx = Math.PI / 2 - Math.Atan((Math.Tan(mathExpr) * x2) / y2);
                 double xx = x1 - x2 * Math.Cos(mathx);
-                double zz = y1 + y2 * Math.Sin(mathx);
-                pointList.Add(new PointF((float)xx, (float)zz));
+                double yy = y1 + y2 * Math.Sin(mathx);
+                pointList.Add(new PointF((float)xx, (float)yy));
             }
             return pointList;
         }
@@ -103,8 +103,8 @@ namespace CommonLib
                 double mathExpr = Math.PI / 2 * mathinteg / granularity;
                 double mathx = Math.PI / 2 - Math.Atan((Math.Tan(mathExpr) * x2) / y2);
                 double xx = x1 + x2 * Math.Cos(mathx);
-                double zz = y1 + y2 * Math.Sin(mathx);
-                pointList.Add(new PointF((float)xx, (float)zz));
+                double yy = y1 + y2 * Math.Sin(mathx);
+                pointList.Add(new PointF((float)xx, (float)yy));
             }
             pointList.Add(new PointF((float)(x1 + x2 * Math.Cos(0)),
                                     (float)(y1 + y2 * Math.Sin(0))));
@@ -113,16 +113,16 @@ namespace CommonLib
                 double mathExpr = Math.PI / 2 * mathinteg / granularity;
                 double mathx = Math.PI / 2 - Math.Atan((Math.Tan(mathExpr) * x2) / y2);
                 double xx = x1 + x2 * Math.Cos(mathx);
-                double zz = y1 - y2 * Math.Sin(mathx);
-                pointList.Add(new PointF((float)xx, (float)zz));
+                double yy = y1 - y2 * Math.Sin(mathx);
+                pointList.Add(new PointF((float)xx, (float)yy));
             }
             for (int mathinteg = 0; mathinteg < granularity; mathinteg++)
             {
                 double mathExpr = Math.PI / 2 * mathinteg / granularity;
                 double mathx = Math.PI / 2 - Math.Atan((Math.Tan(mathExpr) * x2) / y2);
                 double xx = x1 - x2 * Math.Cos(mathx);
-                double zz = y1 - y2 * Math.Sin(mathx);
-                pointList.Add(new PointF((float)xx, (float)zz));
+                double yy = y1 - y2 * Math.Sin(mathx);
+                pointList.Add(new PointF((float)xx, (float)yy));
             }
             pointList.Add(new PointF((float)(x1 - x2 * Math.Cos(0)),
                                     (float)(y1 - y2 * Math.Sin(0))));
@@ -131,8 +131,8 @@ namespace CommonLib
                 double mathExpr = Math.PI / 2 * mathinteg / granularity;
                 double mathx = Math.PI / 2 - Math.Atan((Math.Tan(mathExpr) * x2) / y2);
                 double xx = x1 - x2 * Math.Cos(mathx);
-                double zz = y1 + y2 * Math.Sin(mathx);
-                pointList.Add(new PointF((float)xx, (float)zz));
+                double yy = y1 + y2 * Math.Sin(mathx);
+                pointList.Add(new PointF((float)xx, (float)yy));
             }
             return pointList;
         }
@@ -150,29 +150,29 @@ namespace CommonLib
         {
             double mathExpr = Math.PI / 2 * mathinteg / granularity;
             double xx = x1 + x2 * Math.Cos(mathExpr);
-            double zz = y1 + y2 * Math.Sin(mathExpr);
-            pointList.Add(new PointF((float)xx, (float)zz));
+            double yy = y1 + y2 * Math.Sin(mathExpr);
+            pointList.Add(new PointF((float)xx, (float)yy));
         }
         for (int mathinteg = (granularity - 1); mathinteg >= 0; mathinteg--)
         {
             double mathExpr = Math.PI / 2 * mathinteg / granularity;
             double xx = x1 - x2 * Math.Cos(mathExpr);
-            double zz = y1 + y2 * Math.Sin(mathExpr);
-            pointList.Add(new PointF((float)xx, (float)zz));
+            double yy = y1 + y2 * Math.Sin(mathExpr);
+            pointList.Add(new PointF((float)xx, (float)yy));
         }
         for (int mathinteg = 1; mathinteg <= granularity; mathinteg++)
         {
             double mathExpr = Math.PI / 2 * mathinteg / granularity;
             double xx = x1 - x2 * Math.Cos(mathExpr);
-            double zz = y1 - y2 * Math.Sin(mathExpr);
-            pointList.Add(new PointF((float)xx, (float)zz));
+            double yy = y1 - y2 * Math.Sin(mathExpr);
+            pointList.Add(new PointF((float)xx, (float)yy));
         }
         for (int mathinteg = (granularity - 1); mathinteg >= 0; mathinteg--)
         {
             double mathExpr = Math.PI / 2 * mathinteg / granularity;
             double xx = x1 + x2 * Math.Cos(mathExpr);
-            double zz = y1 - y2 * Math.Sin(mathExpr);
-            pointList.Add(new PointF((float)xx, (float)zz));
+            double yy = y1 - y2 * Math.Sin(mathExpr);
+            pointList.Add(new PointF((float)xx, (float)yy));
         }
         return pointList;
     }
