@@ -266,9 +266,7 @@ namespace CommonLib
 
             // With AutoDimensioni false nothing here is drawn, so LabelText does not appear and
             // the size is left alone.
-            bool dimint = this.AutoDimensioni;
-
-            if (dimint)
+            if (this.AutoDimensioni)
             {
                 // Both texts are measured at a 255 px layout width, so longer text wraps.
                 SizeF OldSize = this.MeasureTxt(gfx, this.ultimoTesto, this.Font, 255);
@@ -548,8 +546,7 @@ namespace CommonLib
                 // The old text is saved before DrawLabel so the shift uses the old versus new
                 // size. DrawLabel then sets ultimoTesto to the new text, so the Refresh paint that
                 // follows sees equal texts and does not shift again.
-                string tavl = this.LabelTxt;
-                this.ultimoTesto = tavl;
+                this.ultimoTesto = this.LabelTxt;
                 this.LabelTxt = value;
                 using (Graphics g = this.CreateGraphics())
                     this.DrawLabel(g);
