@@ -336,13 +336,11 @@ Public Class PanelMap
         Inherits List(Of PanelItem)
 
 #Region " Public Properties "
-        Public ReadOnly Property TotalNum As Integer
+        Public ReadOnly Property TotalNum As Double
             Get
-                Dim t As Integer = 0
+                Dim t As Double = 0
                 For i As Integer = 0 To Count - 1
-                    ' Each partial sum is rounded by CInt, so 1.4 plus 1.4 gives 1 and then 2, not
-                    ' 2.8.
-                    t = CInt(t + Me(i).Num)
+                    t += Me(i).Num
                 Next
                 Return t
             End Get
@@ -352,10 +350,7 @@ Public Class PanelMap
 #Region " Public Functions "
         ''' <summary>Update del campo percentuale</summary>
         Public Sub UpdatePerc()
-            Dim t As Double = 0
-            For i As Integer = 0 To Count - 1
-                t += Me(i).Num
-            Next
+            Dim t As Double = TotalNum
             'Assegno le percentuali
             For i As Integer = 0 To Count - 1
                 ' Perc is the item's share of the total, e.g. 60 out of 100 gives 0.6.

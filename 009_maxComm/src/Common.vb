@@ -66,10 +66,7 @@ Public Module Common
                 objStream = objhTTPResponse.GetResponseStream()
                 Using objStream
                     sOutBuff = New StreamReader(objStream, System.Text.Encoding.UTF8).ReadToEnd().Trim()
-
-                    objStream.Close()
                 End Using
-                objhTTPResponse.Close()
             End Using
 
             stx_to_eval = "<!-- start PHP Output -->"

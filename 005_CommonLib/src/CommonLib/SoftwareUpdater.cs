@@ -417,10 +417,7 @@ namespace CommonLib
                 using (Stream stream = resp.GetResponseStream())
                 {
                     StreamReader sr = new StreamReader(stream);
-                    string page_content = sr.ReadToEnd().Trim();
-                    stream.Close();
-                    resp.Close();
-                    return page_content;
+                    return sr.ReadToEnd().Trim();
                 }
             }
             catch (Exception)
@@ -457,8 +454,6 @@ namespace CommonLib
                 {
                     StreamReader sr = new StreamReader(stream, enc);
                     page_content = sr.ReadToEnd().Trim();
-                    stream.Close();
-                    resp.Close();
                 }
                 string start_text = "<BODY>"; string end_text = "</BODY>";
                 if (!page_content.StartsWith(start_text)) return "";
