@@ -234,4 +234,24 @@ public class M48LibWorkerTests
             socat.Kill();
         }
     }
+
+    /// <summary>The workers' trace window, fed on its own thread while that thread pumps no message and its timer refreshes it.</summary>
+    [Fact]
+    public void TraceWindowTakesMessagesOnItsOwnThreadWhileItsTimerRefreshes()
+    {
+        bool fed = false;
+        Thread ui = new Thread(() =>
+        {
+            var trace = new M48Lib.Forms.TraceForm.SimpleTraceForm();
+            trace.Show();
+            for (DateTime end = DateTime.Now.AddSeconds(1.5); DateTime.Now < end; Thread.Sleep(5))
+                trace.AddMessage("TX", new byte[] { 1, 2 });
+            fed = true;
+            trace.Close();
+            Application.DoEvents();
+        }) { IsBackground = true };
+        ui.SetApartmentState(ApartmentState.STA);
+        ui.Start();
+        Assert.True(ui.Join(10000) && fed);
+    }
 }

@@ -185,14 +185,15 @@ namespace M48Lib.Forms.TraceForm
             }
             // BuildList(false) re-reads the bound queue without keeping the current scroll
             // position.
-            this.olv.BuildList(false);
+            lock (DataList)
+                this.olv.BuildList(false);
         }
 
         private void StaleAsyncRefresh_TimedEvent(object source, System.Timers.ElapsedEventArgs e)
         {
-            //Refresh the window in the UI thread
-            lock (DataList)
-                GridTraceForm_Refresh();
+            //Refresh the window in the UI thread, which takes the queue lock there: holding it
+            //here while Invoke waits for the UI thread would block an AddMessage made on it.
+            GridTraceForm_Refresh();
 
             if (this.StaleCount > 0)
             {

@@ -163,8 +163,8 @@ namespace M48Lib.Forms.TraceForm
         //This adds to the queue of pending items to display.
         private void EnqueueAdder(TraceMessage di)
         {
-            // The timer thread drains DataList under this same lock, so producers and the refresh
-            // never touch the queue at once.
+            // The refresh drains DataList on the UI thread under this same lock, so producers and
+            // the refresh never touch the queue at once.
             lock (DataList)
             {
                 // Drops the oldest entries before adding, so the queue holds at most maxLines + 1
@@ -200,23 +200,24 @@ namespace M48Lib.Forms.TraceForm
             }
             this.SuspendLayout();
 
-            while (DataList.Count > 0)
-            {
-                TraceMessage Line = DataList.Dequeue();
-                // Newest rows go on top, so the bottom row is removed first to keep at most
-                // maxLines rows.
-                if (listView1.Items.Count >= maxLines)
-                    listView1.Items.RemoveAt(listView1.Items.Count - 1);
-                listView1.Items.Insert(0, Line.ToListViewItem());
-            }
+            lock (DataList)
+                while (DataList.Count > 0)
+                {
+                    TraceMessage Line = DataList.Dequeue();
+                    // Newest rows go on top, so the bottom row is removed first to keep at most
+                    // maxLines rows.
+                    if (listView1.Items.Count >= maxLines)
+                        listView1.Items.RemoveAt(listView1.Items.Count - 1);
+                    listView1.Items.Insert(0, Line.ToListViewItem());
+                }
             this.ResumeLayout();
         }
 
         private void StaleAsyncRefresh_TimedEvent(object source, System.Timers.ElapsedEventArgs e)
         {
-            //Refresh the window in the UI thread
-            lock (DataList)
-                SimpleTraceForm_Refresh();
+            //Refresh the window in the UI thread, which takes the queue lock there: holding it
+            //here while Invoke waits for the UI thread would block an AddMessage made on it.
+            SimpleTraceForm_Refresh();
 
             // Counts down the ticks granted by EnqueueAdder; the timer stops only after a tick
             // with the count already at zero.
