@@ -115,6 +115,11 @@ public class CalibrationTests : IDisposable
         Assert.Equal("20.0", Value());
         var shown = Answering(() => Assert.Null(Helper.Open(Path.Combine(Dir, "a.txt"), Pwd)));
         Assert.Equal(new[] { "Selected calibration file is not supported." }, shown);
+        // An archive whose entry is no calibration is refused as well, not read as an empty one.
+        string other = Path.Combine(Dir, "other.mbc2");
+        CustomLib.ZipHelper.ZipBinary(other, Pwd, System.Text.Encoding.ASCII.GetBytes("no calibration"), "a");
+        shown = Answering(() => Assert.Null(Helper.Open(other, Pwd)));
+        Assert.Single(shown);
     }
 
     [Fact]

@@ -148,8 +148,8 @@ namespace MyApp.Calibration2
             {
                 AppContext.ShowError(ex.Message);
             }
-            // Unlike the file overload, a failed read here gives an empty Document and not null.
-            return new Document();
+            // As in the file overload, a failed read gives null, which the callers check.
+            return null;
         }
 
         public static bool Save(string nome_file, Document o)

@@ -77,7 +77,7 @@ namespace MyApp.Calibration2
             else if (file_name.ToLower().EndsWith(".mbc2"))
             {
                 // New format: the zip is decrypted with pwd and the bytes are deserialized.
-                // Document.Open(Stream) returns an empty Document instead of null when it fails.
+                // Document.Open(Stream) returns null when it fails.
                 doc = Document.Open(CustomLib.ZipHelper.UnzipBinary(file_name, pwd));
             }
             else
