@@ -289,6 +289,22 @@ public class FormsTests : IDisposable
     }
 
     [Fact]
+    public void CustomPanelItemOptionsAreStoredInConfigUnits()
+    {
+        // On a 960-pixel page a config font is half the size of the dialog's pixel font.
+        var f = (MyApp.BaseForm.CustomPanelForm)forms.CreateBaseForm(CompHelper.CompItems.Find(".FormConfigCustomPanel"), 960);
+        f.AddNode(Node("EngineTemp"), f.PointToScreen(new Point(10, 40)));
+        var items = M48LibTests.Field<CustomPanelControl>(f, "_panel").CurrentOptions.PanelItems;
+        M48LibTests.Field<MyApp.Utils.ResizeControl>(f, "_resizer").SelectedItems.Add("EngineTemp");
+        var edited = new MyApp.FormConfig.FormConfigCustomPanel.CustomPanelOptions.PanelItem();
+        Reflection.CopyProperties(items[0], edited, null);
+        edited.TextFont = new Font(edited.TextFont.FontFamily, 20f);
+        typeof(MyApp.BaseForm.CustomPanelForm).GetMethod("Frm_OptionsChanged", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+            .Invoke(f, new object[] { 0, new MyApp.Forms.WindowOptionsForm.OptionsChangedEventArgs(edited) });
+        Assert.Equal(10f, M48LibTests.Field<CustomPanelControl>(f, "_panel").CurrentOptions.PanelItems[0].TextFont.Size);
+    }
+
+    [Fact]
     public void ConfigsSavedAsXmlRebuildTheSameForms()
     {
         var configs = new FormConfigCollection();

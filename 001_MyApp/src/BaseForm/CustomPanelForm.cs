@@ -751,13 +751,17 @@ namespace MyApp.BaseForm
                 IntPtr hWnd;
                 try
                 {
-                    // Mouse-move LParam carries X in the low 16 bits and Y in the higher bits. For
-                    // example, 0x00320064 gives (100, 50).
-                    hWnd = WindowFromPoint(new Point((int)m.LParam & 0xFFFF, (int)m.LParam >> 16));
+                    // Mouse-move LParam carries X in the low 16 bits and Y in the higher bits, in the
+                    // client coordinates of m.HWnd. For example, 0x00320064 gives (100, 50).
+                    Point point = new Point((int)m.LParam & 0xFFFF, (int)m.LParam >> 16);
+                    MapWindowPoints(m.HWnd, IntPtr.Zero, ref point, 1);
+                    hWnd = WindowFromPoint(point);
 
                     if (hWnd != IntPtr.Zero && hWnd != m.HWnd && Control.FromHandle(hWnd) != null)
                     {
-                        SendMessage(hWnd, m.Msg, m.WParam, m.LParam);
+                        // The point goes on in the client coordinates of the window that gets it.
+                        MapWindowPoints(IntPtr.Zero, hWnd, ref point, 1);
+                        SendMessage(hWnd, m.Msg, m.WParam, (IntPtr)((point.Y << 16) | (point.X & 0xFFFF)));
                         return true;
                     }
                 }
@@ -1168,12 +1172,13 @@ namespace MyApp.BaseForm
 
             var skip = new string[6] { "Node", "TextLocationX", "TextLocationY", "DataLocationX", "DataLocationY", "Tag" };
 
-            // Style changes also go to every selected item, except for identity and position.
+            // Style changes, in config units as converted above, also go to every selected item,
+            // except for identity and position.
             foreach (var panelItem in this._panel.CurrentOptions.PanelItems)
             {
                 if (this._resizer.SelectedItems.Contains(panelItem.Node.Label))
                 {
-                    Reflection.CopyProperties(e.ObjectChanged, panelItem, skip);
+                    Reflection.CopyProperties(item, panelItem, skip);
                 }
             }
             this.ApplyConfig();
@@ -1197,6 +1202,9 @@ namespace MyApp.BaseForm
 
         [DllImport("user32.dll")]
         private static extern IntPtr SendMessage(IntPtr hWnd, int Msg, IntPtr wParam, IntPtr lParam);
+
+        [DllImport("user32.dll")]
+        private static extern int MapWindowPoints(IntPtr hWndFrom, IntPtr hWndTo, ref Point lpPoints, uint cPoints);
 
         private void customPanelItemRequestFrom_Clicked(object sender, EventArgs e)
         {
