@@ -46,6 +46,21 @@ public class ParseTests
     }
 
     [Fact]
+    public void AxisPointIsWrittenTheSameUnderACommaCulture()
+    {
+        var a = new ASAP2(File.ReadAllText("test.a2l").Replace("  /end MODULE", "    /begin RECORD_LAYOUT RL_AXIS\n      AXIS_PTS_X 1 UWORD INDEX_INCR DIRECT\n    /end RECORD_LAYOUT\n" +
+            "    /begin AXIS_PTS TempAxis \"\" 0x2020 NO_INPUT_QUANTITY RL_AXIS 0 CM_TEMP 4 -40 150\n    /end AXIS_PTS\n  /end MODULE"), "Engine", true);
+        var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+        System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("it-IT");
+        try
+        {
+            // (12.5 + 40) / 0.5 = 105
+            Assert.Equal(new byte[] { 105, 0 }, a.AxisPointsObjects["TempAxis"].PHYS_to_Bytes("12.5"));
+        }
+        finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
+    }
+
+    [Fact]
     public void UnclosedSectionThrows()
     {
         var e = Assert.ThrowsAny<System.Exception>(() => new ASAP2("/begin PROJECT P \"\" /begin MODULE M \"\"", "M", true));

@@ -320,9 +320,7 @@ namespace ASAP2Lib.Sections
         /// <returns>byte array</returns>
         public byte[] PHYS_to_Bytes(string v_phys)
         {
-            // The input passes through single precision and back to text before conversion, so
-            // digits beyond float precision are lost.
-            Int64 i = PHYS_to_INT_Value(Common.StringToSingle(v_phys).ToString());
+            Int64 i = PHYS_to_INT_Value(v_phys);
             return INT_Value_to_Bytes(i);
         }
 
