@@ -383,6 +383,12 @@ internal class WorkspaceSync
         //WorkSpace정보를 보낸다
         PartCollection<MyApp.Workspace> sendPartCollectionOfWorkspace =
                 new PartCollection<MyApp.Workspace>(ws);
+        //캘리브레이션파일을 받을 준비
+        // This is ready before the first ack, as the remote may send its first calibration part
+        // right after it acknowledges the last workspace part.
+        TotalCnt = -1;
+        AckMsg = @"응답파일";
+        RecCalPartCollection = new PartCollection<MyApp.Calibration2.Document>();
         int progress = 0;
         foreach (Part part in sendPartCollectionOfWorkspace)
         {
@@ -433,12 +439,6 @@ internal class WorkspaceSync
             StatusChanged(this, new StatusEventArgs(Strings.PC_Sensor_Standby));
         }
         ConState = new StatusTextBuilder();
-        //캘리브레이션파일을 받을 준비
-        TotalCnt = -1;
-        AckMsg = @"응답파일";
-
-
-        RecCalPartCollection = new PartCollection<MyApp.Calibration2.Document>();
         // One counter covers both wait loops, so the first part and all remaining parts share a
         // single budget of about 12 s.
         int sendIntervalCount = 500;
