@@ -194,6 +194,7 @@ Public Class TabbedPanel
                 ' of the image.
                 Dim ms As New System.IO.MemoryStream()
                 ms.Write(bs, 0, bs.Length)
+                ms.Position = 0
                 Dim i As System.Drawing.Image = System.Drawing.Image.FromStream(ms)
 
                 Return i

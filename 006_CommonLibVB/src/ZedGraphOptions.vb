@@ -17,7 +17,7 @@ Imports System.IO
     End Sub
     Public Shared Function Load(p_nome_file As String) As ZedGraphOptions
         Dim stream As Stream = File.Open(p_nome_file, FileMode.Open)
-        Dim bformatter As New BinaryFormatter
+        Dim bformatter As New BinaryFormatter With {.Binder = New OptionsBinder()}
 
         Dim g As Object
         Try
@@ -38,4 +38,15 @@ Imports System.IO
             File.WriteAllBytes(p_nome_file, stream.ToArray())
         End Using
     End Sub
+    ''' <summary>
+    ''' Load builds only the types that Save writes; any other type named in the file is refused.
+    ''' </summary>
+    Private Class OptionsBinder
+        Inherits System.Runtime.Serialization.SerializationBinder
+        Public Overrides Function BindToType(assemblyName As String, typeName As String) As Type
+            Dim t As Type = Type.GetType(typeName & ", " & assemblyName)
+            If {GetType(ZedGraphOptions), GetType(ZedGraphVarCollection), GetType(ZedGraphVar), GetType(List(Of ZedGraphVar)), GetType(Color)}.Contains(t) Then Return t
+            Throw New System.Runtime.Serialization.SerializationException(typeName)
+        End Function
+    End Class
 End Class
