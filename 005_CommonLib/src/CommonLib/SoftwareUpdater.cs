@@ -603,17 +603,33 @@ namespace CommonLib
 
         void client_exe_DownloadDataCompleted(object sender, DownloadDataCompletedEventArgs e)
         {
-            CurrentSetupData.ExeFile = e.Result;
+            // The two downloads end in either order, and the setup is verified once both have
+            // ended. A failed download is kept as no bytes, which Verify refuses.
+            lock (CurrentSetupData)
+            {
+                CurrentSetupData.ExeFile = e.Error == null ? e.Result : new byte[0];
+                if (CurrentSetupData.TxtFile == null) return;
+            }
+            SetupDataDownloaded();
+        }
+
+        void client_txt_DownloadDataCompleted(object sender, DownloadDataCompletedEventArgs e)
+        {
+            lock (CurrentSetupData)
+            {
+                CurrentSetupData.TxtFile = e.Error == null ? e.Result : new byte[0];
+                if (CurrentSetupData.ExeFile == null) return;
+            }
+            SetupDataDownloaded();
+        }
+
+        void SetupDataDownloaded()
+        {
             if (DownloadComplete != null) 
             {
                 if (CurrentSetupData.Verify()) DownloadComplete(this, new SoftwareUpdater.DownloadCompleteEventArgs(CurrentSetupData)); 
                 else DownloadComplete(this, new SoftwareUpdater.DownloadCompleteEventArgs(null));
             }
-        }
-
-        void client_txt_DownloadDataCompleted(object sender, DownloadDataCompletedEventArgs e)
-        {
-            CurrentSetupData.TxtFile = e.Result;
         }
 
         #endregion

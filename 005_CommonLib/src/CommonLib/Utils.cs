@@ -350,9 +350,7 @@ namespace CommonLib {
                                 if (client) {
                                     return false;
                                 } else {
-                                    // The key name here is "Full" followed by the NDP subkey name,
-                                    // for example "Fullv4.0".
-                                    return Registry.GetValue("HKEY_LOCAL_MACHINE\\SOFTWARE\\Microsoft\\NET Framework Setup\\NDP\\v4\\Full" + p, "Version", null) != null;
+                                    return Registry.GetValue("HKEY_LOCAL_MACHINE\\SOFTWARE\\Microsoft\\NET Framework Setup\\NDP\\v4\\Full", "Version", null) != null;
                                 }
                             } else {
                                 return false;
