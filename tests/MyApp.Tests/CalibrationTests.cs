@@ -120,6 +120,9 @@ public class CalibrationTests : IDisposable
         CustomLib.ZipHelper.ZipBinary(other, Pwd, System.Text.Encoding.ASCII.GetBytes("no calibration"), "a");
         shown = Answering(() => Assert.Null(Helper.Open(other, Pwd)));
         Assert.Single(shown);
+        CustomLib.ZipHelper.ZipBinary(other, Pwd + "x", File.ReadAllBytes(Save("one.xml")), "a");
+        shown = Answering(() => Assert.Null(Helper.Open(other, Pwd)));
+        Assert.Single(shown);
     }
 
     [Fact]

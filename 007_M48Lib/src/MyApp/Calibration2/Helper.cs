@@ -77,8 +77,17 @@ namespace MyApp.Calibration2
             else if (file_name.ToLower().EndsWith(".mbc2"))
             {
                 // New format: the zip is decrypted with pwd and the bytes are deserialized.
-                // Document.Open(Stream) returns null when it fails.
-                doc = Document.Open(CustomLib.ZipHelper.UnzipBinary(file_name, pwd));
+                // Document.Open(Stream) returns null when it fails. A wrong password or a damaged
+                // archive throws before that, while the entry is read.
+                try
+                {
+                    doc = Document.Open(CustomLib.ZipHelper.UnzipBinary(file_name, pwd));
+                }
+                catch (Exception ex)
+                {
+                    AppContext.ShowError(ex.Message);
+                    doc = null;
+                }
             }
             else
             {
