@@ -277,15 +277,24 @@ public class FormsTests : IDisposable
         Point p = f.PointToScreen(new Point(10, 40));
         f.AddNode(Node("EngineTemp"), p);
         f.AddNode(Node("RpmLimit"), new Point(p.X, p.Y + 40));
+        f.AddNode(Node("DriveMode"), new Point(p.X, p.Y + 80));
         ReadMeasurement("10");
         Assert.Equal("10.0", Find<MyApp.BaseForm.Controls.CustomPanelDataLabel>(f).Text.Trim());
         var editor = Find<MyApp.BaseForm.Controls.CustomPanelDataNumericUpDown>(f);
         // 6000 with no decimals: under Mono the editor's own text does not change before the read.
         ReadAdjustable("RpmLimit", new byte[] { 0x70, 0x17 });
         Assert.Equal(6000m, editor.Value);
+        // A value-list value read from the ECU is shown, not queued to be written back.
+        ReadAdjustable("DriveMode", new byte[] { 2 });
+        Assert.Equal("SPORT", Find<MyApp.BaseForm.Controls.CustomPanelDataComboBox>(f).Text);
+        Assert.DoesNotContain(forms.PullAdjustablesToWrite(), a => a.Name == "DriveMode" && a.PhysValue == "SPORT");
 
         editor.Value = 35;
         Assert.Equal(new byte[] { 35, 0 }, A2.Get_AdjustableObject("RpmLimit").PHYS_to_Bytes(forms.PullAdjustablesToWrite().Single().PhysValue));
+        // A rule's load value reaches the number editor.
+        f.AdjustDep(new MyApp.Actions.DepItem { Name = "RpmLimit", LoadValue = "40", Visible = true, Enabled = true });
+        Assert.Equal(40m, editor.Value);
+        Assert.Equal("40", forms.PullAdjustablesToWrite().Single().PhysValue);
     }
 
     [Fact]

@@ -23,7 +23,7 @@ namespace MyApp.BaseForm
 {
     /// <summary>
     /// Panel window that hosts a user-built set of parameter editors and live readouts. It also
-    /// filters application messages so mouse moves reach the child control under the cursor.
+    /// filters application messages so the mouse wheel reaches the child control under the cursor.
     /// </summary>
     public class CustomPanelForm : BaseForm, System.Windows.Forms.IMessageFilter
     {
@@ -743,25 +743,21 @@ namespace MyApp.BaseForm
 
         public bool PreFilterMessage(ref Message m)
         {
-            // Mouse-move messages are sent on to the window under the point, when that window
+            // Mouse-wheel messages are sent on to the window under the point, when that window
             // belongs to this application and is not the target already. Returning true drops the
             // original message.
-            if (m.Msg == 0x0200 && _user32_available) //WM_MOUSEMOVE
+            if (m.Msg == 0x020A && _user32_available) //WM_MOUSEWHEEL
             {
                 IntPtr hWnd;
                 try
                 {
-                    // Mouse-move LParam carries X in the low 16 bits and Y in the higher bits, in the
-                    // client coordinates of m.HWnd. For example, 0x00320064 gives (100, 50).
-                    Point point = new Point((int)m.LParam & 0xFFFF, (int)m.LParam >> 16);
-                    MapWindowPoints(m.HWnd, IntPtr.Zero, ref point, 1);
-                    hWnd = WindowFromPoint(point);
+                    // Mouse-wheel LParam carries the screen X in the low 16 bits and Y in the higher
+                    // bits. For example, 0x00320064 gives (100, 50).
+                    hWnd = WindowFromPoint(new Point((int)m.LParam & 0xFFFF, (int)m.LParam >> 16));
 
                     if (hWnd != IntPtr.Zero && hWnd != m.HWnd && Control.FromHandle(hWnd) != null)
                     {
-                        // The point goes on in the client coordinates of the window that gets it.
-                        MapWindowPoints(IntPtr.Zero, hWnd, ref point, 1);
-                        SendMessage(hWnd, m.Msg, m.WParam, (IntPtr)((point.Y << 16) | (point.X & 0xFFFF)));
+                        SendMessage(hWnd, m.Msg, m.WParam, m.LParam);
                         return true;
                     }
                 }
@@ -1203,9 +1199,6 @@ namespace MyApp.BaseForm
         [DllImport("user32.dll")]
         private static extern IntPtr SendMessage(IntPtr hWnd, int Msg, IntPtr wParam, IntPtr lParam);
 
-        [DllImport("user32.dll")]
-        private static extern int MapWindowPoints(IntPtr hWndFrom, IntPtr hWndTo, ref Point lpPoints, uint cPoints);
-
         private void customPanelItemRequestFrom_Clicked(object sender, EventArgs e)
         {
             this.RequestObjectPropertiesCopied(this);
@@ -1293,8 +1286,9 @@ namespace MyApp.BaseForm
 
         private void CustomPanelCombobox_SelectedIndexChanged(object sender, TreeNode node, T_CHARACTERISTIC measure)     /* changed index */
         {
-            // Ignores the changes caused by SetComboBoxText rebinding.
-            if (this._comboBoxUpdate)
+            // Ignores the changes caused by SetComboBoxText rebinding and by values the program sets
+            // with SkipMod on, such as a value read from the ECU.
+            if (this._comboBoxUpdate || ((CustomPanelDataComboBox)sender).SkipMod)
             {
                 return;
             }
@@ -1361,7 +1355,7 @@ namespace MyApp.BaseForm
                                 {
                                     if (measure.Is_Type_VALUE)
                                     {
-                                        if (measure.Could_Be_CheckBox())
+                                        if (measure.Is_Combo() && measure.Could_Be_CheckBox())
                                         {
                                             ((CustomPanelDataCheckBox)this._resizer.GetItemData(item.Label)).SetState(measure.Combo_Value_Is_CheckBox_True(selVal));
                                         }
