@@ -352,6 +352,9 @@ internal class WorkspaceSync
     SubscribeCallbackExt currentPubnubCallback;
     private void TransmitFirstPartAndReceiveRemainingParts(MyApp.Workspace ws)
     {
+        // A session that the remote's result has already ended (HandleWorkerResult clears the
+        // channel name) is left without a second result.
+        ChannelName session = _PubnubChannelName;
         if (StatusChanged != null)
         {
             StatusChanged(this, new StatusEventArgs(Strings.PC_Sensor_Connecting));
@@ -444,6 +447,7 @@ internal class WorkspaceSync
         int sendIntervalCount = 500;
         while (TotalCnt == -1)
         {
+            if (_PubnubChannelName != session) return;
             if (sendIntervalCount-- == 0)
             {
                 ReportError(Strings.PC_Calibration_ReceiveFailPleaseReconnect);
@@ -453,6 +457,7 @@ internal class WorkspaceSync
         }
         while (RecCalPartCollection.Count < TotalCnt)
         {
+            if (_PubnubChannelName != session) return;
             if (sendIntervalCount-- == 0)
             {
                 ReportError(Strings.PC_Calibration_ReceiveFailPleaseReconnect);

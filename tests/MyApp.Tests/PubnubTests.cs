@@ -121,13 +121,17 @@ public class PubnubTests
             ConnectForm form = NewStation();
             WorkspaceSync admin = StartAdmin(form, "FW3");
             WorkspaceSync.WorkerCompletedArgs done = null;
-            admin.WorkerCompleted += (s, e) => done = e;
+            int completions = 0;
+            admin.WorkerCompleted += (s, e) => { done = e; completions++; };
             Assert.True(admin.TryStartWorkspace(admin.ConnectInfos[0].GetMenuText(), new MyApp.Workspace(true) { ExpectedFirmwareVersion = "FW3" }));
             Pump(() => done != null);
             Assert.Equal("No Worker!", done.Result.Message);
             // After the session the connect window offers the station again.
             Pump(() => M48LibTests.Field<PubnubUserManager>(form, "pubnub").IsStarted() && M48LibTests.Field<System.Windows.Forms.Timer>(form, "aliveTimer").Enabled);
             form.Close();
+            // The ended session gets no second result once the calibration wait (about 12 s) runs out.
+            for (DateTime end = DateTime.Now.AddSeconds(14); DateTime.Now < end; Thread.Sleep(10)) Application.DoEvents();
+            Assert.Equal(1, completions);
             Drivers.LcanDriver.CloseCommunication();
         }
     }
