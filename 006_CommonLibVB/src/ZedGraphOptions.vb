@@ -39,13 +39,14 @@ Imports System.IO
         End Using
     End Sub
     ''' <summary>
-    ''' Load builds only the types that Save writes; any other type named in the file is refused.
+    ''' Load builds only the types that Save writes, and names only those and their declared field
+    ''' types; any other type named in the file is refused.
     ''' </summary>
     Private Class OptionsBinder
         Inherits System.Runtime.Serialization.SerializationBinder
         Public Overrides Function BindToType(assemblyName As String, typeName As String) As Type
             Dim t As Type = Type.GetType(typeName & ", " & assemblyName)
-            If {GetType(ZedGraphOptions), GetType(ZedGraphVarCollection), GetType(ZedGraphVar), GetType(List(Of ZedGraphVar)), GetType(Color)}.Contains(t) Then Return t
+            If {GetType(ZedGraphOptions), GetType(ZedGraphVarCollection), GetType(ZedGraphVar), GetType(List(Of ZedGraphVar)), GetType(IList(Of ZedGraphVar)), GetType(ZedGraphVar()), GetType(Color)}.Contains(t) Then Return t
             Throw New System.Runtime.Serialization.SerializationException(typeName)
         End Function
     End Class
