@@ -113,7 +113,7 @@ namespace MyApp.Calibration2
 
         /// <summary>
         /// Returns false after showing an error when the extension is unsupported or serialization
-        /// fails. Any exception thrown by ZipBinary is not caught here.
+        /// or writing the file fails.
         /// </summary>
         public static bool SaveCalibrationDocument(string file_name, string pwd, Document c)
         {
@@ -138,7 +138,15 @@ namespace MyApp.Calibration2
                         return false;
                     }
                     // The fourth argument to ZipBinary comes from string table entry 16700.
-                    ZipHelper.ZipBinary(file_name, pwd, ms.ToArray(), StringLookup.Get(16700));
+                    try
+                    {
+                        ZipHelper.ZipBinary(file_name, pwd, ms.ToArray(), StringLookup.Get(16700));
+                    }
+                    catch (Exception)
+                    {
+                        AppContext.ShowError("Error saving calibration.");
+                        return false;
+                    }
                 } 
                 else
                 {
@@ -175,7 +183,15 @@ namespace MyApp.Calibration2
                         AppContext.ShowError("Error saving calibration.");
                         return false;
                     }
-                    ZipHelper.ZipBinary(file_name, pwd, ms.ToArray(), StringLookup.Get(16700));
+                    try
+                    {
+                        ZipHelper.ZipBinary(file_name, pwd, ms.ToArray(), StringLookup.Get(16700));
+                    }
+                    catch (Exception)
+                    {
+                        AppContext.ShowError("Error saving calibration.");
+                        return false;
+                    }
                 }
                 else
                 {
