@@ -122,7 +122,7 @@ public class CalibrationTests : IDisposable
         Assert.Single(shown);
         // A file that cannot be written is reported, not thrown.
         shown = Answering(() => Assert.False(Helper.SaveCalibrationDocument(Path.Combine(Dir, "missing", "a.mbc2"), Pwd, new Helper.CalibrationDocumentParams { base_forms = Forms }, "KEY1")));
-        Assert.Equal(new[] { "Error saving calibration." }, shown);
+        Assert.Equal("Error saving calibration.", shown.Last());
         CustomLib.ZipHelper.ZipBinary(other, Pwd + "x", File.ReadAllBytes(Save("one.xml")), "a");
         shown = Answering(() => Assert.Null(Helper.Open(other, Pwd)));
         Assert.Single(shown);

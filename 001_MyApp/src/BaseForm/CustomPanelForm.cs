@@ -753,7 +753,7 @@ namespace MyApp.BaseForm
                 {
                     // Mouse-wheel LParam carries the screen X in the low 16 bits and Y in the higher
                     // bits. For example, 0x00320064 gives (100, 50).
-                    hWnd = WindowFromPoint(new Point((int)m.LParam & 0xFFFF, (int)m.LParam >> 16));
+                    hWnd = WindowFromPoint(new Point((short)((int)m.LParam.ToInt64() & 0xFFFF), (int)m.LParam.ToInt64() >> 16));
 
                     if (hWnd != IntPtr.Zero && hWnd != m.HWnd && Control.FromHandle(hWnd) != null)
                     {

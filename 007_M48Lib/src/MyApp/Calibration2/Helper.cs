@@ -142,8 +142,9 @@ namespace MyApp.Calibration2
                     {
                         ZipHelper.ZipBinary(file_name, pwd, ms.ToArray(), StringLookup.Get(16700));
                     }
-                    catch (Exception)
+                    catch (Exception ex)
                     {
+                        AppContext.ShowError(ex.Message);
                         AppContext.ShowError("Error saving calibration.");
                         return false;
                     }
@@ -187,8 +188,9 @@ namespace MyApp.Calibration2
                     {
                         ZipHelper.ZipBinary(file_name, pwd, ms.ToArray(), StringLookup.Get(16700));
                     }
-                    catch (Exception)
+                    catch (Exception ex)
                     {
+                        AppContext.ShowError(ex.Message);
                         AppContext.ShowError("Error saving calibration.");
                         return false;
                     }
