@@ -22,6 +22,8 @@ public class ParseTests
         Assert.Equal(E_DataType.Values.T_UWORD, c.Get_DataType());
         Assert.Equal(1, c.Get_DecimalPlaces());
         Assert.Equal(E_Type.Values.T_CURVE, a.Get_AdjustableObject("TempCurve").P_Type);
+        // The curve editor's view of a curve on a fixed axis of 4 points holds 4 values.
+        Assert.Equal(4, new T_CHARACTERISTIC.C_CURVE(a.Get_AdjustableObject("TempCurve")).C.NumPoints);
         Assert.Null(a.Get_AdjustableObject("nothing"));
     }
 

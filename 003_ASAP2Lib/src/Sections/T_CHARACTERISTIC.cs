@@ -714,17 +714,18 @@ namespace ASAP2Lib.Sections
 
         #region manage C_ types
         /// <summary>
-        /// A curve is one row with one column per X axis point. The Y and fixed-axis accessors are
-        /// always null here.
+        /// A curve is one row with one column per X axis point, common or fixed. The Y accessors
+        /// are always null here.
         /// </summary>
         public class C_CURVE : I_BASE_MAP
         {
             private M_AXIS m_X;
+            private M_FIXED_AXIS m_FIXED_X;
             private M_CELLS m_C;
 
             public M_AXIS X { get { return m_X; } }
             public M_AXIS Y { get { return null; } }
-            public M_FIXED_AXIS FIXED_X { get { return null; } }
+            public M_FIXED_AXIS FIXED_X { get { return m_FIXED_X; } }
             public M_FIXED_AXIS FIXED_Y { get { return null; } }
 
             public M_CELLS C { get { return m_C; } }
@@ -737,10 +738,13 @@ namespace ASAP2Lib.Sections
             {
                 get
                 {
-                    if (m_X == null)
-                        return 0;
+                    if (m_X != null)
+                        return m_X.NumPoints;
 
-                    return m_X.NumPoints;
+                    if (m_FIXED_X != null)
+                        return m_FIXED_X.NumPoints;
+
+                    return 0;
                 }
             }
 
@@ -749,13 +753,13 @@ namespace ASAP2Lib.Sections
             {
                 List<T_AXIS_DESCR> l = s.GetList_AXIS_DESCR();
 
-                // A curve has a single axis, taken from the first AXIS_DESCR. A fixed axis leaves
-                // X null, which makes NumCols 0, so no cells are created.
+                // A curve has a single axis, taken from the first AXIS_DESCR. A fixed axis has no
+                // memory of its own, so X stays null and the cells follow its point count.
                 if (l[0].P_Attribute == E_AxisPointsType.Values.T_COM_AXIS)
                     m_X = new M_AXIS(l[0]);
 
                 else if (l[0].P_Attribute == E_AxisPointsType.Values.T_FIX_AXIS)
-                    m_X = null;
+                    m_FIXED_X = new M_FIXED_AXIS(l[0]);
 
                 else throw new Exception(" Wrong T_AXIS_DESCR.E_ATTRIBUTE.");
 
@@ -766,7 +770,7 @@ namespace ASAP2Lib.Sections
             public byte MaxLength()
             {
                 byte ret = 0;
-                byte xl = this.X.MaxLength();
+                byte xl = this.X == null ? (byte)0 : this.X.MaxLength();
                 byte yl = this.Y == null ? (byte)0 : this.Y.MaxLength();
                 byte cl = this.C.MaxLength();
                 if (ret < xl) ret = xl;
@@ -778,7 +782,7 @@ namespace ASAP2Lib.Sections
 
             public override string ToString()
             {
-                this.X.RefreshPhysValues();
+                if (this.X != null) this.X.RefreshPhysValues();
                 if (this.Y != null) this.Y.RefreshPhysValues();
                 this.C.RefreshPhysValues();
 
@@ -802,7 +806,7 @@ namespace ASAP2Lib.Sections
                             }
                             else
                             {
-                                string p = this.X.PhysValues[j - 1];
+                                string p = this.X != null ? this.X.PhysValues[j - 1] : "";
                                 ret += String.Format(format, p);
                             }
                             continue;
