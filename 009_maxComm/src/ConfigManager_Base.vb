@@ -257,7 +257,7 @@ Public Class ConfigManager_Base
     ''' constructor calls don't change this array. Set_SetupProgramRelease fills the release in
     ''' afterwards.
     ''' </summary>
-    Public Shared SectionSetup_Default() As String = New String() {"", Date.UtcNow.ToString(Literals.DatePattern_CfgFile), Date.UtcNow.ToString(Literals.DatePattern_CfgFile), _program_release, "57600", "", "", ""}
+    Public Shared SectionSetup_Default() As String = New String() {"", Date.UtcNow.ToString(Literals.DatePattern_CfgFile), Date.UtcNow.ToString(Literals.DatePattern_CfgFile), _program_release, "57600", "", "", "", "", ""}
     Public Shared SectionFixedPanel_Default() As String = New String() {"60", "Black", "Black", "FFTopBottom"}
     Public Const ENUM_DIAG_STR As String = "ENUM_DIAG"
 #End Region
