@@ -107,9 +107,9 @@ Public Class ZedGraphViewer
             Dim max_x As Double = 0
 
             For i = 0 To Me._values_list.Count - 1
-                Dim cc As Integer = 8
-                ' X is read from the group's first column and Y from the next, starting at index 8
-                ' and stopping at the first empty X cell.
+                Dim cc As Integer = 9
+                ' X is read from the group's first column and Y from the next, starting at row 9,
+                ' below the colours row, and stopping at the first empty X cell.
                 While Not .Item(i * 7, cc).IsEmpty
                     Dim v1 As Double = Utils.String2Double(CType(.Item(i * 7, cc).Value, String))
                     Dim v2 As Double = Utils.String2Double(CType(.Item(i * 7 + 1, cc).Value, String))
@@ -125,11 +125,11 @@ Public Class ZedGraphViewer
             For i = 0 To Me._values_list.Count - 1
                 Dim v As CurveData = Me._values_list(i)
                 Dim xmin As Double = v.MinY()
-                ' The range is padded by 30% plus 0.3, so MinY 10 gives 6.7 and MaxY 10 gives
-                ' 13.3.
-                xmin -= xmin * 0.3 + 0.3
+                ' The range is padded outward by 30% plus 0.3, so MinY 10 gives 6.7, MinY -10
+                ' gives -13.3 and MaxY 10 gives 13.3.
+                xmin -= Math.Abs(xmin) * 0.3 + 0.3
                 Dim ymin As Double = v.MaxY()
-                ymin += ymin * 0.3 + 0.3
+                ymin += Math.Abs(ymin) * 0.3 + 0.3
 
                 ' The curve name is the key that UpdateObject later uses to attach the points to
                 ' this variable.
@@ -171,10 +171,11 @@ Public Class ZedGraphViewer
         Public Ys As List(Of Double) = New List(Of Double)()
 
         ''' <summary>
-        ''' An empty Ys returns Double.MaxValue, and MaxY returns Double.MinValue.
+        ''' An empty Ys returns 0 here and in MaxY, so a curve group with no points gets a small range.
         ''' </summary>
         Public Function MinY() As Double
             Dim out_min As Double = Double.MaxValue
+            If Me.Ys.Count = 0 Then Return 0.0
 
             For Each v As Double In Me.Ys
                 If (v < out_min) Then
@@ -187,6 +188,7 @@ Public Class ZedGraphViewer
 
         Public Function MaxY() As Double
             Dim out_max As Double = Double.MinValue
+            If Me.Ys.Count = 0 Then Return 0.0
 
             For Each v As Double In Me.Ys
                 If (v > out_max) Then

@@ -59,10 +59,16 @@ Public Class ChartTests
         ws(0, 1).Value = "Name:2.5"
         ws(0, 7).Value = "opt"
         ws(1, 7).Value = "Options:cap"
+        ws(0, 8).Value = "Red"
+        ws(1, 8).Value = "Red"
         For r As Integer = 0 To 3
-            ws(0, 8 + r).Value = r
-            ws(1, 8 + r).Value = r * r
+            ws(0, 9 + r).Value = r
+            ws(1, 9 + r).Value = r * r - 4
         Next
+        ' A second curve group that holds no points yet.
+        ws(7, 0).Value = "Idle"
+        ws(7, 1).Value = "Name:1"
+        ws(8, 7).Value = "Options:idle"
         Dim file As String = Path.Combine(NewDir(), "plot.xml")
         wb.Export(file)
 
@@ -71,7 +77,11 @@ Public Class ChartTests
             Assert.Equal("Temp", chart.GraphVars(0).Name)
             Dim curve As ZedGraph.CurveItem = CType(Member(chart, "GraphControl"), ZedGraph.ZedGraphControl).GraphPane.CurveList(0)
             Assert.Equal(4, curve.Points.Count)
-            Assert.Equal(9.0, curve.Points(3).Y)
+            Assert.Equal(5.0, curve.Points(3).Y)
+            ' The axis range is padded outward on both sides, below zero too.
+            Assert.Equal(-5.5, CDbl(chart.GraphVars(0).PlotYaxisMin), 6)
+            Assert.Equal(6.8, CDbl(chart.GraphVars(0).PlotYaxisMax), 6)
+            Assert.Equal("Idle", chart.GraphVars(1).Name)
             Dim values As IList = Member(v, "_values_list")
             Assert.Equal(2.5, Member(values(0), "Scale"))
         End Using

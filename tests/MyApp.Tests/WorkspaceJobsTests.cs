@@ -67,7 +67,8 @@ public class PlotTests : IDisposable
         ws[0, 1].Value = "Name:1";
         ws[0, 7].Value = "x";
         ws[1, 7].Value = "Options:c";
-        for (int r = 0; r < 3; r++) { ws[0, 8 + r].Value = r; ws[1, 8 + r].Value = 10 * r; }
+        ws[0, 8].Value = ws[1, 8].Value = "Red";
+        for (int r = 0; r < 3; r++) { ws[0, 9 + r].Value = r; ws[1, 9 + r].Value = 10 * r; }
         string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".log");
         wb.Export(file);
 
