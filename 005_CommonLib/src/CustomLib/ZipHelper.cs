@@ -28,8 +28,8 @@ namespace CustomLib
                 ZipEntry _entry = _zip[0];
                 CrcCalculatorStream _stream = _entry.OpenReader();
 
-                _buffer = new byte[_stream.Length];
-                _stream.Read(_buffer, 0, (int)_stream.Length);
+                // ReadBytes reads on until it has the whole entry, as one Read need not.
+                _buffer = new BinaryReader(_stream).ReadBytes((int)_stream.Length);
             }
             else
             {
@@ -55,8 +55,8 @@ namespace CustomLib
                 ZipEntry _entry = _zip[0];
                 CrcCalculatorStream _stream = _entry.OpenReader();
 
-                _buffer = new byte[_stream.Length];
-                _stream.Read(_buffer, 0, (int)_stream.Length);
+                // ReadBytes reads on until it has the whole entry, as one Read need not.
+                _buffer = new BinaryReader(_stream).ReadBytes((int)_stream.Length);
             }
             else
             {
