@@ -142,5 +142,10 @@ public class CommonLibTests
         meter.Min = 60;
         Assert.Equal(10f, meter.Max);
         Assert.Equal(10f, meter.Min);
+        // A decimals count that Math.Round refuses still lets the scale be drawn.
+        meter.Decimals = -1;
+        foreach (MaxMeters m in new MaxMeters[] { meter, new MaxMetersLeft { Decimals = -1 } })
+            using (var bmp = new Bitmap(m.Width, m.Height))
+                m.DrawToBitmap(bmp, new Rectangle(0, 0, bmp.Width, bmp.Height));
     }
 }

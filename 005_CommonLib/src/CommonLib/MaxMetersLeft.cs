@@ -81,8 +81,8 @@ namespace CommonLib
         #endregion
 
         /// <summary>
-        /// Hides the base Decimals. PaintNumbers passes this value to Math.Round, which throws
-        /// ArgumentOutOfRangeException outside 0 to 15.
+        /// Hides the base Decimals. PaintNumbers passes this value to Math.Round, which takes 0 to
+        /// 15 only.
         /// </summary>
         [Browsable(true)]
         [Description("Gets or sets the decimals.")]
@@ -93,8 +93,8 @@ namespace CommonLib
             get { return numdecimals; }
             set
             {
-                // Stored without any range check, unlike the margin and span setters below.
-                numdecimals = value;
+                // Outside 0 to 15 the value falls back to the default, as in the span setters below.
+                numdecimals = value >= 0 && value <= 15 ? value : bz.asi(9);
                 Invalidate();
             }
         }

@@ -91,6 +91,12 @@ namespace CommonLib
 			}
 			set
 			{
+				// Math.Round in PaintNumbers takes 0 to 15 only; other input falls back to the
+				// default, as in the range-checked setters below.
+				if (value < 0 || value > 15)
+				{
+					value = OriginalDecimals;
+				}
 				this.decimals = value;
 				base.Invalidate();
 			}
