@@ -33,7 +33,10 @@ namespace MyApp.FormConfig {
     /// <param name="reader"></param>
     public void ReadXml(XmlReader reader) {
       reader.MoveToContent();
+      // An empty collection element has no end tag of its own: the next end tag is its parent's.
+      bool is_empty = reader.IsEmptyElement;
       reader.ReadStartElement();
+      if (is_empty) return;
       while (reader.IsStartElement(GLB.FORM_CONFIG_NODE)) {
         string name = reader.GetAttribute(GLB.TYPE_ATTRIBUTE);
         // The type attribute is looked up as a name registered in CompHelper; WriteXml writes the
@@ -62,12 +65,8 @@ namespace MyApp.FormConfig {
         // Closes the wrapper of a read config; a skipped element was passed over whole above.
         reader.ReadEndElement();
       }
-      try {
-        // Exceptions from the collection's closing tag, such as an empty self-closing collection
-        // element, are swallowed so loading still completes.
-        reader.ReadEndElement();
-      } catch (Exception) {
-      }
+      // Anything but the collection's closing tag here is an error in the file and is reported.
+      reader.ReadEndElement();
     }
     /// <summary>FormConfig の型を認識して Serialize を行うメソッド</summary>
     /// <param name="writer"></param>
