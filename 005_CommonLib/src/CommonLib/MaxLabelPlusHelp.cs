@@ -26,7 +26,7 @@ namespace CommonLib {
 
         [DllImport("user32.dll")]
         public static extern int SendMessage(IntPtr hWnd,
-        uint Msg, long wParam, long lParam);
+        uint Msg, IntPtr wParam, IntPtr lParam);
 
         [DllImport("user32.dll")]
         public static extern bool CreateCaret(IntPtr hWnd, IntPtr hBitmap,
