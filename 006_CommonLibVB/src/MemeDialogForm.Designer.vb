@@ -31,6 +31,7 @@ Partial Class MemeDialogForm
         '
         'MemeTimer
         '
+        Me.MemeTimer.Interval = 1000
         '
         'MemePicture
         '

@@ -67,7 +67,7 @@ Public Class MemeDialogForm
     End Sub
 
     Private Sub MemeTimer_Tick(sender As System.Object, e As EventArgs) Handles MemeTimer.Tick
-        ' Counts ticks down from timer_duration, so with 5 the form closes on the sixth tick.
+        ' Counts one-second ticks down from timer_duration, so with 5 the form closes on the sixth.
         Select Case Me.timer_duration
             Case 0
                 Me.MemeTimer.Stop()

@@ -23,6 +23,15 @@ Public Class FormsTests
             Find(Of Button)(d, "YesToAll_Button").PerformClick()
             Assert.Equal(DialogBoxMemory.Result.YesToAll, d.DialogResult)
         End Using
+        ' The OK picture closes by itself, but only after some seconds.
+        Using m As New MemeDialogForm("")
+            m.Show()
+            Dim t0 As Date = Date.Now
+            While Date.Now < t0.AddSeconds(1.5)
+                Application.DoEvents()
+            End While
+            Assert.True(m.Visible)
+        End Using
     End Sub
 
     <Fact>
