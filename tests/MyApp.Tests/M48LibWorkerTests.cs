@@ -141,6 +141,14 @@ public class M48LibWorkerTests
         Pump(() => done != null, 60000);
         Assert.True(((BaseWorker.WorkerResult)done.Result).HasError);
         Assert.False(worker.Connected);
+
+        // The plain worker that the main window starts with can be stopped and reports its end too.
+        BaseWorker first = new BaseWorker();
+        RunWorkerCompletedEventArgs ended = null;
+        first.RunCompleted += (s, e) => ended = e;
+        Assert.True(first.RunMain());
+        first.Cancel();
+        Pump(() => ended != null, 5000);
     }
 
     /// <summary>Fills in and confirms the address dialog the socket worker asks with.</summary>

@@ -20,6 +20,7 @@ namespace M48Lib.Communication.Workers
             // MaxValue keeps PERIODIC_TICK from firing until an interval is set.
             _periodic_tick_interval = TimeSpan.MaxValue;
             _can_run = true;
+            __init(null, null);
         }
 
         private void __init(Workspace workspace, BaseFormCollection base_forms)
