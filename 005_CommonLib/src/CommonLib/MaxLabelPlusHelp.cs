@@ -113,8 +113,8 @@ namespace CommonLib {
             // 12.07 px line gives 30 px, so 4 lines make the box 120 px tall.
             float xchar = this.textBoxHelp.Font.GetHeight(g) * fsize;
             g.Dispose();
-            // EM_GETLINECOUNT counts lines as wrapped at the box's current width, so Width has to
-            // be set before this call.
+            // GetLineCount counts lines as wrapped at the box's current width, so Width has to be
+            // set before this call.
             int lc = this.GetLineCount(this.textBoxHelp);
             this.textBoxHelp.Height = Convert.ToInt32(lc) * (int)xchar;
 
