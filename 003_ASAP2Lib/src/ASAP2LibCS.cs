@@ -246,7 +246,8 @@ namespace ASAP2Lib {
 
             _section       = s;
             _fap           = s.GetParam_FIX_AXIS_PAR_DIST();
-            _phys_values   = _fap.Get_PHYS_Values(_section.Get_FORMAT__FormatString());
+            // FIX_AXIS_PAR and FIX_AXIS_PAR_LIST are not read, so an axis given that way has no points.
+            _phys_values   = _fap == null ? new string[0] : _fap.Get_PHYS_Values(_section.Get_FORMAT__FormatString());
         }
 
         /// <summary>
@@ -260,7 +261,7 @@ namespace ASAP2Lib {
         /// The count comes from the distribution parameters, not from the section's maximum point
         /// count.
         /// </summary>
-        public UInt16 NumPoints { get { return _fap.P_Numberapo; } }
+        public UInt16 NumPoints { get { return _fap == null ? (UInt16)0 : _fap.P_Numberapo; } }
 
         public decimal UpperLimit { get { return (decimal)_section.P_UpperLimit; } }
         

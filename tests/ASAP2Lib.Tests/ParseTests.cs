@@ -24,6 +24,9 @@ public class ParseTests
         Assert.Equal(E_Type.Values.T_CURVE, a.Get_AdjustableObject("TempCurve").P_Type);
         // The curve editor's view of a curve on a fixed axis of 4 points holds 4 values.
         Assert.Equal(4, new T_CHARACTERISTIC.C_CURVE(a.Get_AdjustableObject("TempCurve")).C.NumPoints);
+        // A fixed axis given by FIX_AXIS_PAR, which is not read, leaves the curve empty but the file loads.
+        var par = new ASAP2(File.ReadAllText("test.a2l").Replace("FIX_AXIS_PAR_DIST", "FIX_AXIS_PAR"), "Engine", true);
+        Assert.Equal(0, new T_CHARACTERISTIC.C_CURVE(par.Get_AdjustableObject("TempCurve")).C.NumPoints);
         Assert.Null(a.Get_AdjustableObject("nothing"));
     }
 
