@@ -27,6 +27,9 @@ public class ParseTests
         // A fixed axis given by FIX_AXIS_PAR, which is not read, leaves the curve empty but the file loads.
         var par = new ASAP2(File.ReadAllText("test.a2l").Replace("FIX_AXIS_PAR_DIST", "FIX_AXIS_PAR"), "Engine", true);
         Assert.Equal(0, new T_CHARACTERISTIC.C_CURVE(par.Get_AdjustableObject("TempCurve")).C.NumPoints);
+        // A value block sized by NUMBER, without MATRIX_DIM, is one row of that many values.
+        var blk = new ASAP2(File.ReadAllText("test.a2l").Replace("  /end MODULE", "    /begin CHARACTERISTIC Table \"\" VAL_BLK 0x3000 RL_UBYTE 0 CM_TEMP -40 150\n      NUMBER 6\n    /end CHARACTERISTIC\n  /end MODULE"), "Engine", true);
+        Assert.Equal(6, new T_CHARACTERISTIC.C_VAL_BLK(blk.Get_AdjustableObject("Table")).C.NumPoints);
         Assert.Null(a.Get_AdjustableObject("nothing"));
     }
 

@@ -1001,10 +1001,11 @@ namespace ASAP2Lib.Sections
 
             public C_VAL_BLK(T_CHARACTERISTIC s)
             {
-                // A value block requires MATRIX_DIM, and GetParam_MATRIX_DIM returning null makes
-                // this throw. yDim gives the rows and xDim the columns, so 4 x 3 gives 12 cells.
-                m_NumberOfRows = s.GetParam_MATRIX_DIM().P_yDim;
-                m_NumberOfCols = s.GetParam_MATRIX_DIM().P_xDim;
+                // yDim gives the rows and xDim the columns, so 4 x 3 gives 12 cells. A block sized
+                // by NUMBER alone is one row of that many values.
+                T_MATRIX_DIM dim = s.GetParam_MATRIX_DIM();
+                m_NumberOfRows = dim == null ? (UInt16)1 : dim.P_yDim;
+                m_NumberOfCols = dim == null ? (UInt16)s.NumberOfValues() : dim.P_xDim;
                 m_C = new M_CELLS(s, (UInt16)(this.NumRows * this.NumCols));
             }
 
