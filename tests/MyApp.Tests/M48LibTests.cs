@@ -102,14 +102,17 @@ public class M48LibTests
     public void WorkspaceSavedThenOpenedKeepsItsFormsAndSettings()
     {
         MyApp.Workspace ws = MyApp.Workspace.OpenCx(WriteWorkspace("ccp_pcan"), true);
-        ws.PageTitles[0] = "Engine";
+        ws.PageTitles[0] = "Engine \u00b0C";
         ws.MemoryMaps.Add(new CommonLib.Memory.Map("RAM"));
         string plain = Path.GetTempFileName();
         Assert.True(MyApp.Workspace.Save(plain, ws, false));
         MyApp.Workspace back = MyApp.Workspace.Open(ref plain, true);
         Assert.Equal(new[] { "EngineTemp", "TempLimit" }, back.Configs.Select(c => c.Items[0].Label));
         Assert.Equal("ccp_pcan", back.WorkerType);
-        Assert.Equal("Engine", back.PageTitles[0]);
+        Assert.Equal("Engine \u00b0C", back.PageTitles[0]);
+        string zipped = Path.GetTempFileName();
+        Assert.True(MyApp.Workspace.Save(zipped, ws, true));
+        Assert.Equal("Engine \u00b0C", MyApp.Workspace.OpenCx(zipped, true).PageTitles[0]);
         Assert.Equal("RAM", back.MemoryMaps.Single().Name);
         // Its page shows its forms, restored and brought to front as the main window's LoadWorkspace and OpenPage do.
         BaseFormCollection forms = M48LibWorkerTests.Forms(back);

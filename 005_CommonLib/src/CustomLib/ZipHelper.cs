@@ -13,7 +13,7 @@ namespace CustomLib
     {
         /// <summary>
         /// Only an archive with exactly one entry is read; any other entry count returns an empty
-        /// string. ASCII decoding turns bytes above 0x7F into '?'.
+        /// string. The text is read as UTF-8, as the workspace and dump files are written.
         /// </summary>
         public static string UnzipText(string p_filename, string p_password)
         {
@@ -36,7 +36,7 @@ namespace CustomLib
                 return "";
             }
 
-            return System.Text.Encoding.ASCII.GetString(_buffer);
+            return System.Text.Encoding.UTF8.GetString(_buffer);
         }
 
         /// <summary>
