@@ -793,8 +793,8 @@ namespace M48Lib.Communication.Workers
                                 if (!r.HasError) r = this.MainWriteMaps(fast_maps_to_write, ref n, tot);
 
                                 // If more writes were queued while this batch ran, the gate is
-                                // rearmed and the bar is left open for the next batch. Only when
-                                // nothing is pending is the bar closed with END.
+                                // rearmed for the next batch. The bar is closed with END either
+                                // way, since the next batch may hold a single item and open none.
                                 if (tot > 1)
                                 {
                                     int na = this._base_forms.CountAdjustablesToWrite();
@@ -805,10 +805,7 @@ namespace M48Lib.Communication.Workers
                                         w = 1;
                                         fast_triggers_sw.Start();
                                     }
-                                    else
-                                    {
-                                        _report_progress__END();
-                                    }
+                                    _report_progress__END();
                                 }
                             }
                         }
